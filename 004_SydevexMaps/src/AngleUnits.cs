@@ -1,0 +1,10 @@
+namespace Sydevex.Maps
+{
+    public enum AngleUnits
+    {
+        Radians,
+        Grads,
+        Degrees,
+    }
+
+}

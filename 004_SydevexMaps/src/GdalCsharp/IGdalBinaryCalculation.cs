@@ -1,0 +1,7 @@
+namespace Sydevex.Maps.GdalCsharp
+{
+    public interface IGdalBinaryCalculation
+    {
+        double Calculate(double x, double y);
+    }
+}

@@ -1,0 +1,7 @@
+namespace Sydevex.Maps.GdalCsharp
+{
+    public interface IGdalUnaryCalculation
+    {
+        double Calculate(double x);
+    }
+}

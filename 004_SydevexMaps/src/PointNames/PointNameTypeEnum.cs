@@ -1,0 +1,9 @@
+namespace Sydevex.Maps.PointNames
+{
+    public enum PointNameTypeEnum
+    {
+        Alpha,
+        alpha,
+        Number,
+    }
+}

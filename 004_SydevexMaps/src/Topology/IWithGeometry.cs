@@ -1,0 +1,9 @@
+using GeoAPI.Geometries;
+
+namespace Sydevex.Maps.Topology
+{
+    public interface IWithGeometry
+    {
+        IGeometry GetGeometry();
+    }
+}

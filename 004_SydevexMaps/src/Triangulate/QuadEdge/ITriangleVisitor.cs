@@ -1,0 +1,7 @@
+namespace Sydevex.Maps.Triangulate.QuadEdge
+{
+    public interface ITriangleVisitor
+    {
+        void Visit(QuadEdge[] triEdges);
+    }
+}

@@ -1,0 +1,11 @@
+using System;
+
+namespace ElmeRo.Attributes
+{
+    public class CadCommandContainerAttribute : Attribute
+    {
+        public CadCommandContainerAttribute()
+        {
+        }
+    }
+}

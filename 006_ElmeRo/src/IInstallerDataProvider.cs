@@ -1,0 +1,8 @@
+namespace ElmeRo
+{
+    public interface IInstallerDataProvider
+    {
+        string GetInstallationFolder();
+        DataTransferObject GetTransferObject();
+    }
+}

@@ -1,0 +1,8 @@
+namespace ElmeRo
+{
+    public interface IProductAssembly
+    {
+        string Name { get; set; }
+        Information[] Information { get; set; }
+    }
+}
