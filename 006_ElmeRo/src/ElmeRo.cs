@@ -37,7 +37,7 @@ namespace ElmeRo
                 }
                 string command = installers.First().Dlls.First().CadCommand;
 
-                MessageBox.Show(string.Format("Η εγκατάσταση ολοκληρώθηκε επιτυχώς. Ανοίξτε το CAD και πληκτρολογήστε {0} για να φορτωθεί το αντίστοιχο μενού", command, MessageBoxButtons.OK, MessageBoxIcon.Asterisk));
+                MessageBox.Show(string.Format("Η εγκατάσταση ολοκληρώθηκε επιτυχώς. Ανοίξτε το CAD και πληκτρολογήστε {0} για να φορτωθεί το αντίστοιχο μενού", command), "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
             }
             catch (AcadLoaderException er)
             {

@@ -71,6 +71,10 @@ namespace ElmeRo.Installations
 			CadProgram.StartsWith("ActCAD2023") ||
 			CadProgram.StartsWith("ActCAD2024");
 		}
+		public Boolean IsActCAD2022()
+		{
+			return CadProgram.StartsWith("ActCAD2022");
+		}
 		public Boolean IsGstarCAD()
         {
             return CadProgram.StartsWith("Gstarcad");

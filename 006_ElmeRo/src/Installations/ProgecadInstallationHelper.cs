@@ -134,7 +134,7 @@ namespace ElmeRo.Installations
 		private static IEnumerable<String> GetProgeCADReleaseKeys()
 		{
 			return _regCurrentUser.OpenSubKey(_progecadRegistryRoot)
-				.GetSubKeyNames().Where(key => Regex.Match(key, @"^^R\d\d{1}$").Success);
+				.GetSubKeyNames().Where(key => Regex.Match(key, @"^^R\d\d{1}$", RegexOptions.IgnoreCase).Success);
 		}
 
 		private static IEnumerable<String> GetProgeCADReleaseKeys(Version progeCADVersion)
@@ -148,7 +148,7 @@ namespace ElmeRo.Installations
 		{
 			String exedirRootKeyForVersion = Path.Combine(_progecadRegistryRoot, releaseKey);
 			return _regCurrentUser.OpenSubKey(exedirRootKeyForVersion)
-				.GetSubKeyNames().Where(key => Regex.Match(key, @"^progeCAD-PRO:ENG{1}$").Success)
+				.GetSubKeyNames().Where(key => Regex.Match(key, @"^progeCAD-PRO:ENG{1}$", RegexOptions.IgnoreCase).Success)
 				.Select(key => Path.Combine(_progecadRegistryRoot, releaseKey, key, "Profiles", "Default", "Config"));
 		}
 	}

@@ -104,7 +104,7 @@ namespace ElmeRo.RegistryEditors
             return _regCurrentUser
                 .OpenSubKey(_acadRegistryRoot)
                 .GetSubKeyNames()
-                .Where(key => Regex.Match(key, @"^R\d\d\.\d{1}$").Success);
+                .Where(key => Regex.Match(key, @"^R\d\d\.\d{1}$", RegexOptions.IgnoreCase).Success);
         }
 
         private static IEnumerable<string> GetAcadReleaseKeys_2012()
@@ -123,7 +123,7 @@ namespace ElmeRo.RegistryEditors
             return _regCurrentUser
                 .OpenSubKey(acadSubKey)
                 .GetSubKeyNames()
-                .Where(key => Regex.Match(key, @"^ACAD-....:\d\d\d{1}$").Success)
+                .Where(key => Regex.Match(key, @"^ACAD-....:\d\d\d{1}$", RegexOptions.IgnoreCase).Success)
                 .Select(key => Path.Combine(_acadRegistryRoot, releaseKey, key, "Applications", _dllInfo.ProductName));
         }
 
@@ -133,7 +133,7 @@ namespace ElmeRo.RegistryEditors
             return _regCurrentUser
                 .OpenSubKey(acadSubKey)
                 .GetSubKeyNames()
-                .Where(key => Regex.Match(key, @"^ACAD-....:\d\d\d{1}$").Success)
+                .Where(key => Regex.Match(key, @"^ACAD-....:\d\d\d{1}$", RegexOptions.IgnoreCase).Success)
                 .Select(key => Path.Combine(_acadRegistryRoot, releaseKey, key, "Applications"));
         }
 
@@ -169,7 +169,7 @@ namespace ElmeRo.RegistryEditors
             return _regCurrentUser
                 .OpenSubKey(_gstarcadRegistryRoot)
                 .GetSubKeyNames()
-                .Where(key => key.StartsWith("R24"));
+                .Where(key => key.StartsWith("R24", StringComparison.OrdinalIgnoreCase));
 
         }
 
@@ -180,7 +180,7 @@ namespace ElmeRo.RegistryEditors
             return _regCurrentUser
                 .OpenSubKey(gstarcadSubKey)
                 .GetSubKeyNames()
-                .Where(key => key == "en-WW")
+                .Where(key => string.Equals(key, "en-WW", StringComparison.OrdinalIgnoreCase))
                 .Select(key => Path.Combine(_gstarcadRegistryRoot, releaseKey, key, "Applications"));
         }
 
@@ -191,7 +191,7 @@ namespace ElmeRo.RegistryEditors
             return _regCurrentUser
                 .OpenSubKey(gstarcadSubKey)
                 .GetSubKeyNames()
-                .Where(key => key == "en-WW")
+                .Where(key => string.Equals(key, "en-WW", StringComparison.OrdinalIgnoreCase))
                 .Select(key => Path.Combine(_gstarcadRegistryRoot, releaseKey, key, "Applications", _dllInfo.ProductName));
         }
 
@@ -200,7 +200,7 @@ namespace ElmeRo.RegistryEditors
             return _regCurrentUser
                 .OpenSubKey(_progecadRegistryRoot)
                 .GetSubKeyNames()
-                .Where(key => Regex.Match(key, @"^^R\d\d{1}$").Success);
+                .Where(key => Regex.Match(key, @"^^R\d\d{1}$", RegexOptions.IgnoreCase).Success);
         }
 
         private static IEnumerable<string> GetProgeCADReleaseKeys(Version progeCADVersion)
@@ -214,7 +214,7 @@ namespace ElmeRo.RegistryEditors
             return _regCurrentUser
                 .OpenSubKey(progeCADSubKey)
                 .GetSubKeyNames()
-                .Where(key => Regex.Match(key, @"^progeCAD-PRO:ENG{1}$").Success)
+                .Where(key => Regex.Match(key, @"^progeCAD-PRO:ENG{1}$", RegexOptions.IgnoreCase).Success)
                 .Select(key => Path.Combine(_progecadRegistryRoot, releaseKey, key, "Profiles", "Default", "Config"));
         }
 
