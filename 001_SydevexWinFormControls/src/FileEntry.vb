@@ -41,7 +41,7 @@ Partial Public Class FileEntry
     Public Function ToMyPoint() As TopographicPoint
 
         If IsValid() Then
-            Return New TopographicPoint(Code, Name, Double.Parse(X), Double.Parse(Y), Double.Parse(Z))
+            Return New TopographicPoint(Code, Name, Double.Parse(X, Globalization.CultureInfo.InvariantCulture), Double.Parse(Y, Globalization.CultureInfo.InvariantCulture), Double.Parse(Z, Globalization.CultureInfo.InvariantCulture))
         Else
             ' An invalid row still yields a point, with the message as its name and zero
             ' coordinates, so check IsValid first to filter such rows out.
