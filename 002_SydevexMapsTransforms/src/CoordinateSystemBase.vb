@@ -75,7 +75,7 @@ Public Class GeographicCoordinate
 			v = v - sec / 3600
 			' Joined with the culture's separator because CDbl parses in the current culture,
 			' so "DDD.MMSS..." reads back as a number.
-			Return CDbl(deg.ToString("#0") & Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator & min.ToString("00") & sec.ToString("00") & (v * 100000).ToString("00000"))
+			Return CDbl(deg.ToString("#0") & Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator & min.ToString("00") & sec.ToString("00") & (v * 3600 * 100000).ToString("00000"))
 		Else : Throw New NotImplementedException
 		End If
 	End Function
@@ -113,10 +113,11 @@ Public Class GeographicCoordinate
 End Class
 
 ''' <summary>
-''' Every ICoordinateSystem and IInfo member forwards to BaseCS.
+''' Every CoordinateSystem and IInfo member forwards to BaseCS. ProjNET lets a custom system be a
+''' CoordinateSystem only as a FittedCoordinateSystem, built here with BaseCS's description.
 ''' </summary>
 Public MustInherit Class CoordinateSystemBase
-	Implements GeoAPI.CoordinateSystems.ICoordinateSystem
+	Inherits FittedCoordinateSystem
 
 
 	Private _BaseCS As CoordinateSystem
@@ -127,86 +128,86 @@ Public MustInherit Class CoordinateSystemBase
 	End Property
 
 	Sub New()
-		' Throws InvalidCastException if Predefined.GreekGrid is not a CoordinateSystem.
-		_BaseCS = CType(Predefined.GreekGrid, CoordinateSystem)
+		MyClass.New(Predefined.GreekGrid)
 	End Sub
 
 	''' <summary>
 	''' Null is not checked; every forwarding member would then throw NullReferenceException.
 	''' </summary>
 	Sub New(baseCS As CoordinateSystem)
+		MyBase.New(baseCS, Nothing, baseCS.Name, baseCS.Authority, baseCS.AuthorityCode, baseCS.Alias, baseCS.Remarks, baseCS.Abbreviation)
 		_BaseCS = baseCS
 	End Sub
 
-	Public ReadOnly Property Dimension As Integer Implements ICoordinateSystem.Dimension
+	Public ReadOnly Property Dimension As Integer
 		Get
 			Return BaseCS.Dimension
 		End Get
 	End Property
 
-	Public ReadOnly Property DefaultEnvelope As Double() Implements ICoordinateSystem.DefaultEnvelope
+	Public ReadOnly Property DefaultEnvelope As Double()
 		Get
 			Return BaseCS.DefaultEnvelope
 		End Get
 	End Property
 
-	Public ReadOnly Property Name As String Implements IInfo.Name
+	Public ReadOnly Property Name As String
 		Get
 			Return BaseCS.Name
 		End Get
 	End Property
 
-	Public ReadOnly Property Authority As String Implements IInfo.Authority
+	Public ReadOnly Property Authority As String
 		Get
 			Return BaseCS.Authority
 		End Get
 	End Property
 
-	Public ReadOnly Property AuthorityCode As Long Implements IInfo.AuthorityCode
+	Public ReadOnly Property AuthorityCode As Long
 		Get
 			Return BaseCS.AuthorityCode
 		End Get
 	End Property
 
-	Public ReadOnly Property [Alias] As String Implements IInfo.Alias
+	Public ReadOnly Property [Alias] As String
 		Get
 			Return BaseCS.Alias
 		End Get
 	End Property
 
-	Public ReadOnly Property Abbreviation As String Implements IInfo.Abbreviation
+	Public ReadOnly Property Abbreviation As String
 		Get
 			Return BaseCS.Abbreviation
 		End Get
 	End Property
 
-	Public ReadOnly Property Remarks As String Implements IInfo.Remarks
+	Public ReadOnly Property Remarks As String
 		Get
 			Return BaseCS.Remarks
 		End Get
 	End Property
 
-	Public ReadOnly Property WKT As String Implements IInfo.WKT
+	Public Overrides ReadOnly Property WKT As String
 		Get
 			Return BaseCS.WKT
 		End Get
 	End Property
 
-	Public ReadOnly Property XML As String Implements IInfo.XML
+	Public Overrides ReadOnly Property XML As String
 		Get
 			Return BaseCS.XML
 		End Get
 	End Property
 
-	Public Function GetAxis(dimension As Integer) As GeoAPI.CoordinateSystems.AxisInfo Implements ICoordinateSystem.GetAxis
+	Public Function GetAxis(dimension As Integer) As AxisInfo
 		Return BaseCS.GetAxis(dimension)
 	End Function
 
-	Public Function GetUnits(dimension As Integer) As GeoAPI.CoordinateSystems.IUnit Implements ICoordinateSystem.GetUnits
+	Public Overrides Function GetUnits(dimension As Integer) As IUnit
 		Return BaseCS.GetUnits(dimension)
 	End Function
 
-	Public Function EqualParams(obj As Object) As Boolean Implements IInfo.EqualParams
+	Public Overrides Function EqualParams(obj As Object) As Boolean
 		Return BaseCS.EqualParams(obj)
 	End Function
 

@@ -44,7 +44,7 @@ Public Class FillaXartou
                 For Each namedHatt In _NamedHattList
                     ' The clone keeps the grid-coordinate Polygon apart from the transformed
                     ' BesselPolygon.
-                    namedHatt.BesselPolygon = GeometryTransform.TransformGeometry(GeometryFactory.Default, namedHatt.Polygon.Clone(), transform.MathTransform)
+                    namedHatt.BesselPolygon = GeometryTransform.TransformGeometry(GeometryFactory.Default, namedHatt.Polygon.Copy(), transform.MathTransform)
                 Next
             End If
             Return _NamedHattList.AsReadOnly

@@ -6,7 +6,7 @@ Imports GeoAPI.CoordinateSystems
 ''' between the two base systems, not from sourceCS or destCS.
 ''' </summary>
 Public MustInherit Class MathTransformBase
-    Inherits ProjNet.CoordinateSystems.Transformations.MathTransform
+    Inherits ProjNet.CoordinateSystems.Transformations.OverridableMathTransform
 
     ''' <summary>
     ''' One factory is shared by every instance of every derived class.

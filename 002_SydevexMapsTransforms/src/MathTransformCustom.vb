@@ -790,7 +790,7 @@ Public Class MathTransformCustom
     ''' Builds a new reversed instance and leaves this one unchanged. Returns Nothing when either
     ''' side is neither a CoordinateSystemBase nor a ProjNet CoordinateSystem.
     ''' </summary>
-    Public Overrides Function Inverse() As GeoAPI.CoordinateSystems.Transformations.IMathTransform
+    Public Overrides Function Inverse() As IMathTransform
         Dim inv As IMathTransform
         If TypeOf Me.sourceCS Is CoordinateSystemBase AndAlso TypeOf Me.destCS Is CoordinateSystemBase Then
             Dim bvda As CoordinateSystemBase = DirectCast(Me.sourceCS, CoordinateSystemBase)
@@ -823,10 +823,10 @@ Public Class MathTransformCustom
             Return TransformFromNamedHatt(point)
         ElseIf TypeOf sourceCS Is CoordinateSystemHatt Then
             Return TransformFromHatt(point)
-        ElseIf TypeOf sourceCS Is CoordinateSystem Then
-            Return TransformFromSystem(point)
         ElseIf TypeOf sourceCS Is CoordinateSystemWithGrid Then
             Return TransformFromWithGrid(point)
+        ElseIf TypeOf sourceCS Is CoordinateSystem Then
+            Return TransformFromSystem(point)
         End If
 
         ' An unmatched source type yields an empty array, not an exception.

@@ -103,7 +103,7 @@ Public Module Predefined
     _HattNOA = New CoordinateSystemHatt(New GeographicCoordinate(NoaPhi, GeographicCoordinate.GeographicCoordinateType.DDMMSSssssss), New GeographicCoordinate(0.0))
 
     ' The three Emp3 systems differ only in the offset passed, which is 0, +3 or -3.
-    _Emp3Center = New CoordinateSystemEmp3("ΕΜΠ 3° ΔΥΤΙΚΗ ΖΩΝΗ (ΥΠΕΧΩΔΕ) - TM3", New GeographicCoordinate(0.0))
+    _Emp3Center = New CoordinateSystemEmp3("ΕΜΠ 3° ΚΕΝΤΡΙΚΗ ΖΩΝΗ (ΥΠΕΧΩΔΕ) - TM3", New GeographicCoordinate(0.0))
     _Emp3East = New CoordinateSystemEmp3("ΕΜΠ 3° ΑΝΑΤΟΛΙΚΗ ΖΩΝΗ (ΥΠΕΧΩΔΕ) - TM3", New GeographicCoordinate(3.0, GeographicCoordinate.GeographicCoordinateType.DDdddddddddd))
     _Emp3West = New CoordinateSystemEmp3("ΕΜΠ 3° ΔΥΤΙΚΗ ΖΩΝΗ (ΥΠΕΧΩΔΕ) - TM3", New GeographicCoordinate(-3.0, GeographicCoordinate.GeographicCoordinateType.DDdddddddddd))
 

@@ -77,7 +77,7 @@ Partial Public Class SimpleValueGrid
             ' The NODATA_value line is read inside the data loop. Until it appears, cells are
             ' compared with the current value, -9999 by default.
             If strLine.Contains("NODATA_value") Then
-                grd.NODATA_value = CDbl(strLine.Split(" "c).Last)
+                grd.NODATA_value = Double.Parse(strLine.Split(" "c).Last, CultureInfo.InvariantCulture)
             Else
                 Dim strVls() As String = strLine.Split(" "c)
 
@@ -85,10 +85,11 @@ Partial Public Class SimpleValueGrid
 
                 For index = 0 To cells.Length - 1
                     ' Cells equal to the no-data value become empty (Nothing).
-                    If CDbl(cells(index)) = grd.NODATA_value Then
+                    Dim cell As Double = Double.Parse(cells(index), CultureInfo.InvariantCulture)
+                    If cell = grd.NODATA_value Then
                         grd.values(curRow, index) = Nothing
                     Else
-                        grd.values(curRow, index) = CDbl(cells(index))
+                        grd.values(curRow, index) = cell
                     End If
                 Next
                 curRow -= 1
@@ -210,12 +211,12 @@ Partial Public Class SimpleValueGrid
 
     Public Overloads Sub Save(FileName As String)
         Dim fs As New StreamWriter(FileName)
-        fs.WriteLine(String.Format("ncols {0}", Me.ncols))
-        fs.WriteLine(String.Format("nrows {0}", Me.nrows))
-        fs.WriteLine(String.Format("xllcorner {0}", Me.xllCorner))
-        fs.WriteLine(String.Format("yllcorner {0}", Me.yllCorner))
-        fs.WriteLine(String.Format("cellsize {0}", Me.cellSize))
-        fs.WriteLine(String.Format("NODATA_value {0}", Me.NODATA_value))
+        fs.WriteLine(String.Format(CultureInfo.InvariantCulture, "ncols {0}", Me.ncols))
+        fs.WriteLine(String.Format(CultureInfo.InvariantCulture, "nrows {0}", Me.nrows))
+        fs.WriteLine(String.Format(CultureInfo.InvariantCulture, "xllcorner {0}", Me.xllCorner))
+        fs.WriteLine(String.Format(CultureInfo.InvariantCulture, "yllcorner {0}", Me.yllCorner))
+        fs.WriteLine(String.Format(CultureInfo.InvariantCulture, "cellsize {0}", Me.cellSize))
+        fs.WriteLine(String.Format(CultureInfo.InvariantCulture, "NODATA_value {0}", Me.NODATA_value))
 
         ' Rows are written top first and empty cells as NODATA_value, mirroring what FromFile
         ' reads back.
@@ -224,7 +225,7 @@ Partial Public Class SimpleValueGrid
             For col As Integer = 0 To Me.ncols - 1
                 strVls(col) = If(Me.values(row, col), Me.NODATA_value)
             Next
-            fs.WriteLine(String.Join(" ", CType(strVls, IEnumerable(Of Double))))
+            fs.WriteLine(String.Join(" ", strVls.Select(Function(v) v.ToString(CultureInfo.InvariantCulture))))
         Next
 
         fs.Close()
@@ -413,7 +414,7 @@ Partial Public Class SimpleValueGrid
                     If zdiff > 0 Then
                         Dim dx As Double = xx(BIndex) - xx(AIndex)
                         Dim dy As Double = yy(BIndex) - yy(AIndex)
-                        Dim ipc As New Coordinate
+                        Dim ipc As New CoordinateZ
                         ipc.X = xx(AIndex) + zdiff * dx
                         ipc.Y = yy(AIndex) + zdiff * dy
                         ipc.Z = zlevel
@@ -661,7 +662,7 @@ Partial Public Class SimpleValueGrid
             Dim sectedgeom As IGeometry = tri.Intersection(Line)
             If Not sectedgeom.GeometryType = "Point" Then
                 For i = 0 To CType(sectedgeom, ILineString).NumPoints - 1
-                    res.Add(New Coordinate(sectedgeom.Coordinates(i).X, sectedgeom.Coordinates(i).Y, PointZFrom3Points(p1, p2, p3, sectedgeom.Coordinates(i))))
+                    res.Add(New CoordinateZ(sectedgeom.Coordinates(i).X, sectedgeom.Coordinates(i).Y, PointZFrom3Points(p1, p2, p3, sectedgeom.Coordinates(i))))
                 Next
             End If
         End If
@@ -679,9 +680,9 @@ Partial Public Class SimpleValueGrid
     ''' when the three points are collinear in XY.
     ''' </summary>
     Private Function PointZFrom3Points(P1 As Coordinate, P2 As Coordinate, P3 As Coordinate, Point As Coordinate) As Double
-        Dim V1 As New Coordinate
-        Dim V2 As New Coordinate
-        Dim V3 As New Coordinate
+        Dim V1 As New CoordinateZ
+        Dim V2 As New CoordinateZ
+        Dim V3 As Coordinate
 
         V1.X = P2.X - P1.X
         V1.Y = P2.Y - P1.Y
@@ -696,7 +697,7 @@ Partial Public Class SimpleValueGrid
     End Function
 
     Private Function CrossProduct(aPoint As Coordinate, bPoint As Coordinate) As Coordinate
-        Dim result As New Coordinate
+        Dim result As New CoordinateZ
         result.X = aPoint.Y * bPoint.Z - aPoint.Z * bPoint.Y
         result.Y = aPoint.Z * bPoint.X - aPoint.X * bPoint.Z
         result.Z = aPoint.X * bPoint.Y - aPoint.Y * bPoint.X

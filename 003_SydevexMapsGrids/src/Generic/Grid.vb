@@ -177,7 +177,7 @@ Public Class Grid(Of T)
     Public Function GetCoords(iRow As Integer, iCol As Integer) As Coordinate
 
         ' This is the cell centre. With xllCorner 0 and cellSize 10, column 2 gives x = 25.
-        Return New Coordinate((xllCorner + (iCol * cellSize)) + (cellSize / 2D), (yllCorner + (iRow * cellSize)) + (cellSize / 2D))
+        Return New CoordinateZ((xllCorner + (iCol * cellSize)) + (cellSize / 2D), (yllCorner + (iRow * cellSize)) + (cellSize / 2D))
     End Function
     Public Function GetCoords(address As GridAddress) As Coordinate
         Return GetCoords(address.Row, address.Column)
@@ -274,7 +274,7 @@ Public Class Grid(Of T)
 
 End Class
 Public Class GridValue(Of T)
-    Inherits Coordinate
+    Inherits CoordinateZ
 
     Public Sub New(X As Double, Y As Double, v As T, parent As Grid(Of T))
         MyBase.New(X, Y)
