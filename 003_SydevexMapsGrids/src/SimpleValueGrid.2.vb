@@ -68,7 +68,7 @@ Partial Public Class SimpleValueGrid
                     ({xcoords(c), xcoords(c), xcoords(c + 1)}, {ycoords(r), ycoords(r + 1), ycoords(r + 1)}, {z(r, c), z(r + 1, c), z(r + 1, c + 1)})}
                 For Each t In triangles
                     Dim seg() As Coordinate = Intersect(t.Item1, t.Item2, t.Item3, zlev)
-                    If seg Is Nothing Then Continue For
+                    If seg Is Nothing OrElse seg.Length < 2 Then Continue For
                     ' A crossing at a node takes the node's own coordinates, whichever edge found it.
                     For Each p In seg
                         For k = 0 To 2

@@ -60,6 +60,10 @@ Public Class GridTests
         Dim polygon = grd.GetContourPolygon(5, ContourCalculationNoDataBehavior.AsNull).Single()
         Assert.Equal(75, polygon.Area, 9)
         Assert.Empty(grd.GetContours({20.0}, ContourCalculationNoDataBehavior.AsNull).Single())
+        ' An empty corner cell is left out, or counts as the highest value (10) and gets a line of its own.
+        grd.values(0, 0) = Nothing
+        Assert.Single(grd.GetContours({5.0}, ContourCalculationNoDataBehavior.AsNull).Single())
+        Assert.Equal(2, grd.GetContours({5.0}, ContourCalculationNoDataBehavior.AsMax).Single().Count)
     End Sub
 
     <Fact> Public Sub SectionFollowsLineWithGridValues()
