@@ -1,4 +1,5 @@
 using GeoAPI.Geometries;
+using NetTopologySuite.Geometries;
 using Sydevex.Maps.Extensions;
 using NetTopologySuite.LinearReferencing;
 using System;

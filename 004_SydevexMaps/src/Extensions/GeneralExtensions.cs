@@ -36,7 +36,7 @@ namespace Sydevex.Maps.Extensions
                 mapCoordinateSystem = ProjectedCoordinateSystem.WebMercator;
             }
 
-            CoordinateTransformationFactory transformFactory = new CoordinateTransformationFactory();
+            ProjNet.CoordinateSystems.Transformations.CoordinateTransformationFactory transformFactory = new ProjNet.CoordinateSystems.Transformations.CoordinateTransformationFactory();
             ICoordinateTransformation transform = transformFactory.CreateFromCoordinateSystems(layerCoordinateSystem, mapCoordinateSystem);
             ICoordinateTransformation reversetransform = transformFactory.CreateFromCoordinateSystems(mapCoordinateSystem, layerCoordinateSystem);
 
@@ -94,7 +94,7 @@ namespace Sydevex.Maps.Extensions
                 new Coordinate(envelope.MaxX, envelope.MinY),
                 new Coordinate(envelope.MaxX, envelope.MaxY),
                 new Coordinate(envelope.MinX, envelope.MaxY),
-            }.Select(x => mathTransform.Transform(x)).ToArray();
+            }.Select(x => mathTransform.Transform(x.X, x.Y)).Select(t => new Coordinate(t.Item1, t.Item2)).ToArray();
             
             double minx = ptsTrans.Min(x => x.X);
             double miny = ptsTrans.Min(x => x.Y);

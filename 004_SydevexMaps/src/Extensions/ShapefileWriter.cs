@@ -6,6 +6,7 @@ namespace Sydevex.Maps.Extensions
     using System.IO;
 
     using GeoAPI.Geometries;
+    using OgcGeometryType = NetTopologySuite.Geometries.OgcGeometryType;
     using OSGeo.OGR;
     using OSGeo.OSR;
     using OSGeo.GDAL;

@@ -1,4 +1,5 @@
 using GeoAPI.Geometries;
+using NetTopologySuite.Geometries;
 using Sydevex.Maps.Extensions;
 using System;
 using System.Collections.Generic;
@@ -31,14 +32,14 @@ namespace Sydevex.Maps.PointNames
             Calculate();
         }
 
-        public override bool Equals(object obj)
+        public new bool Equals(object obj)
         {
             return obj is CoordinateWithLabel label &&
                    base.Equals(obj) &&
                    label.Label == Label;
         }
 
-        public override int GetHashCode()
+        public new int GetHashCode()
         {
             int hashCode = 1249406046;
             hashCode = hashCode * -1521134295 + base.GetHashCode();

@@ -1,4 +1,5 @@
 using GeoAPI.Geometries;
+using NetTopologySuite.Geometries;
 using Sydevex.Maps.Extensions;
 using NetTopologySuite.Operation.Distance;
 using NetTopologySuite.Triangulate;
@@ -10,6 +11,8 @@ namespace Sydevex.Maps.PointNames
 {
     public partial class LinearRingWithPointNames : NetTopologySuite.Geometries.LinearRing
     {
+        public LinearRingWithPointNames(CoordinateWithLabel[] coordinates) : base(coordinates) { }
+
         public new CoordinateWithLabel[] Coordinates => base.Coordinates.Cast<CoordinateWithLabel>().ToArray();
         public new CoordinateWithLabel Coordinate => (CoordinateWithLabel)base.Coordinate;
 

@@ -82,7 +82,7 @@ namespace Sydevex.Maps.PointNames
             {
                 s = (i + 1).ToString();
             }
-            else if (Type == PointNameTypeEnum.UPPER)
+            else if (Type == PointNameTypeEnum.Alpha)
             {
                 var rest = i % Upper.Length;
                 s = (i / Upper.Length) == 0 ? Upper[rest] : (Upper[rest] + Convert.ToString(i / Upper.Length));

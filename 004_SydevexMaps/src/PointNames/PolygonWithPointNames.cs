@@ -10,6 +10,10 @@ namespace Sydevex.Maps.PointNames
         {
         }
 
+        public PolygonWithPointNames(LinearRingWithPointNames shell, LinearRingWithPointNames[] holes) : base(shell, holes)
+        {
+        }
+
         public new LinearRingWithPointNames Shell => (LinearRingWithPointNames)base.Shell;
         public new LinearRingWithPointNames[] Holes => base.Holes.Cast<LinearRingWithPointNames>().ToArray();
         public new CoordinateWithLabel[] Coordinates => base.Coordinates.Cast<CoordinateWithLabel>().ToArray();

@@ -31,7 +31,7 @@ namespace Sydevex.Maps.Topology
         /// <param name="smalltolerance"></param>
         /// <param name="largetolerance"></param>
         /// <returns></returns>
-        public static List<ILineString> CleanUp(IEnumerable<ILineString> lines, double smalltolerance, double largetolerance,
+        public static List<ILineString> CleanUp(this IEnumerable<ILineString> lines, double smalltolerance, double largetolerance,
             object priorityUserData = null)
         {
             //flatten into z zero 
@@ -58,7 +58,7 @@ namespace Sydevex.Maps.Topology
                 IEnumerable<LineSegmentData> priority = segments.Where(x => x.UserData?.ToString() == priorityUserData.ToString());
                 IEnumerable<LineSegmentData> nonpriority = segments.Where(x => x.UserData?.ToString() != priorityUserData.ToString());
                 segments = DeleteDublicates(priority, smalltolerance); //delete dublicates only in the priority lines
-                segments = priority.ToList();
+                priority = segments.ToList();
                 segments.AddRange(nonpriority);
                 segments = DeleteDublicates(segments, priority, smalltolerance); 
             }
@@ -113,10 +113,10 @@ namespace Sydevex.Maps.Topology
             List<IGeometry> geomout = new List<IGeometry>();
             foreach (IGeometry geom in geometries)
             {
-                IGeometry geomclone = (IGeometry)geom.Clone();
+                IGeometry geomclone = (IGeometry)geom.Copy();
                 for (int i = 0; i < geomclone.Coordinates.Count(); i++)
                 {
-                    geomclone.Coordinates[i].CoordinateValue = new Coordinate(geomclone.Coordinates[i].X,
+                    geomclone.Coordinates[i].CoordinateValue = new CoordinateZ(geomclone.Coordinates[i].X,
                         geomclone.Coordinates[i].Y, 0);
                 }
                 geomout.Add(geomclone);
@@ -134,6 +134,7 @@ namespace Sydevex.Maps.Topology
         /// <returns></returns>
         public static ILinearRing ChangeOrigin(ILinearRing ring, Coordinate origin, double tolerance, Orientation orientation)
         {
+            ring = DeleteZeroLengthSegments(new IGeometry[] { ring }).First() as ILinearRing;
             List<Coordinate> coos = ring.Coordinates.ToList();
             Coordinate o = coos.Where(x => x.Distance(origin) < tolerance).OrderBy(x => x.Distance(origin)).FirstOrDefault();
             if (o == null) { throw new Exception("origin not in ring"); }
@@ -444,7 +445,7 @@ namespace Sydevex.Maps.Topology
                     if (isect.HasIntersection && isect.IsInteriorIntersection())
                     {
                         Coordinate a = isect.GetIntersection(0);
-                        a = new Coordinate(a.X, a.Y, 0);
+                        a = new CoordinateZ(a.X, a.Y, 0);
                         coos.Add(a);
                     }
                 }
@@ -656,8 +657,8 @@ namespace Sydevex.Maps.Topology
                 kdTree.Insert(coo);
                 return coo;
             }
-            //output the first node found
-            return kdNodes.First().Coordinate;
+            //output the nearest node found
+            return kdNodes.OrderBy(x => x.Coordinate.Distance(coo)).First().Coordinate;
         }
 
         /// <summary>

@@ -1,5 +1,6 @@
 using Sydevex.Maps.Extensions;
 using GeoAPI.Geometries;
+using NetTopologySuite.Geometries;
 using System;
 using System.Collections.Generic;
 using System.Linq;

@@ -1,4 +1,6 @@
 using GeoAPI.Geometries;
+using NetTopologySuite.Geometries;
+using NetTopologySuite.Triangulate;
 
 namespace Sydevex.Maps.Triangulate
 {

@@ -4,6 +4,7 @@ using KtimaDGM.Extensions;
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using Sydevex.Maps;
 using Sydevex.Maps.Extensions;
 
 namespace KtimaDGM.Geometries

@@ -5,6 +5,9 @@ using NetTopologySuite.Utilities;
 
 namespace Sydevex.Maps.Triangulate.QuadEdge
 {
+    using NetTopologySuite.Triangulate.QuadEdge;
+    using QuadEdge = NetTopologySuite.Triangulate.QuadEdge.QuadEdge;
+
     /// <summary>
     ///  An interface for classes which support locating a quadedge in a subdivision which 
     /// contains a coordinate.

@@ -1,5 +1,7 @@
 namespace Sydevex.Maps.Triangulate.QuadEdge
 {
+    using NetTopologySuite.Triangulate.QuadEdge;
+
     /// <summary>
     /// A visitor which supports gathering statistics about, searching, or
     /// logging information about a triangle

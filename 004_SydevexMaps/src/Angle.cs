@@ -1,6 +1,6 @@
 using System;
 
-namespace KtimaDGM.Geometries
+namespace Sydevex.Maps
 {
 	public class Angle
 	{
@@ -26,7 +26,7 @@ namespace KtimaDGM.Geometries
 			Normalize();
 		}
 
-		public Angle(GeoAPI.Geometries.Coordinate p1, GeoAPI.Geometries.Coordinate p2)
+		public Angle(NetTopologySuite.Geometries.Coordinate p1, NetTopologySuite.Geometries.Coordinate p2)
 		{
 			var faksa = 0.0;
 			if (p2.Y - p1.Y == 0)
@@ -96,6 +96,11 @@ namespace KtimaDGM.Geometries
 		public static Angle operator -(Angle a, double b) => new Angle(a.Value - b, a.Units);
 		public static Angle operator +(double a, Angle b) => new Angle(a + b.Value, b.Units);
 		public static Angle operator -(double a, Angle b) => new Angle(a - b.Value, b.Units);
+
+		/// <summary>
+		/// Turns an azimuth (from +Y, clockwise) into a CAD angle (from +X, counterclockwise) in radians.
+		/// </summary>
+		public static Angle TranslateToAutocad(Angle azimuth) => new Angle(PI_OVER_TWO - azimuth.RadValue, AngleUnits.Radians);
 
 		public override string ToString()
 		{
