@@ -9,15 +9,15 @@ Imports SharpMap.Data
 
 Imports Point3d = Gssoft.Gscad.Geometry.Point3d
 Imports Line = Gssoft.Gscad.DatabaseServices.Line
-Imports Coordinate = GeoAPI.Geometries.Coordinate
+Imports Coordinate = NetTopologySuite.Geometries.Coordinate
 Imports Polyline = Gssoft.Gscad.DatabaseServices.Polyline
 Imports Polyline2d = Gssoft.Gscad.DatabaseServices.Polyline2d
 Imports Polyline3d = Gssoft.Gscad.DatabaseServices.Polyline3d
 Imports Arc = Gssoft.Gscad.DatabaseServices.Arc
 Imports Mline = Gssoft.Gscad.DatabaseServices.Mline
-Imports ILineString = GeoAPI.Geometries.ILineString
-Imports IGeometryFactory = GeoAPI.Geometries.IGeometryFactory
-Imports IPoint = GeoAPI.Geometries.IPoint
+Imports ILineString = NetTopologySuite.Geometries.LineString
+Imports IGeometryFactory = NetTopologySuite.Geometries.GeometryFactory
+Imports IPoint = NetTopologySuite.Geometries.Point
 Imports DBPoint = Gssoft.Gscad.DatabaseServices.DBPoint
 Imports GcDb = Gssoft.Gscad.DatabaseServices
 Imports GcGe = Gssoft.Gscad.Geometry
@@ -70,7 +70,7 @@ Public Class DwgToGeom
     ''' Each ordinate is rounded by the factory's precision model.
     ''' </summary>
     Public Function GetCoordinate(ByVal point3d As GcGe.Point3d) As Coordinate
-        Return New Coordinate(
+        Return New CoordinateZ(
             Me.PrecisionModel.MakePrecise(point3d.X),
             Me.PrecisionModel.MakePrecise(point3d.Y),
             Me.PrecisionModel.MakePrecise(point3d.Z))
@@ -107,7 +107,7 @@ Public Class DwgToGeom
                     CType(tr.GetObject(attId, OpenMode.ForRead),
                     AttributeReference)
 
-                    attributes.AddAttribute(
+                    attributes.Add(
                         attReference.Tag,
                         attReference.TextString)
                 End Using
@@ -128,7 +128,7 @@ Public Class DwgToGeom
         Dim attributes As IAttributesTable = New AttributesTable
         Dim location As IPoint = Me.GeometryFactory.CreatePoint(
             Me.GetCoordinate(Text.Position))
-        attributes.AddAttribute("Value", Text.TextString)
+        attributes.Add("Value", Text.TextString)
         Return New Feature(location, attributes)
     End Function
 
@@ -136,7 +136,7 @@ Public Class DwgToGeom
         Dim attributes As IAttributesTable = New AttributesTable
         Dim location As IPoint = Me.GeometryFactory.CreatePoint(
             Me.GetCoordinate(Text.Location))
-        attributes.AddAttribute("Value", Text.Text)
+        attributes.Add("Value", Text.Text)
         Return New Feature(location, attributes)
     End Function
 
@@ -386,12 +386,12 @@ Public Class DwgToGeom
                 ' is split on every CR or LF character. RemoveEmptyEntries drops the blank
                 ' piece between CR and LF, so comments with bare LF line breaks parse the same
                 ' way.
-                Dim propDetList = row.Comment.Split(Environment.NewLine, StringSplitOptions.RemoveEmptyEntries)
+                Dim propDetList = row.Comment.Split(Environment.NewLine.ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
                 For Each propDet In propDetList
                     ' An empty separator array makes Split break on any whitespace, so tabs or
                     ' repeated spaces between name and type are accepted. Lines that do not
                     ' yield exactly two tokens are ignored without notice.
-                    Dim dets = propDet.Split({}, StringSplitOptions.RemoveEmptyEntries)
+                    Dim dets = propDet.Split(New Char() {}, StringSplitOptions.RemoveEmptyEntries)
                     If dets.Length = 2 Then
                         ' Add throws if the comment declares the same property name twice.
                         ' Names keep their case, while types are upper-cased to match the keys
@@ -550,10 +550,10 @@ Public Class DwgToGeom
     Public Property ArcApproximationTolerance As Double = 0.05
 
     ''' <summary>
-    ''' This is the point count used when an arc spans more than this many tolerance steps, and
-    ''' shorter arcs may get one point more. It must be at least 2, or the step division below
+    ''' This is the point count used when an arc spans fewer than this many tolerance steps;
+    ''' longer arcs get a point per step. It must be at least 2, or the step division below
     ''' divides by zero. With the default of 2, radius 10 and tolerance 0.05 give steps of about
-    ''' 0.2 rad, so a quarter arc (1.57 rad) becomes just its start and end.
+    ''' 0.2 rad, so a quarter arc (1.57 rad) gets 9 points.
     ''' </summary>
     Public Property ArcMaxVertices As Integer = 2
 
@@ -607,7 +607,7 @@ Public Class DwgToGeom
 
         Dim coordinates As List(Of Coordinate) = New List(Of Coordinate)()
         Dim nSegments As Integer
-        If ((endAngle - arc.StartAngle) / alpha > Me.ArcMaxVertices) Then
+        If ((endAngle - arc.StartAngle) / alpha < Me.ArcMaxVertices) Then
             nSegments = Me.ArcMaxVertices
         Else
             ' The point count is the step count rounded up plus one, so both ends are

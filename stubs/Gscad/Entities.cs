@@ -202,7 +202,8 @@ namespace Gssoft.Gscad.DatabaseServices
             return new CircularArc3d(c, Vs[i].B > 0 ? Normal : -Normal, r, GetPoint3dAt(i), GetPoint3dAt(j));
         }
         public override Point3d StartPoint { get => Vs.Count == 0 ? Point3d.Origin : GetPoint3dAt(0); }
-        public override Point3d EndPoint { get => Vs.Count == 0 ? Point3d.Origin : GetPoint3dAt(Vs.Count - 1); }
+        /// <summary>A closed polyline ends where it starts.</summary>
+        public override Point3d EndPoint { get => Vs.Count == 0 ? Point3d.Origin : GetPoint3dAt(closed ? 0 : Vs.Count - 1); }
         public double Length
         {
             get
