@@ -1,6 +1,6 @@
 // Stands in for GstarCAD's .NET API (Database.DxfOut / DxfIn): writes and reads plain ASCII DXF of the
 // entity kinds the drawings hold. The output is deterministic (same drawing, same bytes): invariant
-// culture, handles in creation order, non-ASCII characters as \U+XXXX.
+// culture, handles in creation order, code page 1253 (Greek) with \U+XXXX for other characters.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -25,6 +25,14 @@ namespace Gssoft.Gscad.DatabaseServices
         private readonly StringBuilder sb = new StringBuilder();
         private readonly int precision;
         private long next;
+        /// <summary>The file's code page ($DWGCODEPAGE ANSI_1253); characters outside it are written as \U+XXXX.</summary>
+        public static readonly Encoding CodePage = GetCodePage();
+        private static readonly HashSet<char> Greek = new HashSet<char>(CodePage.GetString(Enumerable.Range(128, 128).Select(b => (byte)b).ToArray()).Where(c => c != '\uFFFD' && c != '?'));
+        private static Encoding GetCodePage()
+        {
+            try { return Encoding.GetEncoding(1253, EncoderFallback.ReplacementFallback, DecoderFallback.ReplacementFallback); }
+            catch (Exception) { return Encoding.ASCII; }
+        }
         public DxfWriter(int precision, long firstFreeHandle) { this.precision = precision; next = firstFreeHandle; }
         public long Handles => next;
         public string NewHandle() => (next++).ToString("X");
@@ -32,7 +40,7 @@ namespace Gssoft.Gscad.DatabaseServices
         {
             sb.Append(code.ToString(CultureInfo.InvariantCulture).PadLeft(3)).Append("\r\n");
             foreach (var ch in (v ?? "").Replace("\r\n", " ").Replace('\n', ' ').Replace('\r', ' '))
-                if (ch < 128) sb.Append(ch); else sb.Append("\\U+").Append(((int)ch).ToString("X4"));
+                if (ch < 128 || Greek.Contains(ch)) sb.Append(ch); else sb.Append("\\U+").Append(((int)ch).ToString("X4"));
             sb.Append("\r\n");
         }
         public void I(int code, long v) => S(code, v.ToString(CultureInfo.InvariantCulture));
@@ -139,7 +147,7 @@ namespace Gssoft.Gscad.DatabaseServices
             void Section(string name, DxfWriter body) { var s = new DxfWriter(precision, 0); s.S(0, "SECTION"); s.S(2, name); all.Append(s).Append(body); var e = new DxfWriter(precision, 0); e.S(0, "ENDSEC"); all.Append(e); }
             Section("TABLES", tables); Section("BLOCKS", blocks); Section("ENTITIES", ents); Section("OBJECTS", objs);
             var eof = new DxfWriter(precision, 0); eof.S(0, "EOF"); all.Append(eof);
-            File.WriteAllBytes(fileName, Encoding.ASCII.GetBytes(all.ToString()));
+            File.WriteAllBytes(fileName, DxfWriter.CodePage.GetBytes(all.ToString()));
         }
 
         private void Common(DxfWriter o, Entity e, string type, bool paper)
