@@ -137,15 +137,18 @@ namespace Gssoft.Gscad.ApplicationServices
     internal static class HostInput
     {
         private static BlockingCollection<string> lines;
+        private static System.IO.TextReader source;
         internal static volatile bool PumpForms;
         internal static bool Echo = Console.IsInputRedirected;
 
         internal static string ReadLine()
         {
-            if (lines == null)
+            if (lines == null || source != Console.In)
             {
-                lines = new BlockingCollection<string>();
-                var t = new Thread(() => { string l; while ((l = Console.In.ReadLine()) != null) lines.Add(l); lines.CompleteAdding(); }) { IsBackground = true };
+                // (again when Console.SetIn gave another reader, e.g. in a test)
+                var queue = lines = new BlockingCollection<string>();
+                var reader = source = Console.In;
+                var t = new Thread(() => { string l; while ((l = reader.ReadLine()) != null) queue.Add(l); queue.CompleteAdding(); }) { IsBackground = true };
                 t.Start();
             }
             Console.Out.Flush();

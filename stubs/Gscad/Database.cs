@@ -109,6 +109,7 @@ namespace Gssoft.Gscad.DatabaseServices
         }
     }
 
+    [ArxName("AcDbObject")]
     public abstract class DBObject : GraphicsInterface.Drawable
     {
         internal Slot slot;
@@ -363,6 +364,7 @@ namespace Gssoft.Gscad.DatabaseServices
         public DBDictionaryEntry(string key, ObjectId value) { Key = key; Value = value; }
     }
 
+    [ArxName("AcDbDictionary", "DICTIONARY")]
     public class DBDictionary : DBObject, IEnumerable<DBDictionaryEntry>
     {
         private List<DBDictionaryEntry> entries = new List<DBDictionaryEntry>();
@@ -389,6 +391,7 @@ namespace Gssoft.Gscad.DatabaseServices
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
 
+    [ArxName("AcDbLayout", "LAYOUT")]
     public class Layout : DBObject
     {
         public string LayoutName { get; set; }
@@ -425,9 +428,12 @@ namespace Gssoft.Gscad.DatabaseServices
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
 
+    [ArxName("AcDbBlockTable")]
     public class BlockTable : SymbolTable { }
+    [ArxName("AcDbLayerTable")]
     public class LayerTable : SymbolTable { }
 
+    [ArxName("AcDbLayerTableRecord", "LAYER")]
     public class LayerTableRecord : SymbolTableRecord
     {
         public Colors.Color Color { get; set; } = Colors.Color.FromColorIndex(Colors.ColorMethod.ByAci, 7);
@@ -440,6 +446,7 @@ namespace Gssoft.Gscad.DatabaseServices
         public bool IsDependent => Name.Contains("|");
     }
 
+    [ArxName("AcDbBlockTableRecord", "BLOCK_RECORD")]
     public class BlockTableRecord : SymbolTableRecord, IEnumerable<ObjectId>
     {
         public const string ModelSpace = "*Model_Space";

@@ -21,6 +21,7 @@ namespace Gssoft.Gscad.DatabaseServices
     public enum TextVerticalMode { TextBase = 0, TextBottom = 1, TextVerticalMid = 2, TextTop = 3 }
     public enum AttachmentPoint { TopLeft = 1, TopCenter = 2, TopRight = 3, MiddleLeft = 4, MiddleCenter = 5, MiddleRight = 6, BottomLeft = 7, BottomCenter = 8, BottomRight = 9 }
 
+    [ArxName("AcDbEntity")]
     public abstract class Entity : DBObject
     {
         private string layer = "0";
@@ -77,6 +78,7 @@ namespace Gssoft.Gscad.DatabaseServices
         public static double PolyDist(Point3d p, IList<Point3d> pts) { double d = double.MaxValue; for (int i = 1; i < pts.Count; i++) d = Math.Min(d, SegDist(p, pts[i - 1], pts[i])); return pts.Count == 1 ? Dist(p, pts[0]) : d; }
     }
 
+    [ArxName("AcDbCurve")]
     public abstract class Curve : Entity
     {
         public virtual Point3d StartPoint { get => Path().First(); set => throw new GscadException("eNotApplicable"); }

@@ -55,7 +55,8 @@ namespace Gssoft.Gscad.Runtime
         public static RXClass GetClass(Type type) => RXClass.Get(type);
         public RXClass GetRXClass() => RXClass.Get(GetType());
         public bool IsDisposed { get; private set; }
-        public void Dispose() { IsDisposed = true; }
+        /// <summary>Disposing an object that lives in a drawing only closes it; a new one (not in a drawing) is gone.</summary>
+        public void Dispose() { if (!(this is DatabaseServices.DBObject o) || o.IsNewObject) IsDisposed = true; }
     }
 }
 
