@@ -65,7 +65,16 @@ namespace Gssoft.Gscad.EditorInput
             foreach (var k in (globalKeywords ?? "").Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries)) Keywords.Add(k);
         }
         internal virtual string DefaultText => Keywords.Default;
-        internal string Prompt => (Message ?? "") + (AppendKeywordsToMessage ? Keywords.GetDisplayString(false) : "") + (string.IsNullOrEmpty(DefaultText) ? "" : " <" + DefaultText + ">") + ": ";
+        /// <summary>The message as given, with the keyword list and the default (and a colon) when there are any.</summary>
+        internal string Prompt
+        {
+            get
+            {
+                var tail = (AppendKeywordsToMessage ? Keywords.GetDisplayString(false) : "") + (string.IsNullOrEmpty(DefaultText) || (Message ?? "").Contains("<" + DefaultText + ">") ? "" : " <" + DefaultText + ">");
+                var m = (Message ?? "").TrimEnd();
+                return tail == "" ? (m.EndsWith(":") ? m + " " : m + ": ") : m.TrimEnd(':', ' ') + tail + ": ";
+            }
+        }
     }
 
     public class PromptKeywordOptions : PromptOptions
