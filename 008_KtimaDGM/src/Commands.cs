@@ -4,6 +4,7 @@ using Sydevex.Maps.Extensions;
 using Sydevex.Maps.Topology;
 using Sydevex.WinForm;
 using SydevexCadInstallationCommons;
+using ElmeRo.Attributes;
 using Gssoft.Gscad.DatabaseServices;
 using Gssoft.Gscad.EditorInput;
 using Gssoft.Gscad.Runtime;
@@ -100,7 +101,7 @@ namespace KtimaDGM
                     System.Windows.Forms.MessageBox.Show(ex.Message, "Alert", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     return;
                 }
-                if (topoType == TopoTypeEnum.Praxis)
+                if (topoType == TopoTypeEnum.dgmPraksi)
                 {
                   
                     PromptKeywordOptions locationOfPsta = new PromptKeywordOptions("");
@@ -137,7 +138,7 @@ namespace KtimaDGM
                         return;
                     }
                 }
-                else //topoType != TopoTypeEnum.Praxis
+                else //topoType != TopoTypeEnum.dgmPraksi
                 {
                     if (CheckErrorPhase1(lst) == 0)
                     {
@@ -1517,10 +1518,10 @@ namespace KtimaDGM
                                 newPoint = Active.LowGeometryFactory.CreatePoint(newPoint).Coordinate;
 
 
-                                CleanupOperations.Orientation requestedOrientation = CleanupOperations.Orientation.cw;
+                                CleanupOperations.Orientation requestedOrientation = CleanupOperations.Orientation.CW;
                                 if (selectedOrientation == "Ccw")
                                 {
-                                    requestedOrientation = CleanupOperations.Orientation.ccw;
+                                    requestedOrientation = CleanupOperations.Orientation.CCW;
                                 }
                                 var newLinearRing = CleanupOperations.ChangeOrigin(ring, newPoint, toler, requestedOrientation);
                                 //Create new polyline from linearRing
@@ -1617,7 +1618,7 @@ namespace KtimaDGM
             var cadMenuOnDirectory = "KtimaDGM.cuix";
             var menuPdf = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location), @"..\\", @"cui", cadMenuOnDirectory);
             var psfPath = "";
-            new SydevexCadMenuLoader.CadMenuInstaller(typeof(Application), "KtimaDGM", new FileInfo(menuPdf), psfPath).InstallMenus();
+            new ElmeRo.CadMenuInstaller(typeof(Application), "KtimaDGM", new FileInfo(menuPdf), psfPath).InstallMenus();
         }
 
         [CommandMethod("KTM_ShowLicense")]

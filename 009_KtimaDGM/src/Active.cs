@@ -2,11 +2,11 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 
-using ZwSoft.ZwCAD.ApplicationServices;
-using ZwSoft.ZwCAD.Colors;
-using ZwSoft.ZwCAD.DatabaseServices;
-using ZwSoft.ZwCAD.EditorInput;
-using ZwSoft.ZwCAD.Geometry;
+using Gssoft.Gscad.ApplicationServices;
+using Gssoft.Gscad.Colors;
+using Gssoft.Gscad.DatabaseServices;
+using Gssoft.Gscad.EditorInput;
+using Gssoft.Gscad.Geometry;
 
 namespace KtimaDGM
 {
@@ -15,7 +15,7 @@ namespace KtimaDGM
         public static double LowPrecision = 100000000;
 
         /// <summary>
-        /// The <see cref="ZwSoft.ZwCAD.ApplicationServices.Document"/> in the current object space that is in process of execution or was the last to request execution.
+        /// The <see cref="Gssoft.Gscad.ApplicationServices.Document"/> in the current object space that is in process of execution or was the last to request execution.
         /// </summary>
         public static Document Document => Application.DocumentManager.MdiActiveDocument;
 
@@ -207,7 +207,7 @@ namespace KtimaDGM
                 }
 
                 BlockTable bt = (BlockTable)tr.GetObject(Database.BlockTableId, OpenMode.ForRead);
-                ZwSoft.ZwCAD.Runtime.RXClass cls = ZwSoft.ZwCAD.Runtime.RXObject.GetClass(typeof(RasterImage));
+                Gssoft.Gscad.Runtime.RXClass cls = Gssoft.Gscad.Runtime.RXObject.GetClass(typeof(RasterImage));
                 ObjectIdCollection imgIds = new ObjectIdCollection();
                 foreach (ObjectId btrId in bt)
                 {
@@ -252,7 +252,7 @@ namespace KtimaDGM
                 BlockTable acBlkTbl;
                 acBlkTbl = tr.GetObject(Database.BlockTableId,
                     OpenMode.ForRead) as BlockTable;
-                ZwSoft.ZwCAD.Runtime.RXClass cls = ZwSoft.ZwCAD.Runtime.RXObject.GetClass(typeof(Ole2Frame));
+                Gssoft.Gscad.Runtime.RXClass cls = Gssoft.Gscad.Runtime.RXObject.GetClass(typeof(Ole2Frame));
                 ObjectIdCollection oleGots = new ObjectIdCollection();
                 foreach (ObjectId item in acBlkTbl)
                 {
@@ -377,7 +377,7 @@ namespace KtimaDGM
             int done = 0, notdone = 0;
             using (Transaction tr = Database.TransactionManager.StartTransaction())
             {
-                ZwSoft.ZwCAD.Runtime.RXClass cls = ZwSoft.ZwCAD.Runtime.RXObject.GetClass(typeof(BlockReference));
+                Gssoft.Gscad.Runtime.RXClass cls = Gssoft.Gscad.Runtime.RXObject.GetClass(typeof(BlockReference));
                 foreach (DBDictionaryEntry item in (DBDictionary)tr.GetObject(Database.LayoutDictionaryId, OpenMode.ForRead))
                 {
                     List<ObjectId> l1 = new List<ObjectId>();

@@ -2,7 +2,7 @@ using GeoAPI.Geometries;
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using ZwSoft.ZwCAD.DatabaseServices;
+using Gssoft.Gscad.DatabaseServices;
 
 namespace KtimaDGM
 {
@@ -32,7 +32,7 @@ namespace KtimaDGM
             if (IsMarked) throw new Exception("Already Marked");
             using (Active.Document.LockDocument())
             {
-                Active.CreateLayer(markedLayer, ZwSoft.ZwCAD.Colors.Color.FromColorIndex(ZwSoft.ZwCAD.Colors.ColorMethod.ByAci, 1), LineWeight.LineWeight100);
+                Active.CreateLayer(markedLayer, Gssoft.Gscad.Colors.Color.FromColorIndex(Gssoft.Gscad.Colors.ColorMethod.ByAci, 1), LineWeight.LineWeight100);
                 foreach (var poly in MarkEntities)
                 {
                     Circle c = new Circle();

@@ -8,8 +8,8 @@ using System.Net;
 using System.Xml;
 using GeoAPI.Geometries;
 using NetTopologySuite.Geometries;
-using ZwSoft.ZwCAD.ApplicationServices;
-using ZwSoft.ZwCAD.Geometry;
+using Gssoft.Gscad.ApplicationServices;
+using Gssoft.Gscad.Geometry;
 
 namespace KtimaDGM
 {
@@ -24,7 +24,7 @@ namespace KtimaDGM
 			public bool IsError { get; set; }
 		}
 		public static Document Document => Active.Document;
-		public static ZwSoft.ZwCAD.DatabaseServices.Database Database => Document.Database;
+		public static Gssoft.Gscad.DatabaseServices.Database Database => Document.Database;
 		private static string test_file = @"C: \Users\user\Desktop\testshp\gml_raw.xml";
 
 		public List<Result> ReadGml(IGeometry geometryFromUser, string epsg)

@@ -3,8 +3,8 @@ using Sydevex.Maps.Dwg;
 using Sydevex.Maps.Topology;
 using System.Collections.Generic;
 using GeoAPI.Geometries;
-using System.Windows;
-using ZwSoft.ZwCAD.Windows;
+using MessageBox = System.Windows.Forms.MessageBox;
+using Gssoft.Gscad.Windows;
 using System;
 using NetTopologySuite.Geometries;
 
@@ -36,31 +36,31 @@ namespace KtimaDGM
         {
             string concatlayers = string.Join(",", layers);
             var selRes = Active.Editor.SelectAll(
-                new global::ZwSoft.ZwCAD.EditorInput.SelectionFilter(
-                    new ZwSoft.ZwCAD.DatabaseServices.TypedValue[1] { new ZwSoft.ZwCAD.DatabaseServices.TypedValue((int)global::ZwSoft.ZwCAD.DatabaseServices.DxfCode.LayerName, concatlayers) }));
-            if (selRes.Status != ZwSoft.ZwCAD.Runtime.PromptStatus.OK)
+                new global::Gssoft.Gscad.EditorInput.SelectionFilter(
+                    new Gssoft.Gscad.DatabaseServices.TypedValue[1] { new Gssoft.Gscad.DatabaseServices.TypedValue((int)global::Gssoft.Gscad.DatabaseServices.DxfCode.LayerName, concatlayers) }));
+            if (selRes.Status != Gssoft.Gscad.EditorInput.PromptStatus.OK)
                 return true;
             using (Active.Document.LockDocument())
             {
                 using (var tr = Active.Database.TransactionManager.StartTransaction())
                 {
-                    var bt = (ZwSoft.ZwCAD.DatabaseServices.BlockTable)Active.Database.BlockTableId.GetObject
-                    (ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForRead);
-                    var space = (ZwSoft.ZwCAD.DatabaseServices.BlockTableRecord)bt[ZwSoft.ZwCAD.DatabaseServices.BlockTableRecord.ModelSpace]
-                        .GetObject(ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForWrite);
+                    var bt = (Gssoft.Gscad.DatabaseServices.BlockTable)Active.Database.BlockTableId.GetObject
+                    (Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
+                    var space = (Gssoft.Gscad.DatabaseServices.BlockTableRecord)bt[Gssoft.Gscad.DatabaseServices.BlockTableRecord.ModelSpace]
+                        .GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForWrite);
                     bool objectsOk = true;
                     this.Count = selRes.Value.GetObjectIds().Count();
                     foreach (var item in selRes.Value.GetObjectIds())
                     {
                         if (this.AcceptText && item.ObjectClass.Name == "AcDbText")
                         {
-                            var text = (ZwSoft.ZwCAD.DatabaseServices.DBText)item.GetObject(ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForWrite, true);
+                            var text = (Gssoft.Gscad.DatabaseServices.DBText)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForWrite, true);
                             if (String.IsNullOrEmpty(text.TextString) || String.IsNullOrWhiteSpace(text.TextString))
                                 text.Erase(true);
                         }
                         else if (this.AcceptText && item.ObjectClass.Name == "AcDbMText")
                         {
-                            var mtext = (ZwSoft.ZwCAD.DatabaseServices.MText)item.GetObject(ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForWrite, true);
+                            var mtext = (Gssoft.Gscad.DatabaseServices.MText)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForWrite, true);
                             if (String.IsNullOrEmpty(mtext.Text) || String.IsNullOrWhiteSpace(mtext.Text))
                                 mtext.Erase(true);
                         }
@@ -69,11 +69,11 @@ namespace KtimaDGM
                         }
                         else if (item.ObjectClass.Name == "AcDbPolyline" && this.AcceptPolyline == PolylineAcceptEnum.AcceptOnlyClosedPolyline)
                         {
-                            var polyline = (ZwSoft.ZwCAD.DatabaseServices.Polyline)item.GetObject(ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForRead);
+                            var polyline = (Gssoft.Gscad.DatabaseServices.Polyline)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
                          
                             if (!polyline.Closed || polyline.NumberOfVertices <= 2)
                             {
-                                ZwSoft.ZwCAD.DatabaseServices.Entity ent = (ZwSoft.ZwCAD.DatabaseServices.Entity)polyline.Clone();
+                                Gssoft.Gscad.DatabaseServices.Entity ent = (Gssoft.Gscad.DatabaseServices.Entity)polyline.Clone();
                                 ToMarkNamedLayer(ent, $"Marksfor{polyline.Layer}");
                                 objectsOk = false;
                             }
@@ -86,8 +86,8 @@ namespace KtimaDGM
                         }
                         else
                         {
-                            var ent = (ZwSoft.ZwCAD.DatabaseServices.Entity)item.GetObject(ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForRead);
-                            ZwSoft.ZwCAD.DatabaseServices.Entity curEnt = (ZwSoft.ZwCAD.DatabaseServices.Entity)ent.Clone();
+                            var ent = (Gssoft.Gscad.DatabaseServices.Entity)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
+                            Gssoft.Gscad.DatabaseServices.Entity curEnt = (Gssoft.Gscad.DatabaseServices.Entity)ent.Clone();
                             ToMarkNamedLayer(curEnt, $"Marksfor{ent.Layer}");
                             objectsOk = false;
                         }
@@ -107,17 +107,17 @@ namespace KtimaDGM
             string concatlayers = string.Join(",", layers);
     
             var selRes = Active.Editor.SelectAll(
-                 new global::ZwSoft.ZwCAD.EditorInput.SelectionFilter(
-                     new ZwSoft.ZwCAD.DatabaseServices.TypedValue[1] { new ZwSoft.ZwCAD.DatabaseServices.TypedValue((int)global::ZwSoft.ZwCAD.DatabaseServices.DxfCode.LayerName, concatlayers) }));
-            if (selRes.Status != ZwSoft.ZwCAD.Runtime.PromptStatus.OK)
+                 new global::Gssoft.Gscad.EditorInput.SelectionFilter(
+                     new Gssoft.Gscad.DatabaseServices.TypedValue[1] { new Gssoft.Gscad.DatabaseServices.TypedValue((int)global::Gssoft.Gscad.DatabaseServices.DxfCode.LayerName, concatlayers) }));
+            if (selRes.Status != Gssoft.Gscad.EditorInput.PromptStatus.OK)
                 return true;
             using (Active.Document.LockDocument())
             {
                 using (var tr = Active.Database.TransactionManager.StartTransaction())
                 {
-                    var bt = (ZwSoft.ZwCAD.DatabaseServices.BlockTable)Active.Database.BlockTableId.GetObject(ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForRead);
-                    var space = (ZwSoft.ZwCAD.DatabaseServices.BlockTableRecord)bt[ZwSoft.ZwCAD.DatabaseServices.BlockTableRecord.ModelSpace]
-                        .GetObject(ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForWrite);
+                    var bt = (Gssoft.Gscad.DatabaseServices.BlockTable)Active.Database.BlockTableId.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
+                    var space = (Gssoft.Gscad.DatabaseServices.BlockTableRecord)bt[Gssoft.Gscad.DatabaseServices.BlockTableRecord.ModelSpace]
+                        .GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForWrite);
     
                     foreach (var item in selRes.Value.GetObjectIds())
                     {
@@ -126,7 +126,7 @@ namespace KtimaDGM
                         {
                             if (item.ObjectClass.Name == "AcDbText")
                             {
-                                var text = (ZwSoft.ZwCAD.DatabaseServices.DBText)item.GetObject(ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForRead);
+                                var text = (Gssoft.Gscad.DatabaseServices.DBText)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
                                 geom = dwgToolbox.GetText(text).Geometry;
                                 geom.UserData = item;
                                 if (this.AcceptText)
@@ -134,17 +134,17 @@ namespace KtimaDGM
                             }
                             else if (item.ObjectClass.Name == "AcDbMText")
                             {
-                                var text = (ZwSoft.ZwCAD.DatabaseServices.MText)item.GetObject(ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForRead);
+                                var text = (Gssoft.Gscad.DatabaseServices.MText)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
                                 geom = dwgToolbox.GetText(text).Geometry;
                                 geom.UserData = item;
                                 if (this.AcceptText)
                                     this.TxtGeometries.Add(geom);
                             }
                             else if (item.ObjectClass.Name.Contains("Polyline") && this.AcceptPolyline == PolylineAcceptEnum.AcceptOnlyClosedPolyline
-                                && ((ZwSoft.ZwCAD.DatabaseServices.Polyline)item.GetObject(ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForRead)).NumberOfVertices > 2)
+                                && ((Gssoft.Gscad.DatabaseServices.Polyline)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead)).NumberOfVertices > 2)
                             {
-                                var ent = (ZwSoft.ZwCAD.DatabaseServices.Entity)item.GetObject(ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForRead);
-                                geom = dwgToolbox.GetGeometry((ZwSoft.ZwCAD.DatabaseServices.Entity)item.GetObject(ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForRead));
+                                var ent = (Gssoft.Gscad.DatabaseServices.Entity)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
+                                geom = dwgToolbox.GetGeometry((Gssoft.Gscad.DatabaseServices.Entity)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead));
                                 var coos = geom.Coordinates;
                                 if (coos.Last().Equals2D(coos.Skip(coos.Length - 2).FirstOrDefault()))
                                 {
@@ -155,8 +155,8 @@ namespace KtimaDGM
                             }
                             else if (concatlayers.Equals("BOUND_IMPL,BOUND_UNIMPL"))
                             {
-                                var pline = (ZwSoft.ZwCAD.DatabaseServices.Polyline)(ZwSoft.ZwCAD.DatabaseServices.Entity)item.GetObject(ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForRead);
-                                geom = dwgToolbox.GetGeometry((ZwSoft.ZwCAD.DatabaseServices.Entity)item.GetObject(ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForRead));
+                                var pline = (Gssoft.Gscad.DatabaseServices.Polyline)(Gssoft.Gscad.DatabaseServices.Entity)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
+                                geom = dwgToolbox.GetGeometry((Gssoft.Gscad.DatabaseServices.Entity)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead));
                                 if (pline.Closed)
                                 {
                                     var coos = geom.Coordinates;
@@ -170,7 +170,7 @@ namespace KtimaDGM
                             }
                             else
                             {
-                                var ent = (ZwSoft.ZwCAD.DatabaseServices.Entity)item.GetObject(ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForRead);
+                                var ent = (Gssoft.Gscad.DatabaseServices.Entity)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
                                 try
                                 {
                                     geom = dwgToolbox.GetGeometry(ent);
@@ -294,8 +294,8 @@ namespace KtimaDGM
                                         continue;
                                     if (intersections.OgcGeometryType == OgcGeometryType.Point)
                                     {
-                                        var tr1Id = (ZwSoft.ZwCAD.DatabaseServices.ObjectId)g1.UserData;
-                                        var tr2Id = (ZwSoft.ZwCAD.DatabaseServices.ObjectId)g2.UserData;
+                                        var tr1Id = (Gssoft.Gscad.DatabaseServices.ObjectId)g1.UserData;
+                                        var tr2Id = (Gssoft.Gscad.DatabaseServices.ObjectId)g2.UserData;
                                         string text1 = createText(g1);
                                         string text2 = createText(g2);
                                         if (text1 == text2)
@@ -387,14 +387,14 @@ namespace KtimaDGM
             kass.IsOk = kass.CheckObjects() && kass.CheckTopo();
             return kass;
         }
-        private ZwSoft.ZwCAD.DatabaseServices.Entity ToMarkNamedLayer(ZwSoft.ZwCAD.DatabaseServices.Entity ent, string layerName)
+        private Gssoft.Gscad.DatabaseServices.Entity ToMarkNamedLayer(Gssoft.Gscad.DatabaseServices.Entity ent, string layerName)
         {
             using (Active.Document.LockDocument())
             {
-                Active.CreateLayer(layerName, ZwSoft.ZwCAD.Colors.Color.FromColorIndex(ZwSoft.ZwCAD.Colors.ColorMethod.ByAci, (short)1), (ZwSoft.ZwCAD.DatabaseServices.LineWeight)100);
-                if (ent.GetType() == typeof(ZwSoft.ZwCAD.DatabaseServices.Polyline))
+                Active.CreateLayer(layerName, Gssoft.Gscad.Colors.Color.FromColorIndex(Gssoft.Gscad.Colors.ColorMethod.ByAci, (short)1), (Gssoft.Gscad.DatabaseServices.LineWeight)100);
+                if (ent.GetType() == typeof(Gssoft.Gscad.DatabaseServices.Polyline))
                 {
-                    ((ZwSoft.ZwCAD.DatabaseServices.Polyline)ent).ConstantWidth = 0.2;
+                    ((Gssoft.Gscad.DatabaseServices.Polyline)ent).ConstantWidth = 0.2;
                 }
                 ent.Layer = layerName;
                 Active.AppendEntity(ent);
@@ -408,15 +408,15 @@ namespace KtimaDGM
             {
                 string massageString  = null;
                 
-                var objectId = (ZwSoft.ZwCAD.DatabaseServices.ObjectId) geom.UserData;
+                var objectId = (Gssoft.Gscad.DatabaseServices.ObjectId) geom.UserData;
                 if (objectId.ObjectClass.Name == "AcDbText")
                 {
-                    var text = (ZwSoft.ZwCAD.DatabaseServices.DBText) tr.GetObject(objectId, ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForRead);
+                    var text = (Gssoft.Gscad.DatabaseServices.DBText) tr.GetObject(objectId, Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
                     massageString = text.TextString;
                 }
                 else if (objectId.ObjectClass.Name == "AcDbMText")
                 {
-                    var text = (ZwSoft.ZwCAD.DatabaseServices.MText) tr.GetObject(objectId, ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForRead);
+                    var text = (Gssoft.Gscad.DatabaseServices.MText) tr.GetObject(objectId, Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
                      massageString = text.Contents;
                 }
                 tr.Commit();
@@ -438,10 +438,10 @@ namespace KtimaDGM
             
             return polygonizer.GetDangles().ToList(); 
         }
-        public static List<ZwSoft.ZwCAD.DatabaseServices.Entity> GetEntity(IGeometry geometry)
+        public static List<Gssoft.Gscad.DatabaseServices.Entity> GetEntity(IGeometry geometry)
         {
             var geomToolbox = Active.LowReverseConverter;
-            List<ZwSoft.ZwCAD.DatabaseServices.Entity> ret = new List<ZwSoft.ZwCAD.DatabaseServices.Entity>();
+            List<Gssoft.Gscad.DatabaseServices.Entity> ret = new List<Gssoft.Gscad.DatabaseServices.Entity>();
             for (int i = 0; i < geometry.NumGeometries; i++)
             {
                 var item = geometry.GetGeometryN(i);

@@ -11,11 +11,11 @@ using NetTopologySuite.Geometries;
 using NetTopologySuite.IO;
 using SharpMap.Data;
 using SharpMap.Data.Providers;
-using ZwSoft.ZwCAD.DatabaseServices;
-using ZwSoft.ZwCAD.EditorInput;
-using ZwSoft.ZwCAD.Geometry;
+using Gssoft.Gscad.DatabaseServices;
+using Gssoft.Gscad.EditorInput;
+using Gssoft.Gscad.Geometry;
 using ShapeType = SharpMap.Data.Providers.ShapeType;
-using ZwSoft.ZwCAD.Colors;
+using Gssoft.Gscad.Colors;
 
 namespace KtimaDGM
 {

@@ -4,7 +4,8 @@ namespace KtimaDGM
     {
         Topo,
         dgmPraksi,
-        dgmDiorthosi
+        dgmDiorthosi,
+        dgmDASika
     }
 }
 

@@ -1,15 +1,12 @@
-using Entities;
-using Sydevex.Framework.Util;
 using KtimaDGM.Classes;
-using KtimaDGM.Classes.ExcelFormatter;
 using KtimaDGM.Geometries;
-using KtimaDGMLib.Models.Coordinates;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Linq;
 using System.Windows.Forms;
 using static KtimaDGM.Classes.HelpingTools;
+using Label = System.Windows.Forms.Label;
 
 namespace KtimaDGM.UI
 {
@@ -225,19 +222,19 @@ namespace KtimaDGM.UI
             {
                 if (radioBtnTopografiko.Checked)
                 {
-                    return TopoTypeEnum.Topografiko;
+                    return TopoTypeEnum.Topo;
                 }
                 else if (radioBtnGeometrikiMetavoli.Checked)
                 {
-                    return TopoTypeEnum.GeometrikaMetavoli;
+                    return TopoTypeEnum.dgmDiorthosi;
                 }
                 else if (radioBtnDasika.Checked)
                 {
-                    return TopoTypeEnum.Dasika;
+                    return TopoTypeEnum.dgmDASika;
                 }
                 else
                 {
-                    return TopoTypeEnum.Praksi;
+                    return TopoTypeEnum.dgmPraksi;
                 }
             }
         }
@@ -360,7 +357,7 @@ namespace KtimaDGM.UI
         {
             var type_ = obdevikType == Obdevik.ObdevikTypeEnum.AREA_D ? Obdevik.ObdevikTypeEnum.AREA_A : obdevikType;
             if (type_ == Obdevik.ObdevikTypeEnum.AREA_A || type_ == Obdevik.ObdevikTypeEnum.AREA_D)
-                type_ = Obdevik.ObdevikTypeEnum.PST;
+                type_ = Obdevik.ObdevikTypeEnum.PST_KAEK;
             foreach (CheckBox cb in groupBox2.Controls.OfType<CheckBox>())
             {
                 if (cb.Name.EndsWith("CAD") && cb.Name.StartsWith("chkDist") && (cb.Tag.ToString() == type_.ToString()))
@@ -410,7 +407,7 @@ namespace KtimaDGM.UI
         {
             var type_ = obdevikType == Obdevik.ObdevikTypeEnum.AREA_D ? Obdevik.ObdevikTypeEnum.AREA_A : obdevikType;
             if (type_ == Obdevik.ObdevikTypeEnum.AREA_A || type_ == Obdevik.ObdevikTypeEnum.AREA_D)
-                type_ = Obdevik.ObdevikTypeEnum.PST;
+                type_ = Obdevik.ObdevikTypeEnum.PST_KAEK;
             foreach (CheckBox cb in groupBox2.Controls.OfType<CheckBox>())
             {
                 if (cb.GetType() == typeof(CheckBox) && !cb.Name.EndsWith("CAD") && cb.Name.StartsWith("chkDist") && (cb.Tag.ToString() == type_.ToString()))
@@ -505,7 +502,7 @@ namespace KtimaDGM.UI
             this.InitializeComponent();
             checkBoxesWithLayers = new List<CheckBox>();
             lst = list;
-            dwgtype = new DwgType(TopoTypeEnum.GeometrikaMetavoli,lst);
+            dwgtype = new DwgType(TopoTypeEnum.dgmDiorthosi,lst);
             dwgtype.Check(true, toler);
             // Get pst selected list
             selectedPst = dwgtype.GeotemsPst.Where(x=>x.Code!="ΤΡΥΠΑ").ToList();

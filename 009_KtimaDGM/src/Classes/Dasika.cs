@@ -58,7 +58,7 @@ namespace KtimaDGM.Classes
                 messages = "Το Shapefile δεν περιέχει κανένα αντικείμενο";
                 return false;
             }
-            if (parameters.ShpType != ShapefileUtil.ShpTypeEnum.Polygon)
+            if (parameters.ShpType != ShapefileUtil.ShapeGeometryTypeEnum.Polygon)
             {
                 messages = "Το Shapefile δεν περίεχει πολύγωνα";
                 return false;

@@ -1,6 +1,6 @@
 using System.Collections.Generic;
 using System.IO;
-using ZwSoft.ZwCAD.Colors;
+using Gssoft.Gscad.Colors;
 
 namespace KtimaDGM.Classes
 {

@@ -4,7 +4,7 @@ using System;
 using System.Collections.Generic;
 using System.Data;
 using System.IO;
-using ZwSoft.ZwCAD.DatabaseServices;
+using Gssoft.Gscad.DatabaseServices;
 
 namespace ExcelObdevik
 {

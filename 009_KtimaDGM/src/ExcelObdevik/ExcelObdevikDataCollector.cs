@@ -1,6 +1,6 @@
 using System.Collections.Generic;
 using System.Data;
-using ZwSoft.ZwCAD.DatabaseServices;
+using Gssoft.Gscad.DatabaseServices;
 
 namespace ExcelObdevik
 {

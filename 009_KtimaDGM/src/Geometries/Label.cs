@@ -62,7 +62,7 @@ namespace KtimaDGM.Geometries
                     suffix = (index + 1).ToString();
                     break;
 
-                case ObdevikLabeler.PointNameTypeEnum.alpha_k:
+                case ObdevikLabeler.PointNameTypeEnum.Alpha:
 
                     var upIndex = index % Upper.Length;
                     suffix = index / Upper.Length == 0 ? Upper[upIndex] : Upper[upIndex] + Convert.ToString(index / Upper.Length);

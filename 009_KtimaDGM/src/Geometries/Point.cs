@@ -86,7 +86,7 @@ namespace KtimaDGM.Geometries
             }
             else
             {
-                PointLayer = type == Obdevik.ObdevikTypeEnum.DASIKA ? PointLayerEnum.σημείο_DASIKA : PointLayerEnum.Null;
+                PointLayer = type == Obdevik.ObdevikTypeEnum.DASIKA ? PointLayerEnum.σημείο_DASIKA : PointLayerEnum.σημείο_Rest;
             }
         }
     }

@@ -1,12 +1,10 @@
 using System;
 using System.IO;
 using System.Net;
-using Sydevex.Customize.AcadUI;
 using GemBox.Pdf;
 using GemBox.Pdf.Security;
 using Utils.PdfSign;
 using GemBox.Pdf.Forms;
-using Teigha.DatabaseServices;
 using System.Security.Cryptography.X509Certificates;
 
 namespace KtimaDGM.Utils.PdfSign
