@@ -72,6 +72,22 @@ namespace KtimaDGM
             None
         }
 
+        /// <summary>
+        /// Asks for a shapefile and the options to read it with, and draws its features.
+        /// </summary>
+        public static void ReadFromShapeFile()
+        {
+            throw new NotImplementedException("KTM_ReadFromShapefile");
+        }
+
+        /// <summary>
+        /// Asks for a GeoJSON file and draws its features.
+        /// </summary>
+        public static void ReadFromJson()
+        {
+            throw new NotImplementedException("KTM_ReadFromJson");
+        }
+
         public static ParametersOptions GetParameters(string file)
         {
             var result = new ParametersOptions();
