@@ -1,4 +1,5 @@
 using GeoAPI.Geometries;
+using NetTopologySuite.Geometries;
 using Sydevex.Maps.Dwg;
 using Sydevex.Maps.Extensions;
 using Sydevex.Maps.Topology;
@@ -1514,7 +1515,7 @@ namespace KtimaDGM
                             if (poly.StartPoint == poly.EndPoint)
                             {
                                 var ring = Active.LowGeometryFactory.CreateLinearRing(linearRing.Coordinates);
-                                var newPoint = new Coordinate(point.Value.X, point.Value.Y, 0);
+                                var newPoint = new Coordinate(point.Value.X, point.Value.Y);
                                 newPoint = Active.LowGeometryFactory.CreatePoint(newPoint).Coordinate;
 
 

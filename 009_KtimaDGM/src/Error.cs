@@ -1,4 +1,6 @@
 using GeoAPI.Geometries;
+using NetTopologySuite.Geometries;
+using KtimaDGM.Classes;
 using System;
 using System.Collections.Generic;
 using System.Linq;

@@ -40,7 +40,7 @@ namespace KtimaDGM
                 {
                     Date = x.Date,
                     Kaek = x.Kaek,
-                    Polygon = (GeoAPI.Geometries.IPolygon)GeometryTransform.TransformGeometry(GeometryFactory.Default,
+                    Polygon = (IPolygon)GeometryTransform.TransformGeometry(GeometryFactory.Default,
                     x.Polygon, Sydevex.Maps.Transforms.Predefined.Wgs2Egsa.MathTransform),
                 }).ToList();
 

@@ -1,6 +1,7 @@
 using Sydevex.Maps;
 using Sydevex.Maps.Extensions;
 using GeoAPI.Geometries;
+using NetTopologySuite.Geometries;
 using NetTopologySuite.Index.Strtree;
 using System;
 using System.Collections.Generic;
@@ -301,7 +302,7 @@ namespace KtimaDGM.Classes
                     ObdevikType = ObdevikType,
                     IsOurs = this.IsOurs,
                     ToBeCreated = this.ToBeCreated,
-                    Poly = (IGeometry)Poly.Clone(),
+                    Poly = (IGeometry)Poly.Copy(),
                     Type = this.Type,
                     isdasiko = this.isdasiko,
                     ParentTopo = this.ParentTopo,

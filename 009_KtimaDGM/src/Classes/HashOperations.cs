@@ -42,7 +42,7 @@ namespace KtimaDGM.Classes
         public void SavePdf(string filename, Document document)
         {
             if (document == null) return;
-            PdfDocumentRenderer pdfDocumentRenderer = new PdfDocumentRenderer(unicode: true, PdfFontEmbedding.Default)
+            PdfDocumentRenderer pdfDocumentRenderer = new PdfDocumentRenderer()
             {
                 Document = document
             };
