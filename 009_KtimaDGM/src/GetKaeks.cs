@@ -2,11 +2,11 @@ using GeoAPI.Geometries;
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using ZwSoft.ZwCAD.Geometry;
-using ZwSoft.ZwCAD.EditorInput;
-using ZwSoft.ZwCAD.ApplicationServices;
-using ZwSoft.ZwCAD.DatabaseServices;
-using ZwSoft.ZwCAD.Colors;
+using Gssoft.Gscad.Geometry;
+using Gssoft.Gscad.EditorInput;
+using Gssoft.Gscad.ApplicationServices;
+using Gssoft.Gscad.DatabaseServices;
+using Gssoft.Gscad.Colors;
 using NetTopologySuite.Geometries;
 using NetTopologySuite.Operation;
 using NetTopologySuite.CoordinateSystems;
@@ -40,7 +40,7 @@ namespace KtimaDGM
                 {
                     Date = x.Date,
                     Kaek = x.Kaek,
-                    Polygon = (GeoAPI.Geometries.IPolygon)GeometryTransform.TransformGeometry(GeometryFactory.Default,
+                    Polygon = (IPolygon)GeometryTransform.TransformGeometry(GeometryFactory.Default,
                     x.Polygon, Sydevex.Maps.Transforms.Predefined.Wgs2Egsa.MathTransform),
                 }).ToList();
 

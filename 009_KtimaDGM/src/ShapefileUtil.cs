@@ -11,11 +11,11 @@ using NetTopologySuite.Geometries;
 using NetTopologySuite.IO;
 using SharpMap.Data;
 using SharpMap.Data.Providers;
-using ZwSoft.ZwCAD.DatabaseServices;
-using ZwSoft.ZwCAD.EditorInput;
-using ZwSoft.ZwCAD.Geometry;
+using Gssoft.Gscad.DatabaseServices;
+using Gssoft.Gscad.EditorInput;
+using Gssoft.Gscad.Geometry;
 using ShapeType = SharpMap.Data.Providers.ShapeType;
-using ZwSoft.ZwCAD.Colors;
+using Gssoft.Gscad.Colors;
 
 namespace KtimaDGM
 {
@@ -70,6 +70,22 @@ namespace KtimaDGM
             Text,
             Point,
             None
+        }
+
+        /// <summary>
+        /// Asks for a shapefile and the options to read it with, and draws its features.
+        /// </summary>
+        public static void ReadFromShapeFile()
+        {
+            throw new NotImplementedException("KTM_ReadFromShapefile");
+        }
+
+        /// <summary>
+        /// Asks for a GeoJSON file and draws its features.
+        /// </summary>
+        public static void ReadFromJson()
+        {
+            throw new NotImplementedException("KTM_ReadFromJson");
         }
 
         public static ParametersOptions GetParameters(string file)

@@ -1,6 +1,7 @@
 using Sydevex.Maps;
 using Sydevex.Maps.Extensions;
 using GeoAPI.Geometries;
+using NetTopologySuite.Geometries;
 using NetTopologySuite.Index.Strtree;
 using System;
 using System.Collections.Generic;
@@ -58,7 +59,7 @@ namespace KtimaDGM.Classes
                 messages = "Το Shapefile δεν περιέχει κανένα αντικείμενο";
                 return false;
             }
-            if (parameters.ShpType != ShapefileUtil.ShpTypeEnum.Polygon)
+            if (parameters.ShpType != ShapefileUtil.ShapeGeometryTypeEnum.Polygon)
             {
                 messages = "Το Shapefile δεν περίεχει πολύγωνα";
                 return false;
@@ -301,7 +302,7 @@ namespace KtimaDGM.Classes
                     ObdevikType = ObdevikType,
                     IsOurs = this.IsOurs,
                     ToBeCreated = this.ToBeCreated,
-                    Poly = (IGeometry)Poly.Clone(),
+                    Poly = (IGeometry)Poly.Copy(),
                     Type = this.Type,
                     isdasiko = this.isdasiko,
                     ParentTopo = this.ParentTopo,

@@ -1,4 +1,5 @@
 using GeoAPI.Geometries;
+using NetTopologySuite.Geometries;
 using KtimaDGM.Classes;
 using System;
 using System.Collections.Generic;
@@ -86,7 +87,7 @@ namespace KtimaDGM.Geometries
             }
             else
             {
-                PointLayer = type == Obdevik.ObdevikTypeEnum.DASIKA ? PointLayerEnum.σημείο_DASIKA : PointLayerEnum.Null;
+                PointLayer = type == Obdevik.ObdevikTypeEnum.DASIKA ? PointLayerEnum.σημείο_DASIKA : PointLayerEnum.σημείο_Rest;
             }
         }
     }
