@@ -1903,7 +1903,7 @@ namespace KtimaDGM
             return hasBeenUnlocked;
         }
 
-        static List<ILineString> CleanUpGivenToBaseLayer(double precValue, string givenLayer, string BaseLayer)
+        internal static List<ILineString> CleanUpGivenToBaseLayer(double precValue, string givenLayer, string BaseLayer)
         {
             List<ILineString> IlgivenLayer;
             var topoPropLs1 = HelpingTools.ReadLineGeometry(BaseLayer).Select(x => (ILineString)x).ToList();
@@ -1942,7 +1942,7 @@ namespace KtimaDGM
             return lsList;
         }
 
-        private static void AppendAllDistinctsPolylinesInLst(List<ILineString> ll1)
+        internal static void AppendAllDistinctsPolylinesInLst(List<ILineString> ll1)
         {
             //append result
             if (ll1 == null || ll1.Count() == 0) { return; }
@@ -1960,7 +1960,7 @@ namespace KtimaDGM
         /// Snaps and nodes the lines of two layers with each other
         /// </summary>
         /// <param name="precValue"></param>
-        private static void CleanUpBetweenTwoLayers(double precValue, out List<ILineString> ll1,
+        internal static void CleanUpBetweenTwoLayers(double precValue, out List<ILineString> ll1,
             string layerName1, out List<ILineString> ll2, string layerName2)
         {
             //layer1
@@ -1988,7 +1988,7 @@ namespace KtimaDGM
 
         }
 
-        private static void CleanUpBoundImplUnimpl(double precValue)
+        internal static void CleanUpBoundImplUnimpl(double precValue)
         {
             var delboundImplUnimpl = HelpingTools.ReadLineGeometry("BOUND_IMPL");
             delboundImplUnimpl.AddRange(HelpingTools.ReadLineGeometry("BOUND_UNIMPL"));
@@ -2003,6 +2003,7 @@ namespace KtimaDGM
                 EraseAllLinesInList(delboundImplUnimplIds);
 
                 AppendAllDistinctsPolylinesInLst(ilstLst1);
+                tr2.Commit();
             }
         }
 
