@@ -259,7 +259,7 @@ namespace KtimaDGM
                 {
                     var (countFoundImages, countFoundWrongPathImages) = Active.DetachAllImages();
                     areImagesDetached += countFoundImages;
-                    atLeastSomethingFoundAndPathTypeIsWrong += countFoundWrongPathImages;
+                    atLeastSomethingFoundAndPathTypeIsWrong = countFoundWrongPathImages;
                     if(countFoundImages > 0) { limit = false; }
                 }
 
@@ -269,7 +269,7 @@ namespace KtimaDGM
                   
                     var (countFoundAndRedefinedBlocks, countFoundInfoBlocks) = Active.BurstAllBlocks();
                     blocksRedefinedCount += countFoundAndRedefinedBlocks;
-                    atLeastSomethingInfoFound += countFoundInfoBlocks;
+                    atLeastSomethingInfoFound = countFoundInfoBlocks;
                     if (countFoundAndRedefinedBlocks > 0) { limit = false; }
                 }
                 //detach ole
@@ -278,7 +278,7 @@ namespace KtimaDGM
                     var (countFoundAndRedefinedBlocks, countFoundInfoBlocks) =
                         Active.DetachAllOle();
                     oleCounts.Item1 += countFoundAndRedefinedBlocks;
-                    oleCounts.Item2 += countFoundInfoBlocks;
+                    oleCounts.Item2 = countFoundInfoBlocks;
                     if (countFoundAndRedefinedBlocks > 0) { limit = false; }
                 }
                 //proxy count
@@ -287,7 +287,7 @@ namespace KtimaDGM
                     var (countFoundAndRedefinedBlocks, countFoundInfoBlocks) =
                         Active.RemoveAllProxy();
                     proxyCounts.Item1 += countFoundAndRedefinedBlocks;
-                    proxyCounts.Item2 += countFoundInfoBlocks;
+                    proxyCounts.Item2 = countFoundInfoBlocks;
                     if (countFoundAndRedefinedBlocks > 0) { limit = false; }
                 }
 

@@ -295,7 +295,7 @@ namespace KtimaDGM
             {
                 ObjectIdCollection bindIds = new ObjectIdCollection();
                 foreach (ObjectId objId in Database.BlockTableId.GetObject(OpenMode.ForRead) as BlockTable)
-                    if ((objId.GetObject(OpenMode.ForRead) as BlockTableRecord).XrefStatus != XrefStatus.NotAnXref)
+                    if ((objId.GetObject(OpenMode.ForRead) as BlockTableRecord).XrefStatus == XrefStatus.Resolved)
                     {
                         bindIds.Add(objId);
                         totalCount++;
@@ -320,7 +320,7 @@ namespace KtimaDGM
         public static (int, int) DetachAllXrefs()
         {
             int totalCount = 0, notDone = 0;
-            using (var db = Database)
+            var db = Database;
             {
                 using (Transaction tr = Database.TransactionManager.StartTransaction())
                 {

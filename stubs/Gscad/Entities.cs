@@ -521,7 +521,7 @@ namespace Gssoft.Gscad.DatabaseServices
     public class BlockReference : Entity
     {
         internal List<AttributeReference> Atts = new List<AttributeReference>();
-        internal override void CopyLists(bool clone) { Atts = clone ? new List<AttributeReference>() : new List<AttributeReference>(Atts); }
+        internal override void CopyLists(bool clone) { Atts = clone ? Live.Select(a => (AttributeReference)a.Clone()).ToList() : new List<AttributeReference>(Atts); }
         internal override IEnumerable<DBObject> SubObjects() => Atts;
         internal IEnumerable<AttributeReference> Live => Atts.Where(a => !a.IsErased);
         public BlockReference(Point3d position, ObjectId blockTableRecord) { Position = position; BlockTableRecord = blockTableRecord; }

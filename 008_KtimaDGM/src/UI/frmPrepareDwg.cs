@@ -13,8 +13,8 @@ namespace KtimaDGM.UI
         private CheckBox chkExplodeAllBlocks;
         private CheckBox chkDetachAllOLE;
         private CheckBox chkRemoveAllProxy;
-        private RadioButton rdbBindAllXrefs;
-        private RadioButton rdbDetachAllXrefs;
+        private CheckBox chkBindAllXrefs;
+        private CheckBox chkDetachAllXrefs;
         private Button btnOK;
         private Button btnCancel;
 
@@ -22,8 +22,8 @@ namespace KtimaDGM.UI
         public bool returnExplodeAllBlocks => chkExplodeAllBlocks.Checked;
         public bool returnDetachAllOLE => chkDetachAllOLE.Checked;
         public bool returnRemoveAllProxy => chkRemoveAllProxy.Checked;
-        public bool returnBindAllXrefs => rdbBindAllXrefs.Checked;
-        public bool returnDetachAllXrefs => rdbDetachAllXrefs.Checked;
+        public bool returnBindAllXrefs => chkBindAllXrefs.Checked;
+        public bool returnDetachAllXrefs => chkDetachAllXrefs.Checked;
 
         public frmPrepareDwg()
         {
@@ -45,8 +45,8 @@ namespace KtimaDGM.UI
             this.chkExplodeAllBlocks = new System.Windows.Forms.CheckBox();
             this.chkDetachAllOLE = new System.Windows.Forms.CheckBox();
             this.chkRemoveAllProxy = new System.Windows.Forms.CheckBox();
-            this.rdbBindAllXrefs = new System.Windows.Forms.RadioButton();
-            this.rdbDetachAllXrefs = new System.Windows.Forms.RadioButton();
+            this.chkBindAllXrefs = new System.Windows.Forms.CheckBox();
+            this.chkDetachAllXrefs = new System.Windows.Forms.CheckBox();
             this.btnOK = new System.Windows.Forms.Button();
             this.btnCancel = new System.Windows.Forms.Button();
             this.SuspendLayout();
@@ -83,20 +83,20 @@ namespace KtimaDGM.UI
             this.chkRemoveAllProxy.Name = "chkRemoveAllProxy";
             this.chkRemoveAllProxy.Text = "Διαγραφή Proxy";
             // 
-            // rdbBindAllXrefs
+            // chkBindAllXrefs
             // 
-            this.rdbBindAllXrefs.AutoSize = true;
-            this.rdbBindAllXrefs.Checked = true;
-            this.rdbBindAllXrefs.Location = new System.Drawing.Point(12, 108);
-            this.rdbBindAllXrefs.Name = "rdbBindAllXrefs";
-            this.rdbBindAllXrefs.Text = "Bind xrefs";
+            this.chkBindAllXrefs.AutoSize = true;
+            this.chkBindAllXrefs.Checked = true;
+            this.chkBindAllXrefs.Location = new System.Drawing.Point(12, 108);
+            this.chkBindAllXrefs.Name = "chkBindAllXrefs";
+            this.chkBindAllXrefs.Text = "Bind xrefs";
             // 
-            // rdbDetachAllXrefs
+            // chkDetachAllXrefs
             // 
-            this.rdbDetachAllXrefs.AutoSize = true;
-            this.rdbDetachAllXrefs.Location = new System.Drawing.Point(12, 132);
-            this.rdbDetachAllXrefs.Name = "rdbDetachAllXrefs";
-            this.rdbDetachAllXrefs.Text = "Αποσύνδεση xrefs";
+            this.chkDetachAllXrefs.AutoSize = true;
+            this.chkDetachAllXrefs.Location = new System.Drawing.Point(12, 132);
+            this.chkDetachAllXrefs.Name = "chkDetachAllXrefs";
+            this.chkDetachAllXrefs.Text = "Αποσύνδεση xrefs";
             // 
             // btnOK
             // 
@@ -121,8 +121,8 @@ namespace KtimaDGM.UI
             this.Controls.Add(this.chkExplodeAllBlocks);
             this.Controls.Add(this.chkDetachAllOLE);
             this.Controls.Add(this.chkRemoveAllProxy);
-            this.Controls.Add(this.rdbBindAllXrefs);
-            this.Controls.Add(this.rdbDetachAllXrefs);
+            this.Controls.Add(this.chkBindAllXrefs);
+            this.Controls.Add(this.chkDetachAllXrefs);
             this.Controls.Add(this.btnOK);
             this.Controls.Add(this.btnCancel);
             this.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog;
