@@ -1511,22 +1511,9 @@ namespace KtimaDGM
                             Gssoft.Gscad.DatabaseServices.Polyline poly = tr.GetObject(entity.ObjectId, OpenMode.ForWrite) as Polyline;
                             Gssoft.Gscad.DatabaseServices.Entity newPoly = null;
 
-                            IGeometry linearRing = Active.LowConverter.GetGeometry(poly);
                             if (poly.StartPoint == poly.EndPoint)
                             {
-                                var ring = Active.LowGeometryFactory.CreateLinearRing(linearRing.Coordinates);
-                                var newPoint = new Coordinate(point.Value.X, point.Value.Y);
-                                newPoint = Active.LowGeometryFactory.CreatePoint(newPoint).Coordinate;
-
-
-                                CleanupOperations.Orientation requestedOrientation = CleanupOperations.Orientation.CW;
-                                if (selectedOrientation == "Ccw")
-                                {
-                                    requestedOrientation = CleanupOperations.Orientation.CCW;
-                                }
-                                var newLinearRing = CleanupOperations.ChangeOrigin(ring, newPoint, toler, requestedOrientation);
-                                //Create new polyline from linearRing
-                                newPoly = Active.LowReverseConverter.GetEntity("AcDbPolyline", newLinearRing);
+                                newPoly = PolylineWithNewOrigin(poly, point.Value, selectedOrientation);
                             }
 
                             Settings.Default.PolylineOrientation = selectedOrientation;
@@ -1545,6 +1532,27 @@ namespace KtimaDGM
                 }
             }
 
+        }
+
+        /// <summary>
+        /// The closed polyline rebuilt to start at the vertex picked at the point, in the orientation "cW" or "Ccw"
+        /// </summary>
+        internal Entity PolylineWithNewOrigin(Polyline poly, Point3d point, string selectedOrientation)
+        {
+            IGeometry linearRing = Active.LowConverter.GetGeometry(poly);
+            var ring = Active.LowGeometryFactory.CreateLinearRing(linearRing.Coordinates);
+            var newPoint = new Coordinate(point.X, point.Y);
+            newPoint = Active.LowGeometryFactory.CreatePoint(newPoint).Coordinate;
+
+
+            CleanupOperations.Orientation requestedOrientation = CleanupOperations.Orientation.CW;
+            if (selectedOrientation == "Ccw")
+            {
+                requestedOrientation = CleanupOperations.Orientation.CCW;
+            }
+            var newLinearRing = CleanupOperations.ChangeOrigin(ring, newPoint, toler, requestedOrientation);
+            //Create new polyline from linearRing
+            return Active.LowReverseConverter.GetEntity("AcDbPolyline", newLinearRing);
         }
 
 
@@ -1588,10 +1596,7 @@ namespace KtimaDGM
                         if (pir.Status == PromptStatus.OK) { scale = pir.Value; }
                         if (pir.Status == PromptStatus.OK || pir.Status == PromptStatus.None)
                         {
-                            double anoxiTemp = (scale == 5000 ? 2.0 : (scale / 2000.0));
-
-                            var errValue = Math.Min((Math.Pow(Math.Sqrt(area) + 2 * anoxiTemp, 2) - area) * length / (4 * Math.Sqrt(area)),
-                                (0.1) * area);
+                            var errValue = AreaError(area, length, scale);
                             Active.Editor.WriteMessage(string.Format("\n Η ανοχή στο εμβαδό του πολυγώνου για κλίμακα {0} είναι {1}",
                                 scale, errValue.ToString("N2")));
                         }
@@ -1603,6 +1608,17 @@ namespace KtimaDGM
                     tr.Commit();
                 }
             }
+        }
+
+        /// <summary>
+        /// The area tolerance of a closed polyline of that area and length at the scale 1:scale
+        /// </summary>
+        internal static double AreaError(double area, double length, double scale)
+        {
+            double anoxiTemp = (scale == 5000 ? 2.0 : (scale / 2000.0));
+
+            return Math.Min((Math.Pow(Math.Sqrt(area) + 2 * anoxiTemp, 2) - area) * length / (4 * Math.Sqrt(area)),
+                (0.1) * area);
         }
 
         #endregion pdf
