@@ -602,7 +602,7 @@ namespace KtimaDGM
 
                 HelpingTools.AppendResults(textHeight, selectectPolyline, frmGetKaek.ReturnIfCrop, polysInArea);
 
-                if (polysInArea != null || polysInArea.Count != 0)
+                if (polysInArea != null && polysInArea.Count != 0)
                 {
                     var polysInAreaWithoutErrors = polysInArea.Where(x => !x.IsError);
                     int countWithoutErrors = polysInAreaWithoutErrors.Count();

@@ -36,7 +36,7 @@ namespace KtimaDGM
             }
             else if (Results_4326.Count() != 0)
             {
-                Results_4326 = Results_4326.Select(x => new GmlReader.Result
+                Results_4326 = Results_4326.Where(x => !x.IsError).Select(x => new GmlReader.Result
                 {
                     Date = x.Date,
                     Kaek = x.Kaek,

@@ -209,7 +209,7 @@ namespace KtimaDGM
 		private string CreateURI(IGeometry geometryFromUser, string epsg)
 		{
 			var boundingBox = FormatBindingBox(geometryFromUser);
-			var uri = $"http://gis.ktimanet.gr/inspire/rest/services/cadastralparcels/CadastralParcel/MapServer/exts/InspireFeatureDownload/service?SERVICE=WFS&REQUEST=GetFeature&VERSION=1.1.0&TYPENAME=cp:CadastralParcel&SRSNAME=urn:ogc:def:crs:EPSG::{epsg}&BBOX={boundingBox},urn:ogc:def:crs:EPSG::{epsg}";
+			var uri = $"{Properties.Settings.Default.KaekServiceUrl}?SERVICE=WFS&REQUEST=GetFeature&VERSION=1.1.0&TYPENAME=cp:CadastralParcel&SRSNAME=urn:ogc:def:crs:EPSG::{epsg}&BBOX={boundingBox},urn:ogc:def:crs:EPSG::{epsg}";
 			return uri;
 		}
 

@@ -201,5 +201,17 @@ namespace KtimaDGM.Properties {
                 this["frmPropertiesControlValue"] = value;
             }
         }
+        
+        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("http://gis.ktimanet.gr/inspire/rest/services/cadastralparcels/CadastralParcel/MapServer/exts/InspireFeatureDownload/service")]
+        public string KaekServiceUrl {
+            get {
+                return ((string)(this["KaekServiceUrl"]));
+            }
+            set {
+                this["KaekServiceUrl"] = value;
+            }
+        }
     }
 }
