@@ -5,6 +5,8 @@ using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.Reflection;
+using System.Text;
+using System.Threading;
 using Form = System.Windows.Forms.Form;
 using Timer = System.Windows.Forms.Timer;
 using Gssoft.Gscad.ApplicationServices;
@@ -119,6 +121,42 @@ namespace KtimaDGM.Tests.Plugin
             Assert.Equal(new[] { "050681203001", "050681203002", "050681203005" }, texts.Select(x => x.TextString));
             Assert.Equal(3, parcels.Count);
             Assert.Equal(35 * 23 / 2.0, parcels.Sum(x => x.Area), 2);
+        }
+
+        // A feature GmlReader cannot read (here one without geometry) comes back as an error result: it is left
+        // out, and the parcel read before it is kept.
+        [Fact]
+        public void AFeatureWithoutGeometryIsLeftOutAndTheParcelBeforeItKept()
+        {
+            const string gml = "<wfs:FeatureCollection xmlns:wfs='http://www.opengis.net/wfs' xmlns:gml='http://www.opengis.net/gml' xmlns:cp='cp'>"
+                + "<gml:featureMember><cp:CadastralParcel><gml:boundedBy/><cp:beginLifespanVersion>2019-05-14T00:00:00Z</cp:beginLifespanVersion>"
+                + "<cp:geometry><gml:Polygon><gml:exterior><gml:LinearRing><gml:posList>37.985922801 23.728400129 37.985923589 23.728741755 "
+                + "37.986148908 23.728740925 37.98614812 23.728399299 37.985922801 23.728400129</gml:posList></gml:LinearRing></gml:exterior></gml:Polygon></cp:geometry>"
+                + "<cp:inspireId/><cp:label/><cp:nationalCadastralReference>050681203001</cp:nationalCadastralReference></cp:CadastralParcel></gml:featureMember>"
+                + "<gml:featureMember><cp:CadastralParcel><gml:boundedBy/><cp:beginLifespanVersion>2019-05-14T00:00:00Z</cp:beginLifespanVersion>"
+                + "</cp:CadastralParcel></gml:featureMember></wfs:FeatureCollection>";
+            var listener = new HttpListener();
+            listener.Prefixes.Add("http://127.0.0.1:" + FreePort() + "/");
+            listener.Start();
+            ThreadPool.QueueUserWorkItem(_ =>
+            {
+                var context = listener.GetContext();
+                byte[] bytes = Encoding.UTF8.GetBytes(gml);
+                context.Response.OutputStream.Write(bytes, 0, bytes.Length);
+                context.Response.Close();
+            });
+            Settings.Default.KaekServiceUrl = listener.Prefixes.First() + "service";
+            List<GmlReader.Result> found;
+            try
+            {
+                found = GetKaeks.GetKaeksMain(Active.LowConverter.GetGeometry(Area()), 1.5);
+            }
+            finally
+            {
+                listener.Close();
+            }
+
+            Assert.Equal("050681203001", Assert.Single(found).Kaek);
         }
 
         [Fact]
