@@ -37,7 +37,7 @@ namespace KtimaDGM
     public partial class Commands
     {
         double toler = Settings.Default.ToleranceValue;
-        double[] tolerValues = { 0.001, 0.0001, 0.00001 };
+        static readonly double[] tolerValues = { 0.001, 0.0001, 0.00001 };
         DwgType dwgtype;
         private static readonly Updater _updater =
            new Updater("ktimadgm");
@@ -78,7 +78,7 @@ namespace KtimaDGM
            
             string topoTypeEnumString = topoTypePromptResult.StringResult.ToString();
 
-            if (topoTypePromptResult.Status == PromptStatus.Keyword || topoTypePromptResult.Status == PromptStatus.None)
+            if (topoTypePromptResult.Status == PromptStatus.OK || topoTypePromptResult.Status == PromptStatus.None)
             {
                 if (topoTypePromptResult.Status == PromptStatus.None) { topoTypeEnumString = Settings.Default.TopoType; }
                 Settings.Default.TopoType = topoTypeEnumString;
@@ -1786,9 +1786,25 @@ namespace KtimaDGM
         public int CheckErrorPhase2(List<KthmClass> lst, TopoTypeEnum topoType, bool IsAtKtima,
             string tolerType, List<string> excludedmessages = null)
         {
-
-            List<Error> Messages = new List<Error>();
             dwgtype = new DwgType(topoType, lst);
+            List<Error> Messages = CheckErrors(dwgtype, IsAtKtima, tolerType, toler, excludedmessages);
+            if (Messages.Any())
+            {
+                if (formMessages != null && formMessages.Visible)
+                    formMessages.Close();
+                formMessages = new frmMessages(Messages, lst, topoType, IsAtKtima, tolerType, excludedmessages);
+                Application.ShowModelessDialog(formMessages);
+            }
+            return Messages.Count;
+        }
+
+        /// <summary>
+        /// The errors of the diagram at the tolerance (Automatic: at each of tolerValues, without repeats), less the excluded ones.
+        /// </summary>
+        internal static List<Error> CheckErrors(DwgType dwgtype, bool IsAtKtima, string tolerType, double toler,
+            List<string> excludedmessages)
+        {
+            List<Error> Messages = new List<Error>();
 
             //using automatic tolerance increasing until successfull check
             if (tolerType == "Automatic")
@@ -1821,18 +1837,11 @@ namespace KtimaDGM
                     return y.StartsWith(x.Message);
                 })).ToList();
             }
-            if (Messages.Any())
-            {
-                if (formMessages != null && formMessages.Visible)
-                    formMessages.Close();
-                formMessages = new frmMessages(Messages, lst, topoType, IsAtKtima, tolerType, excludedmessages);
-                Application.ShowModelessDialog(formMessages);
-            }
-            return Messages.Count;
+            return Messages;
         }
 
 
-        private int CheckErrorPhase1(List<KthmClass> lst)
+        internal static int CheckErrorPhase1(List<KthmClass> lst)
         {
             var errorLayerCount = 0;
             foreach (KthmClass tres in lst)
