@@ -995,7 +995,16 @@ namespace KtimaDGM
             this.toler = tolerance.Item1;
             string tolerType = tolerance.Item2;
             if (this.toler <= 0) { return; }//press escape
-            List<KthmClass> lst = GetKthmClasses();
+            List<KthmClass> lst = new List<KthmClass>();
+            try
+            {
+                lst = GetKthmClasses();
+            }
+            catch (KthmClass.MyException ex)
+            {
+                System.Windows.Forms.MessageBox.Show(ex.Message);
+                return;
+            }
             DwgType dwg = new DwgType(TopoTypeEnum.Topo, lst);//init and load Geotems
             var validate = true;//validate the geometries, line rings and unique texts
 
