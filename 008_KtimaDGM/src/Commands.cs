@@ -1014,9 +1014,9 @@ namespace KtimaDGM
             if (CheckErrorPhase1(lst) == 0 && CheckErrorPhase2(lst, TopoTypeEnum.dgmDiorthosi, validate, tolerType, new List<string>
                 {
                     "\nΥπάρχει οντότητα στο Layer LINE_XM_VST, αλλά δεν υπάρχει στο Layer VST_FINAL",
-                    "\n AREA_D : Δεν υπάρχει στο διάγραμμα",
-                    "\n AREA_A : Δεν υπάρχει στο διάγραμμα",
-                    "\n DGM_PROP_FINAL : Δεν υπάρχει στο διάγραμμα"
+                    "\nAREA_D : Δεν υπάρχει στο διάγραμμα",
+                    "\nAREA_A : Δεν υπάρχει στο διάγραμμα",
+                    "\nDGM_PROP_FINAL : Δεν υπάρχει στο διάγραμμα"
                 }) == 0)
             {
                 new HelpingTools().ComputeVstFinal(dwg.GeotemsPst, dwg.GeotemsFinal, dwg.GeotemsLineXmVst);

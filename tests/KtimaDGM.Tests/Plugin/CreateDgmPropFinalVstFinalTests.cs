@@ -28,7 +28,10 @@ namespace KtimaDGM.Tests.Plugin
         static void Line(string layer, double x)
         {
             Active.CreateLayer(layer);
-            Active.AppendEntities(new[] { new Line(new Point3d(x, -2, 0), new Point3d(x, 12, 0)) }, layer);
+            var pl = new Polyline();
+            pl.AddVertexAt(0, new Point2d(x, -2), 0, 0, 0);
+            pl.AddVertexAt(1, new Point2d(x, 12), 0, 0, 0);
+            Active.AppendEntities(new[] { pl }, layer);
         }
 
         // The drawing's parcels as DwgType gives them to the commands.
