@@ -995,7 +995,16 @@ namespace KtimaDGM
             this.toler = tolerance.Item1;
             string tolerType = tolerance.Item2;
             if (this.toler <= 0) { return; }//press escape
-            List<KthmClass> lst = GetKthmClasses();
+            List<KthmClass> lst = new List<KthmClass>();
+            try
+            {
+                lst = GetKthmClasses();
+            }
+            catch (KthmClass.MyException ex)
+            {
+                System.Windows.Forms.MessageBox.Show(ex.Message);
+                return;
+            }
             DwgType dwg = new DwgType(TopoTypeEnum.Topo, lst);//init and load Geotems
             var validate = true;//validate the geometries, line rings and unique texts
 
@@ -1005,9 +1014,9 @@ namespace KtimaDGM
             if (CheckErrorPhase1(lst) == 0 && CheckErrorPhase2(lst, TopoTypeEnum.dgmDiorthosi, validate, tolerType, new List<string>
                 {
                     "\nΥπάρχει οντότητα στο Layer LINE_XM_VST, αλλά δεν υπάρχει στο Layer VST_FINAL",
-                    "\n AREA_D : Δεν υπάρχει στο διάγραμμα",
-                    "\n AREA_A : Δεν υπάρχει στο διάγραμμα",
-                    "\n DGM_PROP_FINAL : Δεν υπάρχει στο διάγραμμα"
+                    "\nAREA_D : Δεν υπάρχει στο διάγραμμα",
+                    "\nAREA_A : Δεν υπάρχει στο διάγραμμα",
+                    "\nDGM_PROP_FINAL : Δεν υπάρχει στο διάγραμμα"
                 }) == 0)
             {
                 new HelpingTools().ComputeVstFinal(dwg.GeotemsPst, dwg.GeotemsFinal, dwg.GeotemsLineXmVst);
