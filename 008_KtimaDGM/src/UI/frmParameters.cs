@@ -356,11 +356,10 @@ namespace KtimaDGM.UI
         public bool GetCoordsDist(Obdevik.ObdevikTypeEnum obdevikType)
         {
             var type_ = obdevikType == Obdevik.ObdevikTypeEnum.AREA_D ? Obdevik.ObdevikTypeEnum.AREA_A : obdevikType;
-            if (type_ == Obdevik.ObdevikTypeEnum.AREA_A || type_ == Obdevik.ObdevikTypeEnum.AREA_D)
-                type_ = Obdevik.ObdevikTypeEnum.PST_KAEK;
+            var tag = type_ == Obdevik.ObdevikTypeEnum.AREA_A ? "AREAS" : type_.ToString();
             foreach (CheckBox cb in groupBox2.Controls.OfType<CheckBox>())
             {
-                if (cb.Name.EndsWith("CAD") && cb.Name.StartsWith("chkDist") && (cb.Tag.ToString() == type_.ToString()))
+                if (cb.Name.EndsWith("CAD") && cb.Name.StartsWith("chkDist") && (cb.Tag.ToString() == tag))
                     return (cb.Enabled && cb.Checked);
             }
             return false;
@@ -406,11 +405,10 @@ namespace KtimaDGM.UI
         public double GetCoordsDistWidth(Obdevik.ObdevikTypeEnum obdevikType)
         {
             var type_ = obdevikType == Obdevik.ObdevikTypeEnum.AREA_D ? Obdevik.ObdevikTypeEnum.AREA_A : obdevikType;
-            if (type_ == Obdevik.ObdevikTypeEnum.AREA_A || type_ == Obdevik.ObdevikTypeEnum.AREA_D)
-                type_ = Obdevik.ObdevikTypeEnum.PST_KAEK;
+            var tag = type_ == Obdevik.ObdevikTypeEnum.AREA_A ? "AREAS" : type_.ToString();
             foreach (CheckBox cb in groupBox2.Controls.OfType<CheckBox>())
             {
-                if (cb.GetType() == typeof(CheckBox) && !cb.Name.EndsWith("CAD") && cb.Name.StartsWith("chkDist") && (cb.Tag.ToString() == type_.ToString()))
+                if (cb.GetType() == typeof(CheckBox) && !cb.Name.EndsWith("CAD") && cb.Name.StartsWith("chkDist") && (cb.Tag.ToString() == tag))
                 {
                     if (cb.Enabled && cb.Checked)
                         return Convert.ToDouble(txtDistWidth.Text) * DwgScale;

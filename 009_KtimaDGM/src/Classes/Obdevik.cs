@@ -300,7 +300,7 @@ namespace KtimaDGM.Classes
             var lineOfPoints = new List<Point>();
             for (var x = 0; x < ring.NumPoints; x++)
             {
-                ring.Coordinates[x].Z = 0;
+                if (ring.Coordinates[x] is CoordinateZ) ring.Coordinates[x].Z = 0;
                 var p = all.GetPoint(ring.Coordinates[x], toler);
                 if (p == null) break;
                 var k = new Point(p);
