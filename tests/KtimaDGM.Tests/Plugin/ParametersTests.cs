@@ -107,21 +107,23 @@ namespace KtimaDGM.Tests.Plugin
         {
             var a = Parcel("POLYGON ((0 0, 0 10, 10 10, 10 0, 0 0))", Obdevik.ObdevikTypeEnum.PST_KAEK, "A");
             var b = Parcel("POLYGON ((10 0, 10 10, 20 10, 20 0, 10 0))", Obdevik.ObdevikTypeEnum.PST_KAEK, "B");
+            var c = Parcel("POLYGON ((30 0, 30 10, 40 10, 40 0, 30 0))", Obdevik.ObdevikTypeEnum.BLD, "C");
             var types = new SortedDictionary<Obdevik.ObdevikTypeEnum, ObdevikLabeler.PointNameType>
             {
                 [Obdevik.ObdevikTypeEnum.PST_KAEK] = new ObdevikLabeler.PointNameType { Type = ObdevikLabeler.PointNameTypeEnum.Number, Prefix = "Π" },
+                [Obdevik.ObdevikTypeEnum.BLD] = new ObdevikLabeler.PointNameType { Type = ObdevikLabeler.PointNameTypeEnum.Alpha, Prefix = "" },
             };
             var points = new List<KtimaDGM.Geometries.Point>();
 
-            var named = ObdevikLabeler.GetObdevikWithNamedPoints(0.001, new List<Obdevik> { a, b }, types, DirectionEnum.CW, 1.0, 0.5, points);
+            var named = ObdevikLabeler.GetObdevikWithNamedPoints(0.001, new List<Obdevik> { a, b, c }, types, DirectionEnum.CW, 1.0, 0.5, points);
 
             Assert.Equal("Π1, Π2, Π3, Π4, Π1", named[0].NamedVertices);
-            Assert.Equal(6, points.Count);
-            Assert.Equal(new[] { "Π1", "Π2", "Π3", "Π4", "Π5", "Π6" }, points.Select(x => x.Label.Text).OrderBy(x => x));
+            Assert.Equal(new[] { "Π1", "Π2", "Π3", "Π4", "Π5", "Π6" }, points.Where(x => x.X <= 20).Select(x => x.Label.Text).OrderBy(x => x));
+            Assert.Equal("Α, Β, Γ, Δ, Α", named[2].NamedVertices);
             var shared = named[1].ListOfNamedPoints.Where(p => p.X == 10).Select(p => p.Label.Text).Distinct().OrderBy(x => x);
             Assert.Equal(named[0].ListOfNamedPoints.Where(p => p.X == 10).Select(p => p.Label.Text).Distinct().OrderBy(x => x), shared);
             Assert.Equal("Π1,...,Π4, Π1", named[0].ZippedNamedVertices(((Polygon)named[0].Poly).Shell, 0.001));
-            Assert.All(points, p => Assert.Equal(PointLayerEnum.σημείο_PST_KAEK, p.PointLayer));
+            Assert.All(named[0].ListOfNamedPoints, p => Assert.Equal(PointLayerEnum.σημείο_PST_KAEK, p.PointLayer));
         }
 
         [Fact]
