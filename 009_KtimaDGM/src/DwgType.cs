@@ -134,7 +134,7 @@ namespace KtimaDGM
 
             errors.AddRange(faults.Select(x => new Error(x.Message, Marks(x.Marks))));
 
-            if (atKtima && GeotemsPst.Any())
+            if (atKtima && GeotemsPst.Any() && GeotemsFinal.Any())
             {
                 var parcels = UnaryUnionOp.Union(GeotemsPst.Where(x => x.Code != Hole).Select(x => x.Poly).ToList());
                 var final = UnaryUnionOp.Union(GeotemsFinal.Select(x => x.Poly).ToList()) ?? Active.LowGeometryFactory.CreatePolygon();
