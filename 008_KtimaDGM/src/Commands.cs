@@ -929,7 +929,7 @@ namespace KtimaDGM
 
                     frmAreasPanel frm = new frmAreasPanel(dwgtype.GeotemsPst.Where(x => x.Code != "ΤΡΥΠΑ").ToList(), dwgtype.GeotemsFinal.Where(x => x.Code != "ΤΡΥΠΑ").ToList(), toler);
 
-                    frm.Show();
+                    Application.ShowModelessDialog(frm);
                     return;
                 }
             }
