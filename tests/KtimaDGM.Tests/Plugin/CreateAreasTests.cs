@@ -1,5 +1,6 @@
 using System.Collections.Generic;
 using System.Linq;
+using System.Reflection;
 using Gssoft.Gscad.ApplicationServices;
 using Gssoft.Gscad.DatabaseServices;
 using KtimaDGM.Classes;
@@ -72,6 +73,24 @@ namespace KtimaDGM.Tests.Plugin
                 new List<Obdevik> { Parcel("1", 0, 12, true), Parcel("2", 12, 20, true) }, "TypeD");
 
             Assert.Equal(new[] { "AREA_D", "AREA_D-labels" }, drawn.Select(x => x.Layer));
+        }
+
+        // Our parcels 2 and 4 lose three strips and gain one; read back as the diagram's layers, the command's sort
+        // (geotemsLstWithAreas) puts them in the order of their numbers, each number on the part computed for it.
+        [Fact]
+        public void TheDrawnPartsComeBackInTheOrderOfTheirNumbers()
+        {
+            RunPanel(new List<Obdevik> { Parcel("1", 0, 10), Parcel("2", 10, 20, true), Parcel("3", 20, 30), Parcel("4", 30, 40, true), Parcel("5", 40, 50) },
+                new List<Obdevik> { Parcel("1", 0, 12), Parcel("2", 12, 17, true), Parcel("3", 17, 34), Parcel("4", 34, 48, true), Parcel("5", 48, 50) });
+            var commands = new Commands();
+            typeof(Commands).GetField("dwgtype", BindingFlags.NonPublic | BindingFlags.Instance)
+                .SetValue(commands, new DwgType(TopoTypeEnum.dgmDiorthosi, Commands.GetKthmClasses()));
+
+            var sorted = (List<Obdevik>)typeof(Commands).GetMethod("geotemsLstWithAreas", BindingFlags.NonPublic | BindingFlags.Instance)
+                .Invoke(commands, new object[] { new List<Obdevik>(), null, TopoTypeEnum.dgmDiorthosi });
+
+            Assert.Equal(new[] { ("ΤΜΗΜΑ Α1", 20d), ("ΤΜΗΜΑ Α2", 30d), ("ΤΜΗΜΑ Α3", 40d), ("ΤΜΗΜΑ Δ1", 80d) },
+                sorted.Select(x => (x.Code, System.Math.Round(x.Area, 6))));
         }
     }
 }
