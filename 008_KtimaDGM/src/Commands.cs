@@ -1385,15 +1385,7 @@ namespace KtimaDGM
                         .Select(so => acTrans.GetObject(so.ObjectId, OpenMode.ForRead))
                         .Cast<Entity>().Select(e => toGeom.GetGeometry(e)).ToList())
                 {
-                    FeatureDataRow dr = dt.NewRow();
-
-
-                    if (ig.Coordinates[0] == ig.Coordinates[ig.Coordinates.Count() - 1]) //check if it is polygon
-                    {
-                        dr.Geometry = toGeom.GeometryFactory.CreatePolygon(ig.Coordinates);
-                    }
-                    else dr.Geometry = ig;
-                    dt.AddRow(dr);//add the geometry to the shape file
+                    dt.AddRow(NewShapeFileRow(dt, toGeom, ig));//add the geometry to the shape file
                 }
 
 
@@ -1418,6 +1410,22 @@ namespace KtimaDGM
                 acTrans.Commit();
             }
 
+        }
+
+        /// <summary>
+        /// A row of KTM_CreateShapefile's table: a closed curve as a polygon, anything else as it is
+        /// </summary>
+        internal static FeatureDataRow NewShapeFileRow(FeatureDataTable dt, DwgToGeom toGeom, IGeometry ig)
+        {
+            FeatureDataRow dr = dt.NewRow();
+
+
+            if (ig.OgcGeometryType != OgcGeometryType.Point && ig.Coordinates[0] == ig.Coordinates[ig.Coordinates.Count() - 1]) //check if it is polygon
+            {
+                dr.Geometry = toGeom.GeometryFactory.CreatePolygon(ig.Coordinates);
+            }
+            else dr.Geometry = ig;
+            return dr;
         }
 
 

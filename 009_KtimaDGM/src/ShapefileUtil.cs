@@ -77,7 +77,23 @@ namespace KtimaDGM
         /// </summary>
         public static void ReadFromShapeFile()
         {
-            throw new NotImplementedException("KTM_ReadFromShapefile");
+            OpenFileDialog openFileDialog = new OpenFileDialog() { Filter = "*.shp|*.shp" };
+            if (openFileDialog.ShowDialog() != DialogResult.OK) return;
+            string file = openFileDialog.FileName;
+
+            var parameters = GetParameters(file);
+            if (parameters == null)
+            {
+                Active.Editor.WriteMessage("\nΤο Shapefile δεν περιέχει κανένα αντικείμενο");
+                return;
+            }
+
+            if (!GetReadOptions(parameters, parameters.ShpType == ShapeGeometryTypeEnum.Polygon, out ReadOptions options, out PromptStatus promptStat, out NetTopologySuite.Geometries.Polygon geomPolygon, out bool cropOut, out bool createHatch))
+                return;
+
+            var entities = ReadFromShapefile(file, options, promptStat, cropOut, createHatch, geomPolygon);
+            Active.AppendEntities(entities);
+            Active.Editor.WriteMessage("\nΣχεδιάστηκαν {0} οντότητες", entities.Count);
         }
 
         /// <summary>
@@ -85,7 +101,219 @@ namespace KtimaDGM
         /// </summary>
         public static void ReadFromJson()
         {
-            throw new NotImplementedException("KTM_ReadFromJson");
+            OpenFileDialog openFileDialog = new OpenFileDialog() { Filter = "*.geojson;*.json|*.geojson;*.json" };
+            if (openFileDialog.ShowDialog() != DialogResult.OK) return;
+
+            var table = ReadJsonFeatures(openFileDialog.FileName);
+            if (table.Count == 0)
+            {
+                Active.Editor.WriteMessage("\nΤο αρχείο δεν περιέχει κανένα αντικείμενο");
+                return;
+            }
+
+            // GeoJSON text is UTF-8, so no codepage is asked
+            var parameters = new ParametersOptions { Cpg = Encoding.UTF8.WebName, Layers = Active.ListofAllLayers() };
+            foreach (DataColumn dc in table.Columns)
+            {
+                if (IsNumeric(dc))
+                {
+                    parameters.NumericColumnNames.Add(dc.ColumnName);
+                }
+                parameters.ColumnNames.Add(dc.ColumnName);
+            }
+            var types = table.Cast<FeatureDataRow>().Select(x => x.Geometry.OgcGeometryType).ToList();
+            var hasPolygons = types.Any(x => x == OgcGeometryType.Polygon || x == OgcGeometryType.MultiPolygon);
+            if (types.Any(x => x == OgcGeometryType.Point || x == OgcGeometryType.MultiPoint))
+                parameters.ShpType = ShapeGeometryTypeEnum.Point;
+            else if (hasPolygons)
+                parameters.ShpType = ShapeGeometryTypeEnum.Polygon;
+            else
+                parameters.ShpType = ShapeGeometryTypeEnum.Line;
+
+            if (!GetReadOptions(parameters, hasPolygons, out ReadOptions options, out PromptStatus promptStat, out NetTopologySuite.Geometries.Polygon geomPolygon, out bool cropOut, out bool createHatch))
+                return;
+
+            var entities = ReadFeatures(table, options, promptStat, cropOut, createHatch, geomPolygon);
+            Active.AppendEntities(entities);
+            Active.Editor.WriteMessage("\nΣχεδιάστηκαν {0} οντότητες", entities.Count);
+        }
+
+        /// <summary>
+        /// The features of a GeoJSON file as a table: a column for each property name, a row with its geometry for each feature.
+        /// </summary>
+        internal static FeatureDataTable ReadJsonFeatures(string file)
+        {
+            NetTopologySuite.Features.FeatureCollection features;
+            using (var reader = new Newtonsoft.Json.JsonTextReader(new StreamReader(file)))
+            {
+                features = GeoJsonSerializer.Create().Deserialize<NetTopologySuite.Features.FeatureCollection>(reader);
+            }
+
+            var table = new FeatureDataTable { TableName = Path.GetFileNameWithoutExtension(file) };
+            foreach (var feature in features.Where(x => x.Attributes != null))
+            {
+                foreach (var name in feature.Attributes.GetNames().Where(x => !table.Columns.Contains(x)))
+                {
+                    var value = feature.Attributes[name];
+                    var type = value is bool ? typeof(bool) : value is string || value == null || !(value is IConvertible) ? typeof(string) : typeof(double);
+                    table.Columns.Add(name, type);
+                }
+            }
+
+            foreach (var feature in features.Where(x => x.Geometry != null))
+            {
+                var row = table.NewRow();
+                row.Geometry = feature.Geometry;
+                foreach (var name in feature.Attributes?.GetNames() ?? new string[0])
+                {
+                    var value = feature.Attributes[name];
+                    row[name] = value == null ? DBNull.Value : table.Columns[name].DataType == typeof(string) ? value.ToString() : value;
+                }
+                table.AddRow(row);
+            }
+
+            return table;
+        }
+
+        /// <summary>
+        /// Asks through the editor how to read the features: their layer (from a column or a drawing layer), their
+        /// centroid mark (and its layer when there are polygons), elevation, codepage (when the file names none),
+        /// an optional crop polygon and a hatch. False when the user cancels.
+        /// </summary>
+        private static bool GetReadOptions(ParametersOptions parameters, bool hasPolygons, out ReadOptions options, out PromptStatus promptStat, out NetTopologySuite.Geometries.Polygon geomPolygon, out bool cropOut, out bool createHatch)
+        {
+            options = new ReadOptions();
+            promptStat = PromptStatus.None;
+            geomPolygon = null;
+            cropOut = false;
+            createHatch = false;
+
+            var layerFrom = GetKeyword("\nLayer των οντοτήτων από στήλη του αρχείου ή layer του σχεδίου", "Layer", "Column", "Layer");
+            if (layerFrom == null) return false;
+            if (layerFrom == "Column")
+            {
+                options.LayerToChoose.ShpLayer = GetKeyword("\nΣτήλη με το layer", null, parameters.ColumnNames.ToArray());
+                if (options.LayerToChoose.ShpLayer == null) return false;
+            }
+            else
+            {
+                options.LayerToChoose.DwgLayer = GetLayer("\nLayer του σχεδίου", parameters.Layers);
+                if (options.LayerToChoose.DwgLayer == null) return false;
+            }
+
+            // the points of a point file are drawn as their centroid mark, so it can't be None
+            options.CentroidOption.CentroidType = CentroidTypeEnum.None;
+            if (parameters.ShpType != ShapeGeometryTypeEnum.Line)
+            {
+                var types = parameters.ShpType == ShapeGeometryTypeEnum.Point
+                    ? new[] { CentroidTypeEnum.Point.ToString(), CentroidTypeEnum.Text.ToString() }
+                    : new[] { CentroidTypeEnum.None.ToString(), CentroidTypeEnum.Text.ToString(), CentroidTypeEnum.Point.ToString() };
+                var centroid = GetKeyword("\nΚεντροειδές", types[0], types);
+                if (centroid == null) return false;
+                options.CentroidOption.CentroidType = (CentroidTypeEnum)Enum.Parse(typeof(CentroidTypeEnum), centroid);
+            }
+
+            if (options.CentroidOption.CentroidType == CentroidTypeEnum.Text)
+            {
+                options.CentroidOption.CentroidTextField = GetKeyword("\nΣτήλη του κειμένου", null, parameters.ColumnNames.ToArray());
+                if (options.CentroidOption.CentroidTextField == null) return false;
+
+                var heightOpts = new PromptDoubleOptions("\nΎψος κειμένου") { AllowNegative = false, AllowZero = false, DefaultValue = 1 };
+                var height = Active.Editor.GetDouble(heightOpts);
+                if (height.Status != PromptStatus.OK) return false;
+                options.CentroidOption.TextHeight = height.Value;
+            }
+
+            if (options.CentroidOption.CentroidType != CentroidTypeEnum.None && hasPolygons)
+            {
+                options.CentroidOption.Layer = GetLayer("\nLayer των κεντροειδών", parameters.Layers);
+                if (options.CentroidOption.Layer == null) return false;
+            }
+
+            var elevOpts = new PromptDoubleOptions("\nΥψόμετρο ή στήλη υψομέτρου") { DefaultValue = 0 };
+            foreach (var column in parameters.NumericColumnNames)
+            {
+                elevOpts.Keywords.Add(column);
+            }
+            var elev = Active.Editor.GetDouble(elevOpts);
+            if (elev.Status == PromptStatus.Keyword)
+                options.ElevationOption.ElevationFromShp = elev.StringResult;
+            else if (elev.Status == PromptStatus.OK)
+                options.ElevationOption.DefaultElevation = elev.Value;
+            else return false;
+
+            if (string.IsNullOrEmpty(parameters.Cpg))
+            {
+                var encodings = GetEncodings();
+                do
+                {
+                    var cp = Active.Editor.GetString(new PromptStringOptions("\nCodepage του αρχείου (Enter: του .dbf)"));
+                    if (cp.Status != PromptStatus.OK) return false;
+                    options.Codepage = cp.StringResult;
+                } while (!string.IsNullOrEmpty(options.Codepage) && !encodings.Contains(options.Codepage));
+            }
+
+            var cropOpts = new PromptEntityOptions("\nΕπιλέξτε κλειστή Polyline για αποκοπή <όλο το αρχείο>") { AllowNone = true };
+            cropOpts.SetRejectMessage("\nΗ οντότητα που επιλέξατε δεν είναι Polyline");
+            cropOpts.AddAllowedClass(typeof(Polyline), true);
+            while (geomPolygon == null)
+            {
+                var per = Active.Editor.GetEntity(cropOpts);
+                promptStat = per.Status;
+                if (per.Status == PromptStatus.None) break;
+                if (per.Status != PromptStatus.OK) return false;
+
+                using (Transaction t = Active.Database.TransactionManager.StartTransaction())
+                {
+                    var pl = (Polyline)t.GetObject(per.ObjectId, OpenMode.ForRead);
+                    if (pl.Closed || pl.StartPoint == pl.EndPoint)
+                        geomPolygon = GetPolygon(pl);
+                    else
+                        Active.Editor.WriteMessage("\nΗ Polyline δεν είναι κλειστή");
+                }
+            }
+            if (geomPolygon != null)
+            {
+                var crop = GetKeyword("\nΑποκοπή των οντοτήτων στο όριο", "No", "Yes", "No");
+                if (crop == null) return false;
+                cropOut = crop == "Yes";
+            }
+
+            if (hasPolygons)
+            {
+                var hatch = GetKeyword("\nΔημιουργία hatch", "No", "Yes", "No");
+                if (hatch == null) return false;
+                createHatch = hatch == "Yes";
+            }
+
+            return true;
+        }
+
+        private static string GetKeyword(string message, string defaultKeyword, params string[] keywords)
+        {
+            var opts = new PromptKeywordOptions(message);
+            foreach (var keyword in keywords)
+            {
+                opts.Keywords.Add(keyword);
+            }
+            opts.Keywords.Default = defaultKeyword;
+            var res = Active.Editor.GetKeywords(opts);
+            return res.Status == PromptStatus.OK ? res.StringResult : null;
+        }
+
+        /// <summary>
+        /// Asks a layer name (Enter: 0); a name the drawing lacks becomes a new layer.
+        /// </summary>
+        private static string GetLayer(string message, List<string> layers)
+        {
+            var res = Active.Editor.GetString(new PromptStringOptions(message) { AllowSpaces = true, DefaultValue = "0", UseDefaultValue = true });
+            if (res.Status != PromptStatus.OK) return null;
+            if (!layers.Contains(res.StringResult))
+            {
+                Active.CreateLayer(res.StringResult);
+                layers.Add(res.StringResult);
+            }
+            return res.StringResult;
         }
 
         public static ParametersOptions GetParameters(string file)
@@ -153,9 +381,19 @@ namespace KtimaDGM
             
             var dataSet = ExecuteQueryShp(shp).dataSet;
 
-            for (int i = 0; i < dataSet.Tables[0].Rows.Count; i++)
+            return ReadFeatures(dataSet.Tables[0], options, promptStat, cropOut, createHatch, geomPolygon);
+        }
+
+        /// <summary>
+        /// The entities of a table's features, read with the options (the shapefile's and the GeoJSON file's alike).
+        /// </summary>
+        private static List<Entity> ReadFeatures(FeatureDataTable table, ReadOptions options, PromptStatus promptStat, bool cropOut, bool createHatch, NetTopologySuite.Geometries.Polygon geomPolygon)
+        {
+            var entities = new List<Entity>();
+
+            for (int i = 0; i < table.Rows.Count; i++)
             {
-                var ft = (FeatureDataRow)dataSet.Tables[0].Rows[i];
+                var ft = (FeatureDataRow)table.Rows[i];
                 string layer;
 
                 if (!string.IsNullOrEmpty(options.LayerToChoose.ShpLayer))
@@ -330,7 +568,7 @@ namespace KtimaDGM
             switch (options.CentroidOption.CentroidType)
             {
                 case CentroidTypeEnum.Point:
-                    ent = new DBPoint(p);
+                    ent = new DBPoint(p) { Layer = layer };
                     break;
                 case CentroidTypeEnum.Text:
                     ent = new DBText
@@ -415,7 +653,7 @@ namespace KtimaDGM
                     }
                 }
             }
-            else shp.Encoding = Encoding.GetEncoding(codepage);
+            else shp.Encoding = Encoding.GetEncoding(shp.CodepageFromCpg());
 
             return shp;
         }

@@ -90,8 +90,8 @@ namespace Sydevex.Maps.Extensions
                     }
                 }
 
-                // Create the geometry and set the feature geometry.
-                Geometry geom = Geometry.CreateFromWkt(table[i].Geometry.AsText());
+                // Create the geometry and set the feature geometry (2D WKT: a Z that is NaN, as on arc points, fails in OGR).
+                Geometry geom = Geometry.CreateFromWkt(new NetTopologySuite.IO.WKTWriter(2).Write(table[i].Geometry));
                 f.SetGeometry(geom);
 
                 // Add the feature to the layer.
