@@ -387,7 +387,7 @@ namespace KtimaDGM
         /// <summary>
         /// The entities of a table's features, read with the options (the shapefile's and the GeoJSON file's alike).
         /// </summary>
-        private static List<Entity> ReadFeatures(FeatureDataTable table, ReadOptions options, PromptStatus promptStat, bool cropOut, bool createHatch, NetTopologySuite.Geometries.Polygon geomPolygon)
+        internal static List<Entity> ReadFeatures(FeatureDataTable table, ReadOptions options, PromptStatus promptStat, bool cropOut, bool createHatch, NetTopologySuite.Geometries.Polygon geomPolygon)
         {
             var entities = new List<Entity>();
 
