@@ -675,8 +675,6 @@ namespace KtimaDGM
             {
 
                 bool IsAtKtima = true;
-                List<Obdevik> Geotems = new List<Obdevik>();
-                List<Obdevik> geotemsToExamine = new List<Obdevik>();
 
                 if (CheckErrorPhase2(lst, TopoTypeEnum.dgmDiorthosi, IsAtKtima, tolerType, new List<string>
                 {
@@ -701,178 +699,189 @@ namespace KtimaDGM
                     var computeDgm = new frmComputeDgm();
                     if (computeDgm.ShowDialog() != DialogResult.OK) { return; }
 
-                    using (Transaction acTrans = Active.Database.TransactionManager.StartTransaction())
+                    DrawDgmFromPst(dwgtype, computeDgm, help);
+                }
+            }
+        }
+
+        /// <summary>
+        /// KTM_ComputeDgmFromPst after its dialog: the final parcels from the cadastre's parcels, redrawn on PST_KAEK and
+        /// DGM_PROP_FINAL; parcels without a solution on DGM_PROP_FINAL-TO_EXAMINE.
+        /// </summary>
+        internal void DrawDgmFromPst(DwgType dwgtype, frmComputeDgm computeDgm, HelpingTools help)
+        {
+            List<Obdevik> Geotems = new List<Obdevik>();
+            List<Obdevik> geotemsToExamine = new List<Obdevik>();
+            using (Transaction acTrans = Active.Database.TransactionManager.StartTransaction())
+            {
+                List<IGeometry> txt = dwgtype.pst.TxtGeometries;
+
+                //new dgm
+                (var geotemsModFromDgmFinal, var geotemsToExamineFromDgmFinal) = help.ComputeDgmPropFinalFromPST(dwgtype.GeotemsPst, dwgtype.GeotemsFinal, txt);
+                Geotems.AddRange(dwgtype.GeotemsFinal);
+                Geotems.AddRange(geotemsModFromDgmFinal);
+                geotemsToExamine = geotemsToExamineFromDgmFinal;
+
+                List<IGeometry> allPlines = Geotems.Select(x => x.Poly).ToList();
+
+                List<IPoint> allCentroidsWithPoliticalData = Geotems.Select(x => {
+
+                    var point = new NetTopologySuite.Geometries.Point(x.Poly.InteriorPoint.Coordinate) { UserData = x };
+
+                    return point; }).Cast<IPoint>().ToList();
+
+                var topoPolyFromAllPlines = new PolygonTopology(CleanupOperations.CleanUp(allPlines, toler, toler), allCentroidsWithPoliticalData, -1);
+
+                var foundPolys = CleanupOperations.NodeGeometries
+                    (dwgtype.GeotemsPst.Select(x => x.Poly), topoPolyFromAllPlines.ValidPolygons, toler);
+
+                List<IPoint> centroidPstChanged = new List<IPoint>();
+
+                //labels of the pst kaek polygons found
+                List<Entity> labelsToErase = new List<Entity>();
+
+                foreach (var text in txt)
+                {
+                    if (foundPolys.Any(x => x.Contains(text)))
                     {
-                        List<IGeometry> txt = dwgtype.pst.TxtGeometries;
-
-                        //new dgm
-                        (var geotemsModFromDgmFinal, var geotemsToExamineFromDgmFinal) = help.ComputeDgmPropFinalFromPST(dwgtype.GeotemsPst, dwgtype.GeotemsFinal, txt);
-                        Geotems.AddRange(dwgtype.GeotemsFinal);
-                        Geotems.AddRange(geotemsModFromDgmFinal);
-                        geotemsToExamine = geotemsToExamineFromDgmFinal;
-
-                        List<IGeometry> allPlines = Geotems.Select(x => x.Poly).ToList();
-
-                        List<IPoint> allCentroidsWithPoliticalData = Geotems.Select(x => {
-
-                            var point = new NetTopologySuite.Geometries.Point(x.Poly.InteriorPoint.Coordinate) { UserData = x };
-
-                            return point; }).Cast<IPoint>().ToList();
-
-                        var topoPolyFromAllPlines = new PolygonTopology(CleanupOperations.CleanUp(allPlines, toler, toler), allCentroidsWithPoliticalData, -1);
-
-                        var foundPolys = CleanupOperations.NodeGeometries
-                            (dwgtype.GeotemsPst.Select(x => x.Poly), topoPolyFromAllPlines.ValidPolygons, toler);
-
-                        List<IPoint> centroidPstChanged = new List<IPoint>();
-
-                        //labels of the pst kaek polygons found
-                        List<Entity> labelsToErase = new List<Entity>();
-
-                        foreach (var text in txt)
+                        labelsToErase.Add(new DBText
                         {
-                            if (foundPolys.Any(x => x.Contains(text)))
-                            {
-                                labelsToErase.Add(new DBText
-                                {
-                                    TextString = DwgType.ReadText(text),
-                                    Position = new Point3d(text.Coordinate.X, text.Coordinate.Y, 0),
-                                    Height = computeDgm.ReturnTxtHeight,
-                                    Layer = "PST_KAEK",
+                            TextString = DwgType.ReadText(text),
+                            Position = new Point3d(text.Coordinate.X, text.Coordinate.Y, 0),
+                            Height = computeDgm.ReturnTxtHeight,
+                            Layer = "PST_KAEK",
 
-                                });
-                            }
-                        }
-
-                        Active.CreateLayer("DGM_PROP_FINAL", null, LineWeight.ByLineWeightDefault);
-
-                        List<Obdevik> geotemsPstToDelete = new List<Obdevik>();
-
-                        help.EraseObjectByLayer("DGM_PROP_FINAL");
-                        help.EraseObjectByLayer("PST_KAEK");
-
-                        //labels that are going to be redrawn
-                        List<Entity> labelsToAdd = new List<Entity>();
-
-                        foreach (var topoPoly in foundPolys)
-                        {
-                            if (computeDgm.ReturnIfDelete)
-                            {
-                                geotemsPstToDelete.AddRange(dwgtype.GeotemsPst.Where
-                                    (x => x.Poly.Equals(topoPoly)));
-                            }
-                        }
-
-                        foreach (var item in labelsToErase.Distinct())
-                        {
-                            var txtGeom =
-                                  Active.LowGeometryFactory.CreatePoint(new Coordinate
-                                  {
-                                      X = ((DBText)item).Position.X,
-                                      Y = ((DBText)item).Position.Y
-                                  });
-
-                            if (!geotemsPstToDelete.Any(x => x.Poly.Contains(txtGeom)))
-                            {
-                                labelsToAdd.Add(item);
-                            }
-                        }
-
-                        foreach (var label in labelsToAdd.Distinct())
-                        {
-                            Active.AppendEntity(label);
-                        }
-
-                        var geotemsToExamineComplement = dwgtype.GeotemsPst.Where(x => !geotemsPstToDelete.Any(y => y.Poly.Equals(x.Poly))).ToList().Select(k => k.Poly);
-
-                        centroidPstChanged = dwgtype.GeotemsPst.Where(x => !geotemsPstToDelete.Any(y => y.Poly.Equals(x.Poly))).ToList().Select(x => new NetTopologySuite.Geometries.Point(x.Poly.InteriorPoint.Coordinate) { UserData = x }).Cast<IPoint>().ToList();
-
-                        var pstDgmStill = new PolygonTopology(CleanupOperations.CleanUp(geotemsToExamineComplement, toler, toler), centroidPstChanged, -1);
-
-                        //redraw the pst kaek polygons that remain
-                        foreach (var geot in pstDgmStill.ValidPolygons)
-                        {
-                            if (foundPolys.Any(x => !x.Equals(geot)))
-                            {
-                                Entity pstPolyline = Active.LowReverseConverter.GetEntity("AcDbPolyline", geot.ExteriorRing);
-                                pstPolyline.Layer = "PST_KAEK";
-                                IPoint pstCentroid = centroidPstChanged.FirstOrDefault(x => geot.Contains(x));
-                                if (pstCentroid != null)
-                                {
-                                    Active.AppendEntity(pstPolyline);
-                                }
-                            }
-                        }
-
-                        foreach (var hole in pstDgmStill.PolygonsMissingCentroid)
-                        {
-                            Entity holePolyline = Active.LowReverseConverter.GetEntity("AcDbPolyline", hole.ExteriorRing);
-                            holePolyline.Layer = "PST_KAEK";
-                            DBText holeText = new DBText
-                            {
-                                TextString = "ΤΡΥΠΑ",
-                                Position = new Point3d(hole.Centroid.InteriorPoint.X, hole.Centroid.Y, 0),
-                                Height = computeDgm.ReturnTxtHeight,
-                                Layer = "PST_KAEK"
-                            };
-                            Active.AppendEntity(holePolyline);
-                            Active.AppendEntity(holeText);
-                        }
-
-                        //polygons that contain a redrawn label
-                        List<IGeometry> dgmPolys = new List<IGeometry>();
-                        foreach (var poly in topoPolyFromAllPlines.ValidPolygons)
-                        {
-                            if (labelsToAdd.Any(x => Active.LowGeometryFactory.CreatePoint(new Coordinate
-                            {
-                                X = ((DBText)x).Position.X,
-                                Y = ((DBText)x).Position.Y
-                            }).Within(poly)))
-                            {
-                                dgmPolys.Add(poly);
-                            }
-                        }
-
-                        List<IPoint> dgmCentroids = dgmPolys.Select(x => new NetTopologySuite.Geometries.Point(x.InteriorPoint.Coordinate) { UserData = x }).Cast<IPoint>().ToList();
-
-                        var dgmTopology = new PolygonTopology(CleanupOperations.CleanUp(dgmPolys, toler, toler), dgmCentroids, -1);
-
-                        CleanupOperations.NodeGeometries(pstDgmStill.ValidPolygons, dgmTopology.ValidPolygons, toler);
-
-                        foreach (var poly in dgmTopology.ValidPolygons.Distinct())
-                        {
-                            if (labelsToAdd.Any(x => Active.LowGeometryFactory.CreatePoint(new Coordinate
-                            {
-                                X = ((DBText)x).Position.X,
-                                Y = ((DBText)x).Position.Y
-                            }).Within(poly)))
-                            {
-                                Active.AppendEntities(Active.LowReverseConverter.GetEntities(poly.ExteriorRing), "DGM_PROP_FINAL");
-                            }
-                        }
-
-                        foreach (var hole in dgmTopology.PolygonsMissingCentroid)
-                        {
-                            Active.AppendEntities(Active.LowReverseConverter.GetEntities(hole.ExteriorRing), "DGM_PROP_FINAL");
-                        }
-
-                        //polygons without a solution
-                        if (geotemsToExamine.Any())
-                        {
-                            var examineLayer = new LayerWithColor { LayerName = "DGM_PROP_FINAL-TO_EXAMINE", LayerColor = 1 };
-                            Active.CreateLayer(examineLayer.LayerName, examineLayer.CadColor, LineWeight.ByLineWeightDefault);
-                            foreach (var obdevik in geotemsToExamine)
-                            {
-                                Active.AppendEntities(Active.LowReverseConverter.GetEntities(obdevik.Poly), examineLayer.LayerName);
-                            }
-                            Active.Editor.WriteMessage(string.Format("\nΔεν βρέθηκε λύση για {0} πολυγωνα που έχουν τοποθετηθεί στο Layer {1}",
-                                geotemsToExamine.Count, examineLayer.LayerName));
-                        }
-
-                        //commit transaction
-                        acTrans.Commit();
+                        });
                     }
                 }
+
+                Active.CreateLayer("DGM_PROP_FINAL", null, LineWeight.ByLineWeightDefault);
+
+                List<Obdevik> geotemsPstToDelete = new List<Obdevik>();
+
+                help.EraseObjectByLayer("DGM_PROP_FINAL");
+                help.EraseObjectByLayer("PST_KAEK");
+
+                //labels that are going to be redrawn
+                List<Entity> labelsToAdd = new List<Entity>();
+
+                foreach (var topoPoly in foundPolys)
+                {
+                    if (computeDgm.ReturnIfDelete)
+                    {
+                        geotemsPstToDelete.AddRange(dwgtype.GeotemsPst.Where
+                            (x => x.Poly.Equals(topoPoly)));
+                    }
+                }
+
+                foreach (var item in labelsToErase.Distinct())
+                {
+                    var txtGeom =
+                          Active.LowGeometryFactory.CreatePoint(new Coordinate
+                          {
+                              X = ((DBText)item).Position.X,
+                              Y = ((DBText)item).Position.Y
+                          });
+
+                    if (!geotemsPstToDelete.Any(x => x.Poly.Contains(txtGeom)))
+                    {
+                        labelsToAdd.Add(item);
+                    }
+                }
+
+                foreach (var label in labelsToAdd.Distinct())
+                {
+                    Active.AppendEntity(label);
+                }
+
+                var geotemsToExamineComplement = dwgtype.GeotemsPst.Where(x => !geotemsPstToDelete.Any(y => y.Poly.Equals(x.Poly))).ToList().Select(k => k.Poly);
+
+                centroidPstChanged = dwgtype.GeotemsPst.Where(x => !geotemsPstToDelete.Any(y => y.Poly.Equals(x.Poly))).ToList().Select(x => new NetTopologySuite.Geometries.Point(x.Poly.InteriorPoint.Coordinate) { UserData = x }).Cast<IPoint>().ToList();
+
+                var pstDgmStill = new PolygonTopology(CleanupOperations.CleanUp(geotemsToExamineComplement, toler, toler), centroidPstChanged, -1);
+
+                //redraw the pst kaek polygons that remain
+                foreach (var geot in pstDgmStill.ValidPolygons)
+                {
+                    if (!foundPolys.Any(x => x.Equals(geot)))
+                    {
+                        Entity pstPolyline = Active.LowReverseConverter.GetEntity("AcDbPolyline", geot.ExteriorRing);
+                        pstPolyline.Layer = "PST_KAEK";
+                        IPoint pstCentroid = centroidPstChanged.FirstOrDefault(x => geot.Contains(x));
+                        if (pstCentroid != null)
+                        {
+                            Active.AppendEntity(pstPolyline);
+                        }
+                    }
+                }
+
+                foreach (var hole in pstDgmStill.PolygonsMissingCentroid)
+                {
+                    Entity holePolyline = Active.LowReverseConverter.GetEntity("AcDbPolyline", hole.ExteriorRing);
+                    holePolyline.Layer = "PST_KAEK";
+                    DBText holeText = new DBText
+                    {
+                        TextString = "ΤΡΥΠΑ",
+                        Position = new Point3d(hole.InteriorPoint.X, hole.InteriorPoint.Y, 0),
+                        Height = computeDgm.ReturnTxtHeight,
+                        Layer = "PST_KAEK"
+                    };
+                    Active.AppendEntity(holePolyline);
+                    Active.AppendEntity(holeText);
+                }
+
+                //polygons that contain a redrawn label
+                List<IGeometry> dgmPolys = new List<IGeometry>();
+                foreach (var poly in topoPolyFromAllPlines.ValidPolygons)
+                {
+                    if (labelsToAdd.Any(x => Active.LowGeometryFactory.CreatePoint(new Coordinate
+                    {
+                        X = ((DBText)x).Position.X,
+                        Y = ((DBText)x).Position.Y
+                    }).Within(poly)))
+                    {
+                        dgmPolys.Add(poly);
+                    }
+                }
+
+                List<IPoint> dgmCentroids = dgmPolys.Select(x => new NetTopologySuite.Geometries.Point(x.InteriorPoint.Coordinate) { UserData = x }).Cast<IPoint>().ToList();
+
+                var dgmTopology = new PolygonTopology(CleanupOperations.CleanUp(dgmPolys, toler, toler), dgmCentroids, -1);
+
+                CleanupOperations.NodeGeometries(pstDgmStill.ValidPolygons, dgmTopology.ValidPolygons, toler);
+
+                foreach (var poly in dgmTopology.ValidPolygons.Distinct())
+                {
+                    if (labelsToAdd.Any(x => Active.LowGeometryFactory.CreatePoint(new Coordinate
+                    {
+                        X = ((DBText)x).Position.X,
+                        Y = ((DBText)x).Position.Y
+                    }).Within(poly)))
+                    {
+                        Active.AppendEntities(Active.LowReverseConverter.GetEntities(poly.ExteriorRing), "DGM_PROP_FINAL");
+                    }
+                }
+
+                foreach (var hole in dgmTopology.PolygonsMissingCentroid)
+                {
+                    Active.AppendEntities(Active.LowReverseConverter.GetEntities(hole.ExteriorRing), "DGM_PROP_FINAL");
+                }
+
+                //polygons without a solution
+                if (geotemsToExamine.Any())
+                {
+                    var examineLayer = new LayerWithColor { LayerName = "DGM_PROP_FINAL-TO_EXAMINE", LayerColor = 1 };
+                    Active.CreateLayer(examineLayer.LayerName, examineLayer.CadColor, LineWeight.ByLineWeightDefault);
+                    foreach (var obdevik in geotemsToExamine)
+                    {
+                        Active.AppendEntities(Active.LowReverseConverter.GetEntities(obdevik.Poly), examineLayer.LayerName);
+                    }
+                    Active.Editor.WriteMessage(string.Format("\nΔεν βρέθηκε λύση για {0} πολυγωνα που έχουν τοποθετηθεί στο Layer {1}",
+                        geotemsToExamine.Count, examineLayer.LayerName));
+                }
+
+                //commit transaction
+                acTrans.Commit();
             }
         }
 
