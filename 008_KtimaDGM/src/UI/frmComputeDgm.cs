@@ -92,7 +92,7 @@ namespace KtimaDGM.UI
             // 
             this.AcceptButton = this.btnOK;
             this.CancelButton = this.btnCancel;
-            this.ClientSize = new System.Drawing.Size(230, 112);
+            this.ClientSize = new System.Drawing.Size(360, 112);
             this.Controls.Add(this.lblTxtHeight);
             this.Controls.Add(this.txtTxtHeight);
             this.Controls.Add(this.chkDelete);

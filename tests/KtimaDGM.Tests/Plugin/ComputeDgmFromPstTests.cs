@@ -28,7 +28,7 @@ namespace KtimaDGM.Tests.Plugin
         static Geometry Box(double x0, double y0, double x1, double y1) => new GeometryFactory().ToGeometry(new Envelope(x0, x1, y0, y1));
 
         // PST_KAEK: A (0,0)-(10,10), B (10,0)-(20,10), C (20,0)-(30,10) labelled at their centres; the final parcels on
-        // DGM_PROP_FINAL. The parcels are read as Check reads them: each layer's polygons with the labels inside them.
+        // DGM_PROP_FINAL. The DwgType reads each layer's parcels with the labels inside them.
         static DwgType Diagram(params Polyline[] finals)
         {
             Application.DocumentManager.Add("");
@@ -38,21 +38,7 @@ namespace KtimaDGM.Tests.Plugin
                 Active.AppendEntities(new Entity[] { Rect(x, 0, x + 10, 10),
                     new DBText { TextString = code, Position = new Point3d(x + 5, 5, 0), Height = 1 } }, "PST_KAEK");
             Active.AppendEntities(finals, "DGM_PROP_FINAL");
-            var dwgtype = new DwgType(TopoTypeEnum.dgmDiorthosi, Commands.GetKthmClasses());
-            dwgtype.GeotemsPst = Parcels(dwgtype, "PST_KAEK", Obdevik.ObdevikTypeEnum.PST_KAEK);
-            dwgtype.GeotemsFinal = Parcels(dwgtype, "DGM_PROP_FINAL", Obdevik.ObdevikTypeEnum.DGM_PROP_FINAL);
-            return dwgtype;
-        }
-
-        static List<Obdevik> Parcels(DwgType dwgtype, string layer, Obdevik.ObdevikTypeEnum type)
-        {
-            var layerClass = dwgtype.Classes.First(x => x.Layers.SequenceEqual(new[] { layer }));
-            return layerClass.Geometries.Select(g => new Obdevik
-            {
-                Poly = g,
-                ObdevikType = type,
-                Codes = layerClass.TxtGeometries.Where(t => g.Contains(t)).Select(DwgType.ReadText).ToList()
-            }).ToList();
+            return new DwgType(TopoTypeEnum.dgmDiorthosi, Commands.GetKthmClasses());
         }
 
         static void Draw(DwgType dwgtype, bool delete)
