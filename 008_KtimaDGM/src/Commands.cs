@@ -411,27 +411,7 @@ namespace KtimaDGM
             string folderPathZip = folderPathParent + "\\Paradotea-Sign";
 
             // Attribute version number to future zip file
-            List<string> dgmFileNames = Directory.GetFiles(folderPathParent)
-                .Select(Path.GetFileNameWithoutExtension)
-                .Where(x => x.Length > 8)
-                .ToList();
-            dgmFileNames.AddRange(Directory.GetFiles(folderPathZip).Select(Path.GetFileNameWithoutExtension).ToList());
-            List<string> dgmFileLastNames = dgmFileNames.Where(x => Regex.Match(x.Substring(x.Length - 5), @"^_v\d\d\d$").Success).ToList();
-            String highestV = Path.GetFileNameWithoutExtension(pdfPath) + "_v000";
-            if (dgmFileLastNames.Count != 0)
-            {
-
-                highestV = dgmFileLastNames.OrderByDescending(i => int.Parse(i.Substring(i.Length - 3))).ToList().FirstOrDefault();
-
-
-            }
-            int floor = 0;
-            do
-            {
-                floor++;
-                highestV = highestV.Substring(0, highestV.Length - 3) + floor.ToString("000");
-            }
-            while (dgmFileLastNames.Any(x => x == highestV));
+            String highestV = NextVersionName(pdfPath, folderPathParent, folderPathZip);
 
             string newHashPdfPathZipAddedtemp = Path.Combine(Path.GetDirectoryName(pdfPath), Path.GetFileNameWithoutExtension(highestV));
 
@@ -525,7 +505,7 @@ namespace KtimaDGM
                         File.Copy(pdfPathOnTemp, Path.Combine(new string[] { destinationPath }));
                     }
                 }
-                else if (new KtimaDGM.Utils.PdfSign.FrmPdfSign(pdfStringsToSign).ShowDialog() == DialogResult.Cancel) { return; }
+                else { return; }
 
             }
             catch (System.Exception ex)
@@ -538,6 +518,36 @@ namespace KtimaDGM
 
             File.Delete(dxfPathOnCad);
 
+        }
+
+        /// <summary>
+        /// The name "&lt;pdf name&gt;_vNNN" of the next deliverable: one past the highest version found beside the pdf
+        /// and in the zip folder.
+        /// </summary>
+        internal static string NextVersionName(string pdfPath, string folderPathParent, string folderPathZip)
+        {
+            List<string> dgmFileNames = Directory.GetFiles(folderPathParent)
+                .Select(Path.GetFileNameWithoutExtension)
+                .Where(x => x.Length > 8)
+                .ToList();
+            dgmFileNames.AddRange(Directory.GetFiles(folderPathZip).Select(Path.GetFileNameWithoutExtension).ToList());
+            List<string> dgmFileLastNames = dgmFileNames.Where(x => Regex.Match(x, @"_v\d\d\d$").Success).ToList();
+            String highestV = Path.GetFileNameWithoutExtension(pdfPath) + "_v000";
+            if (dgmFileLastNames.Count != 0)
+            {
+
+                highestV = dgmFileLastNames.OrderByDescending(i => int.Parse(i.Substring(i.Length - 3))).ToList().FirstOrDefault();
+
+
+            }
+            int floor = 0;
+            do
+            {
+                floor++;
+                highestV = highestV.Substring(0, highestV.Length - 3) + floor.ToString("000");
+            }
+            while (dgmFileLastNames.Any(x => x == highestV));
+            return highestV;
         }
 
         #region getkaek

@@ -1,19 +1,21 @@
 // Stand-in for GemBox.Pdf (commercial, not served here): the members that KtimaDGM's GeoPdfSigner calls.
-// Signing is not done yet (KTM_CreateHash / KTM_SignAndZip hand it to a served PDF library).
+// The document is opened, signed and saved by PDFsharp 6.2.4 (PdfSharp.Pdf.Signatures): a field's Sign() marks it,
+// Save() writes the document with its CMS signature (SHA-256) over the whole file.
 using System;
 using System.IO;
+using System.Linq;
 using System.Security.Cryptography.X509Certificates;
 using GemBox.Pdf.Annotations;
 using GemBox.Pdf.Content;
 using GemBox.Pdf.Forms;
+using PdfSharp.Pdf.IO;
+using PdfSharp.Pdf.Signatures;
 
 namespace GemBox.Pdf
 {
     public static class ComponentInfo
     {
-        public static string License { get; private set; }
-
-        public static void SetLicense(string key) => License = key;
+        public static void SetLicense(string key) { }
     }
 
     public sealed class SaveOptions
@@ -36,32 +38,77 @@ namespace GemBox.Pdf
 
     public class PdfPage
     {
+        internal int Index { get; set; }
         public PdfMatrix Transform { get; set; }
         public PdfSize Size { get; set; }
     }
 
     public class PdfPages
     {
-        public PdfPage this[int index] => throw new NotImplementedException("KTM_CreateHash");
+        private readonly PdfSharp.Pdf.PdfDocument _document;
+
+        internal PdfPages(PdfSharp.Pdf.PdfDocument document) => _document = document;
+
+        // Size is the media box (unrotated page units, origin bottom left); M11 is the cosine of the page's rotation.
+        public PdfPage this[int index]
+        {
+            get
+            {
+                var page = _document.Pages[index];
+                var box = page.MediaBox;
+                return new PdfPage
+                {
+                    Index = index,
+                    Transform = new PdfMatrix { M11 = Math.Round(Math.Cos(page.Rotate * Math.PI / 180)) },
+                    Size = new PdfSize { Width = box.Width, Height = box.Height }
+                };
+            }
+        }
     }
 
     public class PdfDocument : IDisposable
     {
+        private readonly PdfSharp.Pdf.PdfDocument _document;
+
         public string FileName { get; private set; }
 
-        public PdfPages Pages { get; } = new PdfPages();
+        public PdfPages Pages { get; }
 
         public PdfForm Form { get; } = new PdfForm();
+
+        private PdfDocument(string path)
+        {
+            FileName = path;
+            _document = PdfReader.Open(path, PdfDocumentOpenMode.Modify);
+            Pages = new PdfPages(_document);
+        }
 
         public static PdfDocument Load(string path)
         {
             if (!File.Exists(path)) throw new FileNotFoundException(path);
-            return new PdfDocument { FileName = path };
+            return new PdfDocument(path);
         }
 
-        public void Save(string path, SaveOptions options) => throw new NotImplementedException("KTM_CreateHash");
+        public void Save(string path, SaveOptions options)
+        {
+            var signed = Form.Fields.Signatures.FirstOrDefault(f => f.Signer != null);
+            if (signed != null)
+            {
+                var digitalId = signed.Signer.DigitalId;
+                var signer = new PdfSharpDefaultSigner(digitalId.Certificate, PdfMessageDigestType.SHA256,
+                    signed.Signer.Timestamper == null ? null : new Uri(signed.Signer.Timestamper.Address));
+                var signatureOptions = new DigitalSignatureOptions
+                {
+                    PageIndex = signed.PageIndex,
+                    Rectangle = signed.Rectangle ?? new PdfSharp.Drawing.XRect(0, 0, 0, 0),
+                    AppearanceHandler = signed.Rectangle == null ? null : new SignatureAppearanceHandler(signed.Appearance, digitalId.Certificate)
+                };
+                DigitalSignatureHandler.ForDocument(_document, signer, signatureOptions);
+            }
+            _document.Save(path);
+        }
 
-        public void Dispose() { }
+        public void Dispose() => _document.Dispose();
     }
 }
 
@@ -96,10 +143,20 @@ namespace GemBox.Pdf.Forms
 
     public class PdfFields
     {
-        public PdfSignatureField AddSignature() => throw new NotImplementedException("KTM_CreateHash");
+        internal System.Collections.Generic.List<PdfSignatureField> Signatures { get; } = new System.Collections.Generic.List<PdfSignatureField>();
 
+        // An invisible signature field.
+        public PdfSignatureField AddSignature() => Add(new PdfSignatureField());
+
+        // A visible signature field on the page: (x, y) is its bottom left corner in page units.
         public PdfSignatureField AddSignature(PdfPage page, double x, double y, double width, double height) =>
-            throw new NotImplementedException("KTM_CreateHash");
+            Add(new PdfSignatureField { PageIndex = page.Index, Rectangle = new PdfSharp.Drawing.XRect(x, y, width, height) });
+
+        private PdfSignatureField Add(PdfSignatureField field)
+        {
+            Signatures.Add(field);
+            return field;
+        }
     }
 
     public class PdfSignatureAppearance
@@ -113,9 +170,14 @@ namespace GemBox.Pdf.Forms
 
     public class PdfSignatureField
     {
+        internal int PageIndex { get; set; }
+        internal PdfSharp.Drawing.XRect? Rectangle { get; set; }
+        internal Security.PdfSigner Signer { get; private set; }
+
         public PdfSignatureAppearance Appearance { get; } = new PdfSignatureAppearance();
 
-        public void Sign(Security.PdfSigner signer) => throw new NotImplementedException("KTM_CreateHash");
+        // The signature is computed when the document is saved.
+        public void Sign(Security.PdfSigner signer) => Signer = signer;
     }
 }
 
@@ -125,7 +187,8 @@ namespace GemBox.Pdf.Security
     {
         public X509Certificate2 Certificate { get; }
 
-        public PdfDigitalId(X509Certificate2 certificate) => Certificate = certificate;
+        public PdfDigitalId(X509Certificate2 certificate) =>
+            Certificate = certificate.HasPrivateKey ? certificate : MonoStoreKey.WithPrivateKey(certificate);
     }
 
     public class PdfTimestamper

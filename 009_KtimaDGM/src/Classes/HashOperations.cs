@@ -42,6 +42,7 @@ namespace KtimaDGM.Classes
         public void SavePdf(string filename, Document document)
         {
             if (document == null) return;
+            DejaVuFontResolver.Use();
             PdfDocumentRenderer pdfDocumentRenderer = new PdfDocumentRenderer()
             {
                 Document = document

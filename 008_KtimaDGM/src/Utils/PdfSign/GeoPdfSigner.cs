@@ -37,6 +37,7 @@ namespace KtimaDGM.Utils.PdfSign
         public void Sign(MyRectangle mRectangle = null)
         {
             ComponentInfo.SetLicense("FREE-LIMITED-KEY");
+            KtimaDGM.Classes.DejaVuFontResolver.Use();
             using (var document = PdfDocument.Load(_pdfFile))
             {
                 var signature = GetSignatureField(document, mRectangle);
