@@ -25,6 +25,7 @@ namespace GemBox.Pdf
             _certificate = certificate;
         }
 
+        // gfx draws the field's own form (origin at its top left corner); rect is the field on the page.
         public void DrawAppearance(XGraphics gfx, XRect rect)
         {
             var lines = new[]
@@ -40,7 +41,7 @@ namespace GemBox.Pdf
                 : _appearance.TextAlignment == PdfTextAlignment.Center ? XStringFormats.TopCenter : XStringFormats.TopLeft;
             var lineHeight = font.GetHeight();
             for (int i = 0; i < lines.Length; i++)
-                gfx.DrawString(lines[i], font, XBrushes.Black, new XRect(rect.X + 2, rect.Y + 2 + i * lineHeight, rect.Width - 4, lineHeight), format);
+                gfx.DrawString(lines[i], font, XBrushes.Black, new XRect(2, 2 + i * lineHeight, rect.Width - 4, lineHeight), format);
         }
 
         private static bool Fits(XGraphics gfx, string[] lines, XFont font, XRect rect)

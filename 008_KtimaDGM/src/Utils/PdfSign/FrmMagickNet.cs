@@ -32,8 +32,11 @@ namespace Utils.PdfSign
                 _scale = Math.Min(1.0, Math.Min((screen.Width - 60.0) / image.Width, (screen.Height - 120.0) / image.Height));
                 if (_scale < 1.0)
                     image.Resize((uint)(image.Width * _scale), (uint)(image.Height * _scale));
+                image.BackgroundColor = MagickColors.White;
+                image.Alpha(AlphaAction.Remove);
                 image.Format = MagickFormat.Png;
                 _page.Image = new Bitmap(new MemoryStream(image.ToByteArray()));
+                _page.Size = _page.Image.Size;
             }
             _page.MouseDown += PageMouseDown;
             _page.MouseMove += PageMouseMove;
@@ -49,8 +52,7 @@ namespace Utils.PdfSign
             Controls.AddRange(new Control[] { _page, _ok, cancel });
             AcceptButton = _ok;
             CancelButton = cancel;
-            AutoSize = true;
-            AutoSizeMode = AutoSizeMode.GrowAndShrink;
+            ClientSize = new Size(Math.Max(_page.Right, cancel.Right) + 8, cancel.Bottom + 8);
             StartPosition = FormStartPosition.CenterScreen;
         }
 

@@ -39,12 +39,12 @@ namespace KtimaDGM.Utils.PdfSign
 
         private void InitializeComboBoxes()
         {
-            cmbStore.DataSource = CertManager.GetCertStores();
-            cmbStore.DisplayMember = "Name";
             cmbStore.SelectedIndexChanged += CmbStore_SelectedIndexChanged;
             cmbCert.DisplayMember = "Subject";
             cmbCert.Format += CmbCert_Format;
             cmbCert.SelectedIndexChanged += CmbCert_SelectedIndexChanged;
+            cmbStore.DataSource = CertManager.GetCertStores();
+            cmbStore.DisplayMember = "Name";
             if (cmbStore.Items.Count > 0 && cmbStore.Items.Count > Settings.Default.PdfSignStoreIndex)
             {
                 cmbStore.SelectedIndex = Settings.Default.PdfSignStoreIndex;
@@ -171,7 +171,8 @@ namespace KtimaDGM.Utils.PdfSign
                         StartInfo =
                         {
                             UseShellExecute = true,
-                            FileName = save,
+                            // Mono hands no document to the desktop's viewer itself: there xdg-open opens it
+                            FileName = Environment.OSVersion.Platform == PlatformID.Unix ? "xdg-open" : save,
                             Arguments = save.Trim()
                         }
                     };
