@@ -94,9 +94,9 @@ namespace KtimaDGM.Tests
 
         // ProgeCAD and ActCAD take the folder named after the CAD beside ElmeRo's into ApplicationPlugins.
         [Theory]
-        [InlineData("ProgeCAD2022", @"Software\PSOFT\progeCAD x64\R22\progeCAD-PRO:ENG\Profiles\Default\Config")]
-        [InlineData("ActCAD2022", @"Software\ActCAD\ActCAD 2022 Standard x64\R11\ActCAD-STD:ENG\Config")]
-        public void ApplicationPluginsInstallCopiesThePluginFolder(string cadApp, string configKey)
+        [InlineData("ProgeCAD2022", @"Software\PSOFT\progeCAD x64\R22\progeCAD-PRO:ENG\Profiles\Default\Config", "ApplicationPlugins/KtimaDGM")]
+        [InlineData("ActCAD2022", @"Software\ActCAD\ActCAD 2022 Standard x64\R11\ActCAD-STD:ENG\Config", "")]
+        public void ApplicationPluginsInstallCopiesThePluginFolder(string cadApp, string configKey, string packageContentsFolder)
         {
             string root = NewFolder();
             string folder = Path.Combine(root, "ElmeRo");
@@ -112,7 +112,7 @@ namespace KtimaDGM.Tests
 
             string plugin = Path.Combine(root, "cad", "ApplicationPlugins", "KtimaDGM");
             Assert.Equal("menu", File.ReadAllText(Path.Combine(plugin, "Menu", "KtimaDGM.cuix")));
-            Assert.Contains("ModuleName=\"KtimaDGM.dll\"", File.ReadAllText(Path.Combine(plugin, "PackageContents.xml")));
+            Assert.Contains("ModuleName=\"KtimaDGM.dll\"", File.ReadAllText(Path.Combine(root, "cad", packageContentsFolder, "PackageContents.xml")));
         }
 
         [Theory]

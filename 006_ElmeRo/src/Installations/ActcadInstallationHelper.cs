@@ -12,7 +12,6 @@ namespace ElmeRo.Installations
     {
         private static readonly RegistryKey _regCurrentUser = Registry.CurrentUser;
         private static readonly string _actRegistryRoot = @"SOFTWARE\ActCAD";
-        private static readonly string _actCADVersion2022Standard = @"ActCAD 2022 Standard x64";
         private static readonly string _actCADVersion2023Pro = @"ActCAD 2023 Professional x64";
         private static readonly string _actCADVersion2023Standard = @"ActCAD 2023 Standard x64";
         private static readonly string _actCADVersion2024Pro = @"ActCAD 2024 Professional x64";
@@ -96,10 +95,7 @@ namespace ElmeRo.Installations
             var currentUserRegistry = @"";
             if (dllInfo.IsActCAD())
             {
-                if (dllInfo.IsActCAD2022() && GetActCADReleaseKeys(_actCADVersion2022Standard).Count() > 0)
-                    currentUserRegistry = GetActCAD2022ReleaseKeys()
-                        .SelectMany(r => GetActCAD2022SubfolderKeys(r)).First();
-                else if (dllInfo.CadProgram.ToUpper() == "ActCAD2023Pro".ToUpper() && GetActCADReleaseKeys(_actCADVersion2023Pro).Count() >0)
+                if (dllInfo.CadProgram.ToUpper() == "ActCAD2023Pro".ToUpper() && GetActCADReleaseKeys(_actCADVersion2023Pro).Count() >0)
                     currentUserRegistry = GetActCADReleaseKeys(_actCADVersion2023Pro)
                         .SelectMany(r => GetActCADSubfolderKeys(r)).First();
                 else if (dllInfo.CadProgram.ToUpper() == "ActCAD2023Standard".ToUpper() && GetActCADReleaseKeys(_actCADVersion2023Standard).Count() > 0)
@@ -146,16 +142,6 @@ namespace ElmeRo.Installations
                 .OpenSubKey(progeCADSubKey)
                 .GetSubKeyNames()
                 .Select(key => Path.Combine(_actRegistryRoot, releaseKey,"Profiles", "Default", "Config"));
-        }
-
-        private static IEnumerable<string> GetActCAD2022ReleaseKeys()
-        {
-            return _regCurrentUser.OpenSubKey(Path.Combine(_actRegistryRoot, _actCADVersion2022Standard)).GetSubKeyNames();
-        }
-        private static IEnumerable<string> GetActCAD2022SubfolderKeys(string releaseKey)
-        {
-            string path = Path.Combine(_actRegistryRoot, _actCADVersion2022Standard, releaseKey);
-            return _regCurrentUser.OpenSubKey(path).GetSubKeyNames().Select(key => Path.Combine(path, key, "Config"));
         }
     }
 }

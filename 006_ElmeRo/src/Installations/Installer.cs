@@ -68,7 +68,7 @@ namespace ElmeRo.Installations
 						{
 							installationFolderFullPathActcad = Path.Combine(installationFolder, @"..\", "ActCAD2022");
 							if (Directory.Exists(installationFolderFullPathActcad))
-								actcadInstall.installToActCAD(ProductName, installationFolderFullPathActcad, dllInfo);
+								new ActCADInstallationHelper().installToActCAD(ProductName, Path.Combine(installationFolder, @"..\"), dllInfo);
 						}
 						else if (dllInfo.CadProgram.StartsWith("ActCAD2023"))
 						{
