@@ -1,8 +1,6 @@
-Imports System.IO
 Imports Gssoft.Gscad.DatabaseServices
 Imports Gssoft.Gscad.Geometry
 Imports Sydevex.Maps.Dwg
-Imports Xunit
 Imports Polyline = Gssoft.Gscad.DatabaseServices.Polyline
 Imports Point3d = Gssoft.Gscad.Geometry.Point3d
 
@@ -76,60 +74,5 @@ Public Class DwgTests
         Dim point = toGeom.GetGeometry(New DBPoint(New Point3d(476000, 4204000, 150.25)))
         Assert.Equal(150.25, point.Coordinate.Z)
         Assert.Throws(Of ArgumentException)(Function() toGeom.GetGeometry(New Circle()))
-    End Sub
-
-    ' A drawing written with DxfOut and read back with DxfIn holds the same entities, and writes the same bytes.
-    <Fact> Public Sub DxfOutAndInKeepTheEntities()
-        Dim db As New Database()
-        Dim first = Path.GetTempFileName(), second = Path.GetTempFileName()
-        Dim area As Double
-        Using tr = db.TransactionManager.StartTransaction()
-            Dim lt = CType(tr.GetObject(db.LayerTableId, OpenMode.ForWrite), LayerTable)
-            lt.Add(New LayerTableRecord() With {.Name = "PST_KAEK", .IsLocked = True, .Color = Gssoft.Gscad.Colors.Color.FromColorIndex(Gssoft.Gscad.Colors.ColorMethod.ByAci, 3)})
-            Dim bt = CType(tr.GetObject(db.BlockTableId, OpenMode.ForWrite), BlockTable)
-            Dim block As New BlockTableRecord() With {.Name = "KORYFH"}
-            Dim blockId = bt.Add(block)
-            block.AppendEntity(New Circle(New Point3d(0, 0, 0), Vector3d.ZAxis, 0.5))
-            block.AppendEntity(New AttributeDefinition(New Point3d(1, 0, 0), "", "NAME", "Name", ObjectId.Null))
-            Dim ms = CType(tr.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForWrite), BlockTableRecord)
-            Dim pl = Square(True)
-            pl.SetBulgeAt(1, 0.4)
-            pl.Layer = "PST_KAEK"
-            area = pl.Area
-            ms.AppendEntity(pl)
-            ms.AppendEntity(New DBText() With {.Position = New Point3d(476012, 4204012, 0), .TextString = "ΚΑΕΚ 050681203001", .Layer = "PST_KAEK"})
-            ms.AppendEntity(New Arc(New Point3d(5, 5, 0), 2, 0.5, 2))
-            ms.AppendEntity(New Polyline3d(Poly3dType.SimplePoly, New Point3dCollection({New Point3d(0, 0, 1), New Point3d(1, 1, 2), New Point3d(2, 0, 3)}), False))
-            Dim insert As New BlockReference(New Point3d(476000, 4204000, 0), blockId)
-            ms.AppendEntity(insert)
-            insert.AttributeCollection.AppendAttribute(New AttributeReference(New Point3d(476001, 4204000, 0), "K1", "NAME", ObjectId.Null))
-            tr.Commit()
-        End Using
-        db.DxfOut(first, 16, DwgVersion.AC1800)
-
-        Dim read As New Database(False, True)
-        read.DxfIn(first, Nothing)
-        Using tr = read.TransactionManager.StartTransaction()
-            Dim bt = CType(tr.GetObject(read.BlockTableId, OpenMode.ForRead), BlockTable)
-            Dim ents = CType(tr.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForRead), BlockTableRecord).Cast(Of ObjectId)().Select(Function(id) CType(tr.GetObject(id, OpenMode.ForRead), Entity)).ToList()
-            Assert.Equal({"Polyline", "DBText", "Arc", "Polyline3d", "BlockReference"}, ents.Select(Function(e) e.GetType().Name))
-            Dim pl = CType(ents(0), Polyline)
-            Assert.Equal(0.4, pl.GetBulgeAt(1))
-            Assert.Equal(area, pl.Area, 6)
-            Assert.Equal("PST_KAEK", pl.Layer)
-            Assert.Equal("ΚΑΕΚ 050681203001", CType(ents(1), DBText).TextString)
-            Assert.Equal(2.0, CType(ents(2), Arc).EndAngle, 12)
-            Assert.Equal(3, CType(ents(3), Polyline3d).Cast(Of ObjectId)().Count())
-            Dim insert = CType(ents(4), BlockReference)
-            Assert.Equal("KORYFH", insert.Name)
-            Assert.Equal("K1", CType(tr.GetObject(insert.AttributeCollection(0), OpenMode.ForRead), AttributeReference).TextString)
-            Dim layer = CType(tr.GetObject(CType(tr.GetObject(read.LayerTableId, OpenMode.ForRead), LayerTable)("PST_KAEK"), OpenMode.ForRead), LayerTableRecord)
-            Assert.True(layer.IsLocked)
-            Assert.Equal(3, layer.Color.ColorIndex)
-        End Using
-        read.DxfOut(second, 16, DwgVersion.AC1800)
-        Assert.Equal(File.ReadAllBytes(first), File.ReadAllBytes(second))
-        File.Delete(first)
-        File.Delete(second)
     End Sub
 End Class

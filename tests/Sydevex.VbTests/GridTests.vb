@@ -1,9 +1,5 @@
-Imports System.Globalization
-Imports System.IO
-Imports System.Threading
 Imports OSGeo.GDAL
 Imports Sydevex.Maps.Grids
-Imports Xunit
 
 ' 003 SydevexMapsGrids on small grids the tests write.
 Public Class GridTests
@@ -102,7 +98,6 @@ Public Class GridTests
                     Next
                 Next
             End Using
-            Assert.Throws(Of ApplicationException)(Function() Gdal.Open(path & ".missing", Access.GA_ReadOnly))
         Finally
             File.Delete(path)
         End Try

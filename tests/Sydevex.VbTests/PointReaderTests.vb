@@ -1,8 +1,4 @@
-Imports System.Globalization
-Imports System.IO
-Imports System.Threading
 Imports Sydevex.WinForm.Controls
-Imports Xunit
 
 Public Class PointReaderTests
 
