@@ -11,7 +11,7 @@ passed=0; failed=0; status=0
 testhome=$(mktemp -d)
 for asm in tests/KtimaDGM.Tests/bin/Debug/net48/KtimaDGM.Tests.dll tests/Sydevex.VbTests/bin/Debug/net48/Sydevex.VbTests.dll; do
   xml=$(mktemp)
-  HOME="$testhome" xvfb-run -a mono "$runner" "$asm" -parallel none -noappdomain -xml "$xml" || status=1
+  HOME="$testhome" timeout 1200 xvfb-run -a mono "$runner" "$asm" -parallel none -noappdomain -xml "$xml" || status=1
   t=$(grep -o 'total="[0-9]*"' "$xml" | head -1 | grep -o '[0-9]*'); f=$(grep -o 'failed="[0-9]*"' "$xml" | head -1 | grep -o '[0-9]*')
   s=$(grep -o 'skipped="[0-9]*"' "$xml" | head -1 | grep -o '[0-9]*'); e=$(grep -o 'errors="[0-9]*"' "$xml" | head -1 | grep -o '[0-9]*')
   [ -z "$t" ] && { failed=$((failed + 1)); status=1; continue; }
