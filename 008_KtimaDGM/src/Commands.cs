@@ -1477,7 +1477,10 @@ namespace KtimaDGM
             txtPath = (Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), @"..\", "Help", version));
             if (System.IO.File.Exists(txtPath))
             {
-                Process.Start(txtPath);
+                if (Environment.OSVersion.Platform == PlatformID.Unix)
+                    Process.Start("xdg-open", "\"" + txtPath.Replace('\\', '/') + "\"");// Mono hands no document to the desktop's viewer itself
+                else
+                    Process.Start(txtPath);
 
             }
             else

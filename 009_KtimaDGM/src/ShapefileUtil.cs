@@ -155,7 +155,7 @@ namespace KtimaDGM
                 foreach (var name in feature.Attributes.GetNames().Where(x => !table.Columns.Contains(x)))
                 {
                     var value = feature.Attributes[name];
-                    var type = value is bool ? typeof(bool) : value is string || value == null || !(value is IConvertible) ? typeof(string) : typeof(double);
+                    var type = value is bool ? typeof(bool) : value is string || value is DateTime || value == null || !(value is IConvertible) ? typeof(string) : typeof(double);
                     table.Columns.Add(name, type);
                 }
             }

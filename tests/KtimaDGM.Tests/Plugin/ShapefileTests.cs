@@ -118,7 +118,7 @@ namespace KtimaDGM.Tests.Plugin
         {
             string path = Path.Combine(dir, "two.geojson");
             File.WriteAllText(path, @"{""type"":""FeatureCollection"",""features"":[
-{""type"":""Feature"",""properties"":{""name"":""A"",""kind"":""PARCEL""},""geometry"":{""type"":""Polygon"",""coordinates"":[[[0,0],[10,0],[10,10],[0,10],[0,0]]]}},
+{""type"":""Feature"",""properties"":{""name"":""A"",""kind"":""PARCEL"",""date"":""2019-05-14T00:00:00""},""geometry"":{""type"":""Polygon"",""coordinates"":[[[0,0],[10,0],[10,10],[0,10],[0,0]]]}},
 {""type"":""Feature"",""properties"":{""name"":""B"",""kind"":""PARCEL""},""geometry"":{""type"":""Polygon"",""coordinates"":[[[10,0],[20,0],[20,10],[10,10],[10,0]]]}},
 {""type"":""Feature"",""properties"":{""name"":""P1"",""kind"":""VERTEX""},""geometry"":{""type"":""Point"",""coordinates"":[5,15]}}]}");
             var options = Options(null, CentroidTypeEnum.Text, "name", "LABELS");

@@ -173,7 +173,7 @@ namespace KtimaDGM.Utils.PdfSign
                             UseShellExecute = true,
                             // Mono hands no document to the desktop's viewer itself: there xdg-open opens it
                             FileName = Environment.OSVersion.Platform == PlatformID.Unix ? "xdg-open" : save,
-                            Arguments = save.Trim()
+                            Arguments = Environment.OSVersion.Platform == PlatformID.Unix ? "\"" + save.Trim().Replace('\\', '/') + "\"" : save.Trim()
                         }
                     };
                     p.Start();
