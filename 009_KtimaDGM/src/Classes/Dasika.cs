@@ -120,13 +120,13 @@ namespace KtimaDGM.Classes
 
                 //---------- Ftiakse tree gia prosorina
 
-                List<DasikoObdevik> dasikaAnarthshUnionDiff = null;
+                List<DasikoObdevik> dasikaAnarthshUnionDiff = dasikaAnarthshKyrosh;
                 STRtree<DasikoObdevik> prosorinaTree = null;
                 if (dasikaKyroshUnion != null)
                 {
-                    dasikaAnarthshUnionDiff = Operation(dasikaAnarthsh, dasikaKyroshUnion, Difference).ToList();
-                    prosorinaTree = GetRTree(dasikaAnarthshUnionDiff);
+                    dasikaAnarthshUnionDiff = dasikaAnarthshKyrosh.SelectMany(x => Operation(GetRTree(new[] { x }), x.Poly, (poly, _) => Difference(poly, dasikaKyroshUnion))).ToList();
                 }
+                prosorinaTree = GetRTree(dasikaAnarthshUnionDiff);
 
 
                 if (dasikaKyroshTree != null)

@@ -193,5 +193,22 @@ namespace KtimaDGM.Tests.Plugin
             Assert.Equal(new bool?[] { false, true }, parts.Select(x => x.IsDasiko));
             Assert.All(parts, x => Assert.Equal(50, x.Area, 6));
         }
+
+        [Fact]
+        public void ValidatedForestMapKeepsTheProvisionalPartsItDoesNotCover()
+        {
+            Application.DocumentManager.Add("");
+            string provisional = ForestShapefile("KATHGORDX", "ΔΔ");
+            string validated = TempPath("kyrosh.shp");
+            EsriShapefile.WriteAllFeatures(new[] { new Feature(new WKTReader().Read("POLYGON ((-5 -5, -5 15, 2 15, 2 -5, -5 -5))"),
+                new AttributesTable { { "KATHGORDX", "ΔΔ" } }) }, validated, null, Encoding.GetEncoding("windows-1253"));
+
+            var topo = new List<Obdevik> { Parcel("POLYGON ((0 0, 0 10, 10 10, 10 0, 0 0))", Obdevik.ObdevikTypeEnum.TOPO_PROP, "ΙΔ1") };
+            var parts = Dasika.DasikaList(0.001, validated, "windows-1253", provisional, "windows-1253", topo, 0.01).Cast<Dasika.DasikoObdevik>().ToList();
+
+            Assert.Equal(100, parts.Sum(x => x.Area), 6);
+            Assert.Equal(20, parts.Where(x => x.Isxys == Dasika.IsxysEnum.Oristiki).Sum(x => x.Area), 6);
+            Assert.Contains(parts, x => x.IsDasiko == true && x.Isxys == Dasika.IsxysEnum.Prosorini && Math.Abs(x.Area - 50) < 1e-6);
+        }
     }
 }
