@@ -146,7 +146,7 @@ namespace Sydevex.WinForm.Controls {
                     return;
                 }
                 e.Graphics.InterpolationMode = this.InterpolationMode;
-                var sourceRectangle = new Rectangle(0, 0, this.image.Width, this.image.Height);
+                var sourceRectangle = this.ClientRectangle;
                 var newRectangle = this.ZoomInfo.TranformRectangle(sourceRectangle); //draw only the picture, zoomed to the correct value.
                 e.Graphics.DrawImage(this.image, sourceRectangle, newRectangle, GraphicsUnit.Pixel);
                 foreach (Point point in this.Points) {
