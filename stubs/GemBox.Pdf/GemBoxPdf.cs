@@ -188,7 +188,7 @@ namespace GemBox.Pdf.Security
         public X509Certificate2 Certificate { get; }
 
         public PdfDigitalId(X509Certificate2 certificate) =>
-            Certificate = certificate.HasPrivateKey ? certificate : MonoStoreKey.WithPrivateKey(certificate);
+            Certificate = certificate;
     }
 
     public class PdfTimestamper
