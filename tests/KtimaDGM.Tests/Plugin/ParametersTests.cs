@@ -199,16 +199,24 @@ namespace KtimaDGM.Tests.Plugin
         {
             Application.DocumentManager.Add("");
             string provisional = ForestShapefile("KATHGORDX", "ΔΔ");
-            string validated = TempPath("kyrosh.shp");
-            EsriShapefile.WriteAllFeatures(new[] { new Feature(new WKTReader().Read("POLYGON ((-5 -5, -5 15, 2 15, 2 -5, -5 -5))"),
-                new AttributesTable { { "KATHGORDX", "ΔΔ" } }) }, validated, null, Encoding.GetEncoding("windows-1253"));
-
             var topo = new List<Obdevik> { Parcel("POLYGON ((0 0, 0 10, 10 10, 10 0, 0 0))", Obdevik.ObdevikTypeEnum.TOPO_PROP, "ΙΔ1") };
-            var parts = Dasika.DasikaList(0.001, validated, "windows-1253", provisional, "windows-1253", topo, 0.01).Cast<Dasika.DasikoObdevik>().ToList();
+            List<Dasika.DasikoObdevik> Parts(string validatedWkt)
+            {
+                string validated = TempPath("kyrosh.shp");
+                EsriShapefile.WriteAllFeatures(new[] { new Feature(new WKTReader().Read(validatedWkt), new AttributesTable { { "KATHGORDX", "ΔΔ" } }) },
+                    validated, null, Encoding.GetEncoding("windows-1253"));
+                return Dasika.DasikaList(0.001, validated, "windows-1253", provisional, "windows-1253", topo, 0.01).Cast<Dasika.DasikoObdevik>().ToList();
+            }
 
+            var parts = Parts("POLYGON ((-5 -5, -5 15, 2 15, 2 -5, -5 -5))");
             Assert.Equal(100, parts.Sum(x => x.Area), 6);
             Assert.Equal(20, parts.Where(x => x.Isxys == Dasika.IsxysEnum.Oristiki).Sum(x => x.Area), 6);
             Assert.Contains(parts, x => x.IsDasiko == true && x.Isxys == Dasika.IsxysEnum.Prosorini && Math.Abs(x.Area - 50) < 1e-6);
+
+            // a validated map away from the parcel: the provisional parts stay whole
+            parts = Parts("POLYGON ((100 100, 100 110, 110 110, 110 100, 100 100))");
+            Assert.Equal(new[] { 50.0, 50 }, parts.Select(x => Math.Round(x.Area, 6)));
+            Assert.All(parts, x => Assert.Equal(Dasika.IsxysEnum.Prosorini, x.Isxys));
         }
     }
 }
