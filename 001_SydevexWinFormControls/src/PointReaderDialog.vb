@@ -297,8 +297,8 @@ Class PointReaderDialog
         If ListOfEntries.Count <> 0 Then
             ' (1) Add new PRIMARY GRID columns to grid
             gridPrimary.Columns.Clear()
-            ' SizeOfGrid comes from the last non-empty line parsed, so the column count follows
-            ' that line.
+            ' SizeOfGrid comes from the widest non-empty line parsed, so every line's fields get a
+            ' column.
             For counter As Integer = 0 To SizeOfGrid - 1
                 Dim col As DataGridViewColumn = New DataGridViewTextBoxColumn() With
                 {
@@ -313,7 +313,10 @@ Class PointReaderDialog
         '      none of those rows will be added to the PRIMARY GRID
         If NumberOfRowsToOmit < ListOfEntries.Count Then
             For counterLine As Integer = NumberOfRowsToOmit To ListOfEntries.Count - 1
-                gridPrimary.Rows.Add(ListOfEntries.ElementAt(counterLine).Row.ToArray())
+                Dim values = ListOfEntries.ElementAt(counterLine).Row
+                ' A shorter line gets empty fields up to the widest one.
+                values.AddRange(Enumerable.Repeat(String.Empty, SizeOfGrid - values.Count))
+                gridPrimary.Rows.Add(values.ToArray())
             Next
             HandleVisibilityOfColumns()
         End If
@@ -369,7 +372,7 @@ Class PointReaderDialog
                 ' refer to non-empty lines only.
                 If Not (line Is Nothing OrElse line = "") Then
                     Dim parts() As String = line.Split(Delimeter)
-                    SizeOfGrid = parts.Length
+                    SizeOfGrid = If(entries.Count = 0, parts.Length, Math.Max(SizeOfGrid, parts.Length))
 
                     Dim newEntry As FileEntry = New FileEntry(parts)
                     entries.Add(newEntry)
@@ -399,7 +402,8 @@ Class PointReaderDialog
             ' (ii)Is there any line after teh Omitted lines
 
             If (firstLineIsHeader And ListOfEntries.Count > 0 And NumberOfRowsToOmit < ListOfEntries.Count) Then
-                gridPrimary.Columns.Item(counter).HeaderText = ListOfEntries(NumberOfRowsToOmit).Row(counter)
+                ' Columns past the end of a shorter header line keep their field names.
+                gridPrimary.Columns.Item(counter).HeaderText = If(ListOfEntries(NumberOfRowsToOmit).Row.ElementAtOrDefault(counter), "field_" & CStr(counter + 1))
                 removeFirstRow = True
             ElseIf (Not (firstLineIsHeader) Or NumberOfRowsToOmit >= ListOfEntries.Count) Then
                 gridPrimary.Columns.Item(counter).HeaderText = "field_" & CStr(counter + 1)
@@ -511,9 +515,9 @@ Class PointReaderDialog
             Return numberOfUniqueNames = entries.Count
         End If
 
-        ' An empty list or Nothing counts as not unique; BtnOK_Click rules out the empty case
+        ' An empty list or Nothing holds no repeated name; BtnOK_Click rules out the empty case
         ' before calling this.
-        Return False
+        Return True
 
     End Function
     Private Function GetDuplicateNamesLabelMessage() As String

@@ -55,6 +55,24 @@ Public Class PointReaderTests
     End Sub
 
     <Fact>
+    Public Sub LinesOfOtherLengthsKeepTheirFields()
+        Dim path = IO.Path.GetTempFileName()
+        Try
+            ' A shorter last line: the other lines keep their Z and code, the short one reads them empty.
+            File.WriteAllText(path, "Id,East,North,H,Desc" & vbLf & "P1,476123.45,4205123.10,100.5,TR" & vbLf & "P2,476150.20,4205140.75" & vbLf)
+            Dim points = ReadPoints(path, {"Id", "East", "North", "H", "Desc"})
+            Assert.Equal({100.5, 0}, points.Select(Function(p) p.Z))
+            Assert.Equal({"TR", ""}, points.Select(Function(p) p.Code))
+            ' A header shorter than the lines below it: the columns it doesn't name keep their field names.
+            File.WriteAllText(path, "Id,East,North" & vbLf & "P1,476123.45,4205123.10,100.5" & vbLf & "P2,476150.20,4205140.75,101.25" & vbLf)
+            points = ReadPoints(path, {"Id", "East", "North", "field_4", "No choice"})
+            Assert.Equal({100.5, 101.25}, points.Select(Function(p) p.Z))
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub RowWithNonNumericXIsInvalid()
         Dim entry As New FileEntry({"P1", "abc", "4205123.10", "100.5", "TR"})
         Assert.False(entry.IsValid())
