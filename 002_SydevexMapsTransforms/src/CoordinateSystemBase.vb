@@ -65,8 +65,10 @@ Public Class GeographicCoordinate
 		ElseIf Type = GeographicCoordinateType.DDdddddddddd Then
 			Return Value * 180 / Math.PI
 		ElseIf Type = GeographicCoordinateType.DDMMSSssssss Then
-			Dim v = Value * 180 / Math.PI
-			' Truncation instead of rounding keeps the minutes below 60.
+			' The fields are taken from the absolute value and the sign is put back on the whole
+			' result. Half of the last digit (0.000005") is added so that the truncations round
+			' to it, e.g. 30" does not read 29.99999"; truncation keeps the minutes below 60.
+			Dim v = Math.Abs(Value * 180 / Math.PI) + 0.000005 / 3600
 			Dim deg = Math.Truncate(v)
 			v = v - deg
 			Dim min = Math.Truncate(v * 60)
@@ -75,7 +77,7 @@ Public Class GeographicCoordinate
 			v = v - sec / 3600
 			' Joined with the culture's separator because CDbl parses in the current culture,
 			' so "DDD.MMSS..." reads back as a number.
-			Return CDbl(deg.ToString("#0") & Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator & min.ToString("00") & sec.ToString("00") & (v * 3600 * 100000).ToString("00000"))
+			Return Math.Sign(Value) * CDbl(deg.ToString("#0") & Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator & min.ToString("00") & sec.ToString("00") & Math.Truncate(v * 3600 * 100000).ToString("00000"))
 		Else : Throw New NotImplementedException
 		End If
 	End Function

@@ -84,6 +84,9 @@ Public Class TransformTests
                 Dim west As New GeographicCoordinate(-23.3, GeographicCoordinate.GeographicCoordinateType.DDMMSSssssss)
                 Near(-23.5 * Math.PI / 180, west.GetValue(GeographicCoordinate.GeographicCoordinateType.Rad), 0.000000000001)
                 Near(-0.5, (west - New GeographicCoordinate(-23.0, GeographicCoordinate.GeographicCoordinateType.DDdddddddddd)).GetValue(GeographicCoordinate.GeographicCoordinateType.DDdddddddddd), 0.000000001)
+                ' Back in DDMMSS form: a western angle, and 23°45'30" whose seconds don't read 29.99999.
+                Near(-23.3, west.GetValue(GeographicCoordinate.GeographicCoordinateType.DDMMSSssssss), 0.00000001)
+                Near(23.453, New GeographicCoordinate(23.453, GeographicCoordinate.GeographicCoordinateType.DDMMSSssssss).GetValue(GeographicCoordinate.GeographicCoordinateType.DDMMSSssssss), 0.00000001)
             Next
         Finally
             Thread.CurrentThread.CurrentCulture = saved
