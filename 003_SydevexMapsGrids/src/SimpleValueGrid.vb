@@ -453,6 +453,8 @@ Partial Public Class SimpleValueGrid
     End Function
 
     Private Function BilinearInterpolation(X As Double, Y As Double) As Double?
+        ' Outside the grid the result is empty.
+        If Not Envelope.Contains(X, Y) Then Return Nothing
         ' Only neighbours that hold a value take part. If none do, the result is empty.
         Dim NearestCells = From neighbor In Get4NearestNeighbors(X, Y) Where Me.values(neighbor.Row, neighbor.Column).HasValue
 
@@ -513,6 +515,11 @@ Partial Public Class SimpleValueGrid
                 TopZValue = Zb3Part + Zb4Part
             End If
 
+        Else
+            ' The neighbours share one column (e.g. at the grid's left or right edge): each row
+            ' takes its own cell.
+            bottomZvalue = zStartStart
+            TopZValue = zStartEnd
         End If
         If Not pcEnd.Y - pcStart.Y = 0 Then
             If bottomZvalue.HasValue And Not TopZValue.HasValue Then
@@ -529,6 +536,9 @@ Partial Public Class SimpleValueGrid
 
             End If
 
+        Else
+            ' The neighbours share one row: the horizontal value is the result.
+            zvalue = bottomZvalue
         End If
         Return zvalue
     End Function

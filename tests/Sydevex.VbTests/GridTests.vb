@@ -35,6 +35,22 @@ Public Class GridTests
         End Try
     End Sub
 
+    <Fact> Public Sub BilinearUsesTheNeighboursOfOneRowOrColumn()
+        ' 5 x 5 cells of 10 m from (0, 0) holding 5 + 10 column + 100 row, the last column empty.
+        Dim grd As New SimpleValueGrid(5, 5, 0, 0, 10)
+        For r = 0 To 4
+            For c = 0 To 3
+                grd.values(r, c) = 5 + 10 * c + 100 * r
+            Next
+        Next
+        ' Beside the first column's centres (row 1.7), beside the last full column (row 1.7) and
+        ' above the top row's centres (column 1.7); none outside the grid.
+        Assert.Equal(175, grd.GetValue(2, 22, InterpolationMethod.Bilinear).Value, 9)
+        Assert.Equal(205, grd.GetValue(37, 22, InterpolationMethod.Bilinear).Value, 9)
+        Assert.Equal(422, grd.GetValue(22, 48, InterpolationMethod.Bilinear).Value, 9)
+        Assert.False(grd.GetValue(-5, 22, InterpolationMethod.Bilinear).HasValue)
+    End Sub
+
     ' 5 x 5 cells of 10 m, zero but for 10 at the middle node (25, 25).
     Private Shared Function Peak() As SimpleValueGrid
         Dim grd As New SimpleValueGrid(5, 5, 0, 0, 10)
