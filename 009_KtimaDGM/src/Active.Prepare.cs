@@ -58,7 +58,7 @@ namespace KtimaDGM
 
             var parts = new DBObjectCollection();
             blockReference.Explode(parts);
-            space.UpgradeOpen();
+            if (!space.IsWriteEnabled) space.UpgradeOpen();
             foreach (DBObject part in parts)
             {
                 var ent = part as Entity;
@@ -86,7 +86,7 @@ namespace KtimaDGM
                 space.AppendEntity(text);
                 tr.AddNewlyCreatedDBObject(text, true);
             }
-            blockReference.UpgradeOpen();
+            if (!blockReference.IsWriteEnabled) blockReference.UpgradeOpen();
             blockReference.Erase();
             return (done + 1, notDone);
         }

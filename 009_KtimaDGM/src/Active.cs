@@ -227,7 +227,7 @@ namespace KtimaDGM
                 {
                     if (!IsLockedLayer(x))
                     {
-                        DBObject entity = tr.GetObject(x, OpenMode.ForWrite);
+                        DBObject entity = tr.GetObject(x, OpenMode.ForRead);
                         if (entity != null)
                         {
                             totalCount++;
@@ -269,7 +269,7 @@ namespace KtimaDGM
                 {
                     if (!IsLockedLayer(item))
                     {
-                        DBObject entity = tr.GetObject(item, OpenMode.ForWrite);
+                        DBObject entity = tr.GetObject(item, OpenMode.ForRead);
                         if (entity != null)
                         {
                             totalCount++;

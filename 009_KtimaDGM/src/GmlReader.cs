@@ -91,7 +91,6 @@ namespace KtimaDGM
 					catch (Exception)
 					{
 						resultsList.Add(new Result { IsError = true });
-						throw;
 					}
 
 				}

@@ -140,7 +140,7 @@ namespace KtimaDGM
                                 if (this.AcceptText)
                                     this.TxtGeometries.Add(geom);
                             }
-                            else if (item.ObjectClass.Name.Contains("Polyline") && this.AcceptPolyline == PolylineAcceptEnum.AcceptOnlyClosedPolyline
+                            else if (item.ObjectClass.Name == "AcDbPolyline" && this.AcceptPolyline == PolylineAcceptEnum.AcceptOnlyClosedPolyline
                                 && ((Gssoft.Gscad.DatabaseServices.Polyline)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead)).NumberOfVertices > 2)
                             {
                                 var ent = (Gssoft.Gscad.DatabaseServices.Entity)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
@@ -199,16 +199,17 @@ namespace KtimaDGM
                     if (!concatlayers.Equals("DGM_PROP_FINAL,PST_KAEK") && !concatlayers.Equals("AREA_A,AREA_A-labels")
                         && !concatlayers.Equals("AREA_D,AREA_D-labels") && !concatlayers.Contains("BOUND_IMPL,BOUND_UNIMPL"))
                     {
-                        foreach (var g1 in geoms.Where(x => x.OgcGeometryType == OgcGeometryType.Polygon || x.OgcGeometryType == OgcGeometryType.MultiPolygon))
+                        // the texts (their UserData is their ObjectId) too, for the check of identical texts at the same place
+                        foreach (var g1 in geoms.Where(x => x.OgcGeometryType == OgcGeometryType.Polygon || x.OgcGeometryType == OgcGeometryType.MultiPolygon || x.UserData != null))
                         {
                             foreach (var g2 in geoms)
                             {
-                                if (g2 == g1)
+                                if (ReferenceEquals(g2, g1))
                                     continue;
-                                if (g2.OgcGeometryType == OgcGeometryType.LineString)
+                                if (g2.OgcGeometryType == OgcGeometryType.LineString && g1.OgcGeometryType != OgcGeometryType.Point)
                                 {
                                     IGeometry intersections = g1.Intersection(g2);
-                                    if (intersections.Buffer(-(topologyTol / 10)).IsEmpty)
+                                    if (intersections.IsEmpty)
                                         continue;
                                     if (intersections.OgcGeometryType == OgcGeometryType.Point ||
                                        intersections.OgcGeometryType == OgcGeometryType.MultiPoint)
@@ -286,11 +287,11 @@ namespace KtimaDGM
                                         }
                                     }
                                 }
-                                else if (g2.OgcGeometryType == OgcGeometryType.Point &&
+                                else if (g2.OgcGeometryType == OgcGeometryType.Point && g2.UserData != null &&
                                         g1.OgcGeometryType == OgcGeometryType.Point)
                                 {
                                     IGeometry intersections = g1.Intersection(g2);
-                                    if (intersections.Buffer(-(topologyTol / 10)).IsEmpty)
+                                    if (intersections.IsEmpty)
                                         continue;
                                     if (intersections.OgcGeometryType == OgcGeometryType.Point)
                                     {
@@ -432,7 +433,7 @@ namespace KtimaDGM
             {
                 var g = Active.LowConverter.GetGeometry(Active.LowReverseConverter.GetPolyline(item));
 
-                if (item.Boundary.Area != 0)
+                if (item.Length != 0)
                     polygonizer.Add(g);
             }
             

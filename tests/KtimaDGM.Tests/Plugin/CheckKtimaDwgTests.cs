@@ -94,6 +94,25 @@ namespace KtimaDGM.Tests.Plugin
             Assert.Single(HelpingTools.GetEntities("MarksforTOPO_PROP"));
         }
 
+        // The layer classes' own checks: on DASIKA (other entities allowed) the part of a line inside a polygon is
+        // marked and an old-style 2D polyline is taken; a KAEK text repeated at its place fails PST_KAEK.
+        [Fact]
+        public void ALineCrossingAPolygonIsMarkedAnOldPolylineTakenAndATextRepeatedInPlaceFailsItsClass()
+        {
+            CleanDiagram();
+            Text("PST_KAEK", 5, 5, Kaek1);
+            Square("DASIKA", 30, 0, 10);
+            Active.AppendEntity(new Line(new Point3d(25, 5, 0), new Point3d(45, 5, 0)) { Layer = "DASIKA" });
+            var corners = new Point3dCollection { new Point3d(50, 0, 0), new Point3d(60, 0, 0), new Point3d(60, 10, 0) };
+            Active.AppendEntity(new Polyline2d(Poly2dType.SimplePoly, corners, 0, true, 0, 0, null) { Layer = "DASIKA" });
+
+            var classes = Commands.GetKthmClasses();
+
+            Assert.Equal(2, Commands.CheckErrorPhase1(classes));
+            Assert.Equal(new[] { "DASIKA", "PST_KAEK" }, classes.Where(x => !x.IsOk).Select(x => string.Join(",", x.Layers)).OrderBy(x => x));
+            Assert.Equal(10, HelpingTools.ReadLineGeometry("MarksforDASIKA").Single().Length, 6);
+        }
+
         [Fact]
         public void DgmPropFinalMustCoverPstKaekWithinTheToleranceWhereTheDiagramIsInsideTheCadastre()
         {

@@ -124,17 +124,18 @@ namespace KtimaDGM.Tests.Plugin
         }
 
         // A feature GmlReader cannot read (here one without geometry) comes back as an error result: it is left
-        // out, and the parcel read before it is kept.
+        // out, and the parcels before and after it are kept.
         [Fact]
-        public void AFeatureWithoutGeometryIsLeftOutAndTheParcelBeforeItKept()
+        public void AFeatureWithoutGeometryIsLeftOutAndTheParcelsAroundItKept()
         {
-            const string gml = "<wfs:FeatureCollection xmlns:wfs='http://www.opengis.net/wfs' xmlns:gml='http://www.opengis.net/gml' xmlns:cp='cp'>"
-                + "<gml:featureMember><cp:CadastralParcel><gml:boundedBy/><cp:beginLifespanVersion>2019-05-14T00:00:00Z</cp:beginLifespanVersion>"
+            const string parcel = "<gml:featureMember><cp:CadastralParcel><gml:boundedBy/><cp:beginLifespanVersion>2019-05-14T00:00:00Z</cp:beginLifespanVersion>"
                 + "<cp:geometry><gml:Polygon><gml:exterior><gml:LinearRing><gml:posList>37.985922801 23.728400129 37.985923589 23.728741755 "
                 + "37.986148908 23.728740925 37.98614812 23.728399299 37.985922801 23.728400129</gml:posList></gml:LinearRing></gml:exterior></gml:Polygon></cp:geometry>"
-                + "<cp:inspireId/><cp:label/><cp:nationalCadastralReference>050681203001</cp:nationalCadastralReference></cp:CadastralParcel></gml:featureMember>"
+                + "<cp:inspireId/><cp:label/><cp:nationalCadastralReference>{0}</cp:nationalCadastralReference></cp:CadastralParcel></gml:featureMember>";
+            string gml = "<wfs:FeatureCollection xmlns:wfs='http://www.opengis.net/wfs' xmlns:gml='http://www.opengis.net/gml' xmlns:cp='cp'>"
+                + string.Format(parcel, "050681203001")
                 + "<gml:featureMember><cp:CadastralParcel><gml:boundedBy/><cp:beginLifespanVersion>2019-05-14T00:00:00Z</cp:beginLifespanVersion>"
-                + "</cp:CadastralParcel></gml:featureMember></wfs:FeatureCollection>";
+                + "</cp:CadastralParcel></gml:featureMember>" + string.Format(parcel, "050681203002") + "</wfs:FeatureCollection>";
             var listener = new HttpListener();
             listener.Prefixes.Add("http://127.0.0.1:" + FreePort() + "/");
             listener.Start();
@@ -156,7 +157,7 @@ namespace KtimaDGM.Tests.Plugin
                 listener.Close();
             }
 
-            Assert.Equal("050681203001", Assert.Single(found).Kaek);
+            Assert.Equal(new[] { "050681203001", "050681203002" }, found.Select(x => x.Kaek));
         }
 
         [Fact]
