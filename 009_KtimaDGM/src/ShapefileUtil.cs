@@ -471,8 +471,7 @@ namespace KtimaDGM
             {
                 shp.DoTrueIntersectionQuery = true;
                 shp.Open();
-                if(geomPolygon==null)
-                    shp.ExecuteIntersectionQuery(boundingBox, ds);
+                shp.ExecuteIntersectionQuery(boundingBox, ds);
                 shp.Close();
             }
 
@@ -495,7 +494,9 @@ namespace KtimaDGM
         {
             if (geom.OgcGeometryType == OgcGeometryType.Point)
             {
-                entities.Add(GetCentroid(geom.InteriorPoint.Coordinate, options, ft, layer, elev));
+                // no centroid mark (None) draws nothing for a point
+                var centroid = GetCentroid(geom.InteriorPoint.Coordinate, options, ft, layer, elev);
+                if (centroid != null) entities.Add(centroid);
             }
             else if (geom.OgcGeometryType == OgcGeometryType.LineString)
             {

@@ -357,7 +357,9 @@ namespace KtimaDGM.Classes
                     {
                         ids.Add(Convert.ToInt32(row[0]));
                         DasikosXarakthrismosEnum myenum;
-                        Enum.TryParse<DasikosXarakthrismosEnum>(row[DasikoFieldName].ToString(), out myenum);
+                        // a category the map doesn't know classifies nothing (its default would read as forest)
+                        if (!Enum.TryParse<DasikosXarakthrismosEnum>(row[DasikoFieldName].ToString(), out myenum))
+                            continue;
                         res.Add(new DasikoObdevik(row.Geometry, myenum) 
                         {
                             Isxys = isxys

@@ -105,7 +105,7 @@ namespace KtimaDGM.Geometries
             {
                 var colides = true;
                 var destinationAngel = 0;
-                while (colides && destinationAngel < 360 * (7.0 / 8.0))
+                while (colides && destinationAngel <= 360 * (7.0 / 8.0))
                 {
                     var labelPolygon = CalculateEnvelope(labelCenter, width, height).ToPolygon();
                     colides = geometries.Any(g => g.Intersects(labelPolygon));

@@ -30,7 +30,8 @@ namespace KtimaDGM.Geometries
             {
                 return 0;
             }
-            return obj.GetHashCode();
+            // points within the tolerance differ in their coordinates: one hash for all, so Equals decides
+            return 0;
         }
     }
 }

@@ -127,6 +127,14 @@ namespace KtimaDGM.Tests.Plugin
         }
 
         [Fact]
+        public void PointComparerTakesPointsWithinItsToleranceAsOne()
+        {
+            var points = new[] { new KtimaDGM.Geometries.Point { X = 1, Y = 1 }, new KtimaDGM.Geometries.Point { X = 1.0004, Y = 1 }, new KtimaDGM.Geometries.Point { X = 2, Y = 1 } };
+
+            Assert.Equal(new[] { 1.0, 2 }, points.Distinct(new PointEqualityComparer(0.001)).Select(x => x.X));
+        }
+
+        [Fact]
         public void ExcelCreatorWritesTheTableNumbersAsNumbers()
         {
             PluginCulture();
@@ -181,7 +189,8 @@ namespace KtimaDGM.Tests.Plugin
             string forest = ForestShapefile("KATHGORDX", "ΔΔ");
 
             Assert.True(Dasika.ShpTest(forest, out string ok, "windows-1253"), ok);
-            Assert.False(Dasika.ShpTest(ForestShapefile("KATHGORDX", "ΔΓ"), out string badValue, "windows-1253"));
+            string unknown = ForestShapefile("KATHGORDX", "ΔΓ");
+            Assert.False(Dasika.ShpTest(unknown, out string badValue, "windows-1253"));
             Assert.Contains("δασικού χαρακτηρισμού", badValue);
             Assert.False(Dasika.ShpTest(ForestShapefile("KATHGOR", "ΔΔ"), out string noColumn, "windows-1253"));
             Assert.Contains("KATHGORDX", noColumn);
@@ -192,6 +201,11 @@ namespace KtimaDGM.Tests.Plugin
             Assert.Equal(new[] { "ΙΔ1-1", "ΙΔ1-2" }, parts.Select(x => x.Code).OrderBy(x => x));
             Assert.Equal(new bool?[] { false, true }, parts.Select(x => x.IsDasiko));
             Assert.All(parts, x => Assert.Equal(50, x.Area, 6));
+
+            // a category the map doesn't know leaves its half unclassified, not forest
+            parts = Dasika.DasikaList(0.001, "", "windows-1253", unknown, "windows-1253", topo, 0.01).Cast<Dasika.DasikoObdevik>()
+                .OrderBy(x => x.Poly.Centroid.X).ToList();
+            Assert.Equal(new bool?[] { false, null }, parts.Select(x => x.IsDasiko));
         }
 
         [Fact]

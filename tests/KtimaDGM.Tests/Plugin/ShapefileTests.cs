@@ -111,6 +111,11 @@ namespace KtimaDGM.Tests.Plugin
 
             var polyline = Assert.IsType<Polyline>(Assert.Single(read));
             Assert.Equal(50, polyline.Area, 6);
+
+            // a crop that meets the second square only at its corner cuts it to a point, which has no centroid mark
+            crop = (NetTopologySuite.Geometries.Polygon)new NetTopologySuite.IO.WKTReader().Read("POLYGON((5 5,15 5,20 10,15 15,5 15,5 5))");
+            read = ReadFromShapefile(path, Options("0", CentroidTypeEnum.None), PromptStatus.OK, true, false, crop);
+            Assert.Equal(25, Assert.IsType<Polyline>(Assert.Single(read)).Area, 6);
         }
 
         [Fact]
