@@ -48,8 +48,8 @@ namespace ElmeRo
         {
             var assemblyDir = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location);
             var installers = GetCadInstallers(new InstallerDataProvider(assemblyDir));
-            Installer firstInstaller = installers.FirstOrDefault();
-            firstInstaller.Uninstall(firstInstaller.ProductName);
+            foreach (Installer installer in installers)
+                installer.Uninstall(installer.ProductName);
         }
 
         internal static IEnumerable<Installer> GetCadInstallers(IInstallerDataProvider provider)

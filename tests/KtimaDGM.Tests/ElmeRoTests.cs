@@ -92,6 +92,75 @@ namespace KtimaDGM.Tests
             Assert.False(File.Exists(list));
         }
 
+        // Main's uninstall with the installation data beside ElmeRo.exe: none listed, then two products.
+        [Fact]
+        public void UninstallRemovesEveryListedProduct()
+        {
+            string json = Path.Combine(Path.GetDirectoryName(typeof(Program).Assembly.Location), "installation_app_data.json");
+            string shipped = File.ReadAllText(json);
+            Registry.CurrentUser.CreateSubKey(Gstarcad + @"\Applications\KtimaDGM").Close();
+            Registry.CurrentUser.CreateSubKey(Zwcad + @"\Applications\KtimaTools").Close();
+            try
+            {
+                File.WriteAllText(json, "{ ProductAssemblies: [] }");
+                Program.Main(new[] { "U" });
+                File.WriteAllText(json, "{ ProductAssemblies: [ { Name: 'KtimaDGM', Information: [ { CadApp: 'Gstarcad', Path: 'KtimaDGM.dll' } ] },"
+                    + " { Name: 'KtimaTools', Information: [ { CadApp: 'Zwcad', Path: 'KtimaTools.dll' } ] } ] }");
+                Program.Main(new[] { "U" });
+            }
+            finally
+            {
+                File.WriteAllText(json, shipped);
+            }
+            Assert.Null(Registry.CurrentUser.OpenSubKey(Gstarcad + @"\Applications\KtimaDGM"));
+            Assert.Null(Registry.CurrentUser.OpenSubKey(Zwcad + @"\Applications\KtimaTools"));
+        }
+
+        // A ZWCAD release installed after the plug-in holds other applications but not ours; the ZWCAD M release
+        // (read after every ZWCAD one) must still lose ours.
+        [Fact]
+        public void UninstallGoesOnPastAReleaseWithoutThePlugin()
+        {
+            string folder = KtimaDgmFolder();
+            const string zwcadM = @"Software\ZWSOFT\ZWCADM\2024\en-US";
+            Registry.CurrentUser.CreateSubKey(zwcadM).Close();
+            Install(folder);
+            Registry.CurrentUser.CreateSubKey(@"Software\ZWSOFT\ZWCAD\2023\en-US\Applications\OtherApp").Close();
+
+            var first = Program.GetCadInstallers(new InstallerDataProvider(folder)).First();
+            first.Uninstall(first.ProductName);
+
+            Assert.Null(Registry.CurrentUser.OpenSubKey(Zwcad + @"\Applications\KtimaDGM"));
+            Assert.Null(Registry.CurrentUser.OpenSubKey(zwcadM + @"\Applications\KtimaDGM"));
+        }
+
+        // An entry for a CAD missing from the registry (no key at all, or only another release) installs nothing
+        // and the GstarCAD entry after it is still registered.
+        [Theory]
+        [InlineData("ProgeCAD2024", "ProgeCAD2024", null)]
+        [InlineData("ProgeCAD2024", "ProgeCAD2024", @"Software\PSOFT\progeCAD x64\R22")]
+        [InlineData("ActCAD2022", "ActCAD2022", null)]
+        [InlineData("ActCAD2023Standard", "ActCAD2023", null)]
+        public void CadMissingFromTheRegistryLeavesTheNextEntriesInstalled(string cadApp, string cadFolder, string otherRelease)
+        {
+            string root = NewFolder();
+            string folder = Path.Combine(root, "ElmeRo");
+            Directory.CreateDirectory(Path.Combine(root, cadFolder));
+            Directory.CreateDirectory(folder);
+            File.Copy(typeof(ElmeRoTests).Assembly.Location, Path.Combine(folder, "KtimaDGM.dll"));
+            File.WriteAllText(Path.Combine(folder, "installation_app_data.json"), "{ ProductAssemblies: [ { Name: 'KtimaDGM', Information: [ { CadApp: '"
+                + cadApp + "', Path: 'KtimaDGM.dll' }, { CadApp: 'Gstarcad', Path: 'KtimaDGM.dll' } ] } ] }");
+            Registry.CurrentUser.DeleteSubKeyTree(@"Software\PSOFT", false);
+            Registry.CurrentUser.DeleteSubKeyTree(@"Software\ActCAD", false);
+            if (otherRelease != null)
+                Registry.CurrentUser.CreateSubKey(otherRelease).Close();
+            Registry.CurrentUser.CreateSubKey(Gstarcad).Close();
+
+            Install(folder);
+
+            Assert.Equal(Path.Combine(folder, "KtimaDGM.dll"), Registry.CurrentUser.OpenSubKey(Gstarcad + @"\Applications\KtimaDGM").GetValue("LOADER"));
+        }
+
         // ProgeCAD and ActCAD take the folder named after the CAD beside ElmeRo's into ApplicationPlugins.
         [Theory]
         [InlineData("ProgeCAD2022", @"Software\PSOFT\progeCAD x64\R22\progeCAD-PRO:ENG\Profiles\Default\Config", "ApplicationPlugins/KtimaDGM")]

@@ -36,10 +36,12 @@ namespace ElmeRo.Installations
             string text = "";
             if (dllInfo.IsActCAD2022())
             {
-                text = GetActCADReleaseKeys().SelectMany(r => GetActCADSubfolderKeys(r)).First();
+                text = GetActCADReleaseKeys().SelectMany(r => GetActCADSubfolderKeys(r)).FirstOrDefault();
             }
 
-            RegistryKey registryKey = _regCurrentUser.CreateSubKey(text);
+            RegistryKey registryKey = _regCurrentUser.CreateSubKey(text ?? "");
+            if (registryKey.GetValue("HELPPREFIX") == null)
+                return null;
             return Path.Combine(registryKey.GetValue("HELPPREFIX").ToString(), @"..\");
         }
 
@@ -51,7 +53,7 @@ namespace ElmeRo.Installations
 
         private static IEnumerable<string> GetActCADReleaseKeys()
         {
-            return _regCurrentUser.OpenSubKey(_actCADRegistryRoot).GetSubKeyNames();
+            return _regCurrentUser.OpenSubKey(_actCADRegistryRoot)?.GetSubKeyNames() ?? Enumerable.Empty<string>();
         }
 
         public void copyDllsToPluginSubfolder(string applicationPluginSubfolder, string installationFolder)

@@ -132,8 +132,8 @@ namespace ElmeRo.Installations
         {
             return _regCurrentUser
                 .OpenSubKey(_actRegistryRoot)
-                .GetSubKeyNames()
-                .Where(x => x.Equals(actCADVersion, StringComparison.OrdinalIgnoreCase));
+                ?.GetSubKeyNames()
+                .Where(x => x.Equals(actCADVersion, StringComparison.OrdinalIgnoreCase)) ?? Enumerable.Empty<string>();
         }
         private static IEnumerable<string> GetActCADSubfolderKeys(string releaseKey)
         {

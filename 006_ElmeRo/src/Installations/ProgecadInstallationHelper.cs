@@ -107,23 +107,23 @@ namespace ElmeRo.Installations
 				{
 					_mainFolder = GetProgeCADReleaseKeys(_progeCADVersion2024)
 						.SelectMany(r => GetProgeCADSubfolderKeys(r))
-						.First();
+						.FirstOrDefault();
 				}
 				else if (dllInfo.CadProgram.ToUpper() == "Progecad2022".ToUpper())
 				{
 					_mainFolder = GetProgeCADReleaseKeys(_progeCADVersion2022)
 						.SelectMany(r => GetProgeCADSubfolderKeys(r))
-						.First();
+						.FirstOrDefault();
 				}
 				else if (dllInfo.CadProgram.ToUpper() == "Progecad2020".ToUpper())
 				{
 					_mainFolder = GetProgeCADReleaseKeys(_progeCADVersion2020)
 						.SelectMany(r => GetProgeCADSubfolderKeys(r))
-						.First();
+						.FirstOrDefault();
 				}
 			}
 
-			RegistryKey progeCADRegistryKey = Registry.CurrentUser.CreateSubKey(_mainFolder);
+			RegistryKey progeCADRegistryKey = Registry.CurrentUser.CreateSubKey(_mainFolder ?? "");
 			if (progeCADRegistryKey.GetValue("HELPPREFIX") != null)
 			{
 				return Path.Combine(progeCADRegistryKey.GetValue("HELPPREFIX").ToString(), @"..\");
@@ -134,7 +134,7 @@ namespace ElmeRo.Installations
 		private static IEnumerable<String> GetProgeCADReleaseKeys()
 		{
 			return _regCurrentUser.OpenSubKey(_progecadRegistryRoot)
-				.GetSubKeyNames().Where(key => Regex.Match(key, @"^^R\d\d{1}$", RegexOptions.IgnoreCase).Success);
+				?.GetSubKeyNames().Where(key => Regex.Match(key, @"^^R\d\d{1}$", RegexOptions.IgnoreCase).Success) ?? Enumerable.Empty<String>();
 		}
 
 		private static IEnumerable<String> GetProgeCADReleaseKeys(Version progeCADVersion)

@@ -88,7 +88,7 @@ namespace ElmeRo.RegistryEditors
                     using (var registryKey = _regCurrentUser.OpenSubKey(key, true))
                     {
                         if (registryKey != null)
-                            registryKey.DeleteSubKeyTree(_dllInfo.ProductName);
+                            registryKey.DeleteSubKeyTree(_dllInfo.ProductName, false);
                     }
                 }
                 return true;
@@ -103,8 +103,8 @@ namespace ElmeRo.RegistryEditors
         {
             return _regCurrentUser
                 .OpenSubKey(_acadRegistryRoot)
-                .GetSubKeyNames()
-                .Where(key => Regex.Match(key, @"^R\d\d\.\d{1}$", RegexOptions.IgnoreCase).Success);
+                ?.GetSubKeyNames()
+                .Where(key => Regex.Match(key, @"^R\d\d\.\d{1}$", RegexOptions.IgnoreCase).Success) ?? Enumerable.Empty<string>();
         }
 
         private static IEnumerable<string> GetAcadReleaseKeys_2012()
@@ -168,8 +168,8 @@ namespace ElmeRo.RegistryEditors
         {
             return _regCurrentUser
                 .OpenSubKey(_gstarcadRegistryRoot)
-                .GetSubKeyNames()
-                .Where(key => key.StartsWith("R24", StringComparison.OrdinalIgnoreCase));
+                ?.GetSubKeyNames()
+                .Where(key => key.StartsWith("R24", StringComparison.OrdinalIgnoreCase)) ?? Enumerable.Empty<string>();
 
         }
 
