@@ -8,7 +8,7 @@ namespace KtimaDGM.Tests
     public class UIManagerTests
     {
         // A form like frmParameters: a group box holding a check box, a text box, a tagged
-        // drop-down list and a multi-select list box.
+        // drop-down list and a multi-select list box; and a user control holding a text box.
         private static Form NewForm()
         {
             var f = new Form { Name = "frmTest" };
@@ -23,6 +23,9 @@ namespace KtimaDGM.Tests
             lst.Items.AddRange(new object[] { "A", "B", "C" });
             g.Controls.Add(lst);
             f.Controls.Add(g);
+            var uc = new UserControl { Name = "ucScale" };
+            uc.Controls.Add(new TextBox { Name = "txtScale" });
+            f.Controls.Add(uc);
             return f;
         }
 
@@ -41,6 +44,8 @@ namespace KtimaDGM.Tests
                 var lst = Find<ListBox>(f, "lstLayers");
                 lst.SetSelected(0, true);
                 lst.SetSelected(2, true);
+                Find<UserControl>(f, "ucScale").Height = 60;
+                Find<TextBox>(f, "txtScale").Text = "1000";
                 saved = UIManager.GetUserSettings(f, null);
             }
 
@@ -54,6 +59,8 @@ namespace KtimaDGM.Tests
                 Assert.Equal("TOPO_PROP", cmb.Tag);
                 Assert.Equal("DASIKA", Find<ComboBox>(f, "cmbLayer").Text);
                 Assert.Equal(new[] { 0, 2 }, Find<ListBox>(f, "lstLayers").SelectedIndices.Cast<int>());
+                Assert.Equal(60, Find<UserControl>(f, "ucScale").Height);
+                Assert.Equal("1000", Find<TextBox>(f, "txtScale").Text);
             }
         }
 

@@ -151,7 +151,8 @@ namespace Sydevex.WinForm.Controls {
                 e.Graphics.DrawImage(this.image, sourceRectangle, newRectangle, GraphicsUnit.Pixel);
                 foreach (Point point in this.Points) {
                     var transformPoint = new System.Drawing.PointF[] { new System.Drawing.PointF(point.PointF.X, point.PointF.Y) };
-                    this.ZoomInfo.ToMatrix().TransformPoints(transformPoint);
+                    using (var matrix = this.ZoomInfo.ToMatrix())
+                        matrix.TransformPoints(transformPoint);
                     e.Graphics.DrawIcon(point.Icon, (int)transformPoint[0].X + point.AnchorDx, (int)transformPoint[0].Y + point.AnchorDy);
                     if (!string.IsNullOrEmpty(point.Name)) {
                         this.DrawText(point.Name, 7, e.Graphics, (int)transformPoint[0].X, (int)transformPoint[0].Y);
@@ -159,7 +160,8 @@ namespace Sydevex.WinForm.Controls {
                 }
                 foreach (Line line in this.Lines) {
                     var transformPoints = new System.Drawing.PointF[] { line.StartPoint, line.EndPoint };
-                    this.ZoomInfo.ToMatrix().TransformPoints(transformPoints);
+                    using (var matrix = this.ZoomInfo.ToMatrix())
+                        matrix.TransformPoints(transformPoints);
                     e.Graphics.DrawLine(line.Pen, transformPoints[0], transformPoints[1]);
                     if (!string.IsNullOrEmpty(line.Label))
                         this.DrawText(line.Label, 9, e.Graphics, (int)transformPoints.Average(x => x.X), (int)transformPoints.Average(x => x.Y));
@@ -252,10 +254,14 @@ namespace Sydevex.WinForm.Controls {
             x += 5;
             y += 5;
 
-            var size1 = e.MeasureString(text, new Font(new FontFamily("Verdana"), size, FontStyle.Italic));
-            e.FillRectangle(Brushes.LightYellow, x - 1, y - 1, size1.Width + 2, size1.Height + 2);
-            e.DrawRectangle(new Pen(Brushes.Black), x - 1, y - 1, size1.Width + 2, size1.Height + 2);
-            e.DrawString(text, new Font(new FontFamily("Verdana"), size, FontStyle.Italic), Brushes.Red, x, y);
+            using (var fontFamily = new FontFamily("Verdana"))
+            using (var font = new Font(fontFamily, size, FontStyle.Italic))
+            using (var pen = new Pen(Brushes.Black)) {
+                var size1 = e.MeasureString(text, font);
+                e.FillRectangle(Brushes.LightYellow, x - 1, y - 1, size1.Width + 2, size1.Height + 2);
+                e.DrawRectangle(pen, x - 1, y - 1, size1.Width + 2, size1.Height + 2);
+                e.DrawString(text, font, Brushes.Red, x, y);
+            }
         }
 
         void DrawTextHalo(string text, Graphics e, int x, int y, float HaloSize) {

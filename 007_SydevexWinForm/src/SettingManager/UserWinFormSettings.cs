@@ -329,7 +329,7 @@ namespace Sydevex.WinForm.SettingManager
                     isRecursive = false;
                 }
                 else if (c is UserControl)
-                    node = GetControlValue((XmlDocument) m, (UserControl) c);
+                    node = GetControlValue(m, (UserControl) c);
 
                 else if (c.Controls.Count > 0)
                     node = m.OwnerDocument.CreateElement(GetControlName(c));
@@ -454,13 +454,14 @@ namespace Sydevex.WinForm.SettingManager
             return ctl;
         }
 
-        private static XmlNode GetControlValue(XmlDocument m, UserControl c)
+        private static XmlNode GetControlValue(XmlNode m, UserControl c)
         {
+            var doc = m as XmlDocument ?? m.OwnerDocument;
             var width = c.Size.Width;
             var height = c.Size.Height;
-            var ctl = m.CreateElement(c.Name);
+            var ctl = doc.CreateElement(c.Name);
             m.AppendChild(ctl);
-            var node1 = m.CreateElement("Size");
+            var node1 = doc.CreateElement("Size");
             ctl.AppendChild(node1);
             node1.AppendChild(GetControlValue(ctl, "Width", Convert.ToString(width)));
             node1.AppendChild(GetControlValue(ctl, "Height", Convert.ToString(height)));
