@@ -203,19 +203,40 @@ Public Class DwgToGeom
         Dim coordinates As List(Of Coordinate) = New List(Of Coordinate)()
         If (polyline2d.PolyType = Poly2dType.SimplePoly) Then
             Dim Tr As Transaction = polyline2d.Database.TransactionManager.StartTransaction
+            Dim vertices As List(Of Vertex2d) = New List(Of Vertex2d)()
             For Each id As ObjectId In polyline2d
                 Dim vertex As Vertex2d =
                 DirectCast(Tr.GetObject(id, OpenMode.ForRead), Vertex2d)
-                coordinates.Add(Me.GetCoordinate(vertex.Position))
+                vertices.Add(vertex)
             Next id
+            ' As for a lightweight polyline, each segment contributes its start point, or for a
+            ' bulged (arc) segment its approximated points minus the end.
+            For i As Integer = 0 To vertices.Count - 1
+                If vertices(i).Bulge <> 0 AndAlso (i < vertices.Count - 1 OrElse polyline2d.Closed) Then
+                    coordinates.AddRange(Me.GetApproximatedCurveCoordinates(vertices(i), vertices((i + 1) Mod vertices.Count)))
+                Else
+                    coordinates.Add(Me.GetCoordinate(vertices(i).Position))
+                End If
+            Next i
             Tr.Commit()
             Tr.Dispose()
         Else
+            ' A curve-fit polyline explodes into arcs, a spline-fit one into lines.
             Dim entities As DBObjectCollection = New DBObjectCollection()
             polyline2d.Explode(entities)
-            For Each ent As Line In entities
-                coordinates.Add(Me.GetCoordinate(ent.StartPoint))
-                coordinates.Add(Me.GetCoordinate(ent.EndPoint))
+            For Each ent As Curve In entities
+                If TypeOf ent Is Arc Then
+                    ' An arc runs counterclockwise, so a clockwise segment's arc starts where the
+                    ' segment ends: its points are reversed when its end is the nearer to where the
+                    ' segment starts.
+                    Dim arcCoordinates As Coordinate() = Me.GetApproximatedCurveCoordinates(CType(ent, Arc))
+                    Dim segmentStart As Coordinate = If(coordinates.Count = 0, Me.GetCoordinate(polyline2d.StartPoint), coordinates.Last)
+                    If arcCoordinates.Last.Distance(segmentStart) < arcCoordinates.First.Distance(segmentStart) Then Array.Reverse(arcCoordinates)
+                    coordinates.AddRange(arcCoordinates)
+                Else
+                    coordinates.Add(Me.GetCoordinate(ent.StartPoint))
+                    coordinates.Add(Me.GetCoordinate(ent.EndPoint))
+                End If
             Next ent
             entities.Dispose()
         End If
@@ -381,7 +402,7 @@ Public Class DwgToGeom
             For Each row In tab
 
                 'Reading Drawing Blocks Feature Properties from their Block Comment
-                Dim properties As New Dictionary(Of String, String) 'Name,Datatype
+                Dim properties As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) 'Name,Datatype
                 ' Environment.NewLine is passed where a Char array is expected, so the comment
                 ' is split on every CR or LF character. RemoveEmptyEntries drops the blank
                 ' piece between CR and LF, so comments with bare LF line breaks parse the same
@@ -393,9 +414,9 @@ Public Class DwgToGeom
                     ' yield exactly two tokens are ignored without notice.
                     Dim dets = propDet.Split(New Char() {}, StringSplitOptions.RemoveEmptyEntries)
                     If dets.Length = 2 Then
-                        ' Add throws if the comment declares the same property name twice.
-                        ' Names keep their case, while types are upper-cased to match the keys
-                        ' of datatypes.
+                        ' Add throws if the comment declares the same property name twice, in
+                        ' any case. Names keep their case, while types are upper-cased to match
+                        ' the keys of datatypes.
                         properties.Add(dets(0).Trim,
                                             dets(1).Trim.ToUpper)
                     End If
@@ -465,9 +486,8 @@ Public Class DwgToGeom
                             ' declared column are skipped.
                             If featureDataTable.Columns(Tag) IsNot Nothing Then
 
-                                ' The property dictionary is case-sensitive, so a tag that
-                                ' matches a column only when case is ignored is silently not
-                                ' written.
+                                ' The property dictionary ignores case too, as tags are upper
+                                ' case whatever case the comment declares the name in.
                                 If properties.TryGetValue(Tag, datatype) Then
 
                                     Dim dbTextString As Object = TextString
@@ -489,10 +509,8 @@ Public Class DwgToGeom
                             End If
 
                         Catch ex1 As Exception
-                            ' This lookup uses the upper-cased tag, but the dictionary keeps
-                            ' declared names as written and compares case-sensitively. The
-                            ' fallback below therefore only runs for properties declared in
-                            ' upper case.
+                            ' The dictionary ignores case, so the upper-cased tag finds the
+                            ' declared property whatever its case.
                             If properties.TryGetValue(Tag.ToUpper,
                                     datatype) Then
                                 ' Dates are retried as day/month/four-digit year. Text that
@@ -550,10 +568,10 @@ Public Class DwgToGeom
     Public Property ArcApproximationTolerance As Double = 0.05
 
     ''' <summary>
-    ''' This is the point count used when an arc spans fewer than this many tolerance steps;
-    ''' longer arcs get a point per step. It must be at least 2, or the step division below
-    ''' divides by zero. With the default of 2, radius 10 and tolerance 0.05 give steps of about
-    ''' 0.2 rad, so a quarter arc (1.57 rad) gets 9 points.
+    ''' This is the least point count, used when an arc spans fewer tolerance steps than these
+    ''' points make chords; longer arcs get a point per step. It must be at least 2, or the step
+    ''' division below divides by zero. With the default of 2, radius 10 and tolerance 0.05 give
+    ''' steps of about 0.2 rad, so a quarter arc (1.57 rad) gets 9 points.
     ''' </summary>
     Public Property ArcMaxVertices As Integer = 2
 
@@ -578,6 +596,22 @@ Public Class DwgToGeom
         ' The last approximated point is the arc's end, which is also the polyline's next
         ' vertex. Dropping it keeps that vertex from appearing twice.
         Return coordinates.Take(coordinates.Count - 1).ToArray
+    End Function
+
+    ''' <summary>
+    ''' The arc segment from a bulged 2D polyline vertex to the next vertex, as a lightweight
+    ''' polyline's arc segment gives it. The bulge, positive counterclockwise, is the sagitta over
+    ''' half the chord, so the arc's middle lies that far off the chord's middle, to the right of
+    ''' the chord for a positive bulge.
+    ''' </summary>
+    Private Function GetApproximatedCurveCoordinates(ByVal vertex As Vertex2d, ByVal nextVertex As Vertex2d) As Coordinate()
+        Dim startPoint As Point3d = vertex.Position
+        Dim endPoint As Point3d = nextVertex.Position
+        Dim middlePoint As Point3d = New Point3d(
+            (startPoint.X + endPoint.X + vertex.Bulge * (endPoint.Y - startPoint.Y)) / 2,
+            (startPoint.Y + endPoint.Y - vertex.Bulge * (endPoint.X - startPoint.X)) / 2,
+            startPoint.Z)
+        Return Me.GetApproximatedCurveCoordinates(New CircularArc3d(startPoint, middlePoint, endPoint))
     End Function
 
     Private Function GetApproximatedCurveCoordinates(ByVal arc As Arc) As Coordinate()
@@ -607,7 +641,7 @@ Public Class DwgToGeom
 
         Dim coordinates As List(Of Coordinate) = New List(Of Coordinate)()
         Dim nSegments As Integer
-        If ((endAngle - arc.StartAngle) / alpha < Me.ArcMaxVertices) Then
+        If ((endAngle - arc.StartAngle) / alpha < Me.ArcMaxVertices - 1) Then
             nSegments = Me.ArcMaxVertices
         Else
             ' The point count is the step count rounded up plus one, so both ends are

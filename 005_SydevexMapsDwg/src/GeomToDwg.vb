@@ -163,12 +163,12 @@ Public Class GeomToDwg
 	Public Function GetPolyline3d(ByVal linearRing As ILinearRing) As Polyline3d
 		Dim points = New Point3dCollection()
 
-		For Each coordinate In linearRing.Coordinates
+		For Each coordinate In linearRing.Coordinates.Take(linearRing.NumPoints - 1)
 			points.Add(GetPoint3d(coordinate))
 		Next
 
-		' The ring's repeated closing coordinate is added as well, and the polyline is also marked
-		' closed.
+		' The ring's repeated closing coordinate is left out, and the closed polyline draws that
+		' segment instead.
 		Return New Polyline3d(Poly3dType.SimplePoly, points, True)
 	End Function
 
@@ -186,7 +186,8 @@ Public Class GeomToDwg
 	Public Function GetPolyline2d(ByVal linearRing As ILinearRing) As Polyline2d
 		Dim points = New Point3dCollection()
 
-		For Each coordinate In linearRing.Coordinates
+		' The ring's repeated closing coordinate is left out: the closed polyline draws that segment.
+		For Each coordinate In linearRing.Coordinates.Take(linearRing.NumPoints - 1)
 			points.Add(GetPoint3d(coordinate))
 		Next
 

@@ -77,9 +77,9 @@ Public Module GrDraw
 	''' <param name="directionY">方向Y坐标</param>
 	Public Sub DisplayDirection(ByVal x As Double, ByVal y As Double, ByVal directionX As Double, ByVal directionY As Double)
 		' The arrow has a fixed shaft of 1 drawing unit, and its two barbs start 0.5 units from
-		' (x,y). When the direction point equals (x,y), Atan2 returns 0 and the arrow is still
-		' drawn.
-		Dim ang As Double = Math.Atan2(directionY - y, directionX - x)
+		' (x,y). The angle is an azimuth, from +Y clockwise, as the sines and cosines below take
+		' it. When the direction point equals (x,y), Atan2 returns 0 and the arrow is still drawn.
+		Dim ang As Double = Math.Atan2(directionX - x, directionY - y)
 		' Double(2) holds three elements, and Z stays 0.
 		Dim point1 = New Double(2) {}
 		Dim point2 = New Double(2) {}

@@ -357,6 +357,14 @@ namespace Gssoft.Gscad.DatabaseServices
                 Vertices.Add(new Vertex2d(vertices[i], bulges != null && i < bulges.Count ? bulges[i] : 0, startWidth, endWidth, 0));
         }
         internal override Point3d Pos(Vertex2d v) => v.Position;
+        /// <summary>As the CAD explodes it: with bulges, an arc (counterclockwise) for each bulged segment, as a lightweight polyline.</summary>
+        public override void Explode(DBObjectCollection set)
+        {
+            if (Live.All(v => v.Bulge == 0)) { base.Explode(set); return; }
+            var pl = new Polyline { Closed = Closed, Elevation = Live.First().Position.Z, Layer = Layer, Color = Color, Linetype = Linetype };
+            foreach (var v in Live) pl.AddVertexAt(pl.NumberOfVertices, new Point2d(v.Position.X, v.Position.Y), v.Bulge, 0, 0);
+            pl.Explode(set);
+        }
     }
 
     [ArxName("AcDb3dPolyline", "POLYLINE")]

@@ -133,6 +133,14 @@ namespace Gssoft.Gscad.Geometry
         public Point3d EndPoint { get; }
         public CircularArc3d(Point3d center, Vector3d normal, double radius, Point3d start, Point3d end)
         { Center = center; Normal = normal; Radius = radius; StartPoint = start; EndPoint = end; }
+        /// <summary>The arc from start through point to end (in the XY plane); its normal is -Z when they turn clockwise.</summary>
+        public CircularArc3d(Point3d start, Point3d point, Point3d end)
+        {
+            double ax = point.X - start.X, ay = point.Y - start.Y, bx = end.X - start.X, by = end.Y - start.Y, d = 2 * (ax * by - ay * bx);
+            double a2 = ax * ax + ay * ay, b2 = bx * bx + by * by;
+            Center = new Point3d(start.X + (by * a2 - ay * b2) / d, start.Y + (ax * b2 - bx * a2) / d, start.Z);
+            Radius = Center.DistanceTo(start); Normal = d > 0 ? Vector3d.ZAxis : -Vector3d.ZAxis; StartPoint = start; EndPoint = end;
+        }
     }
 
     public class Point3dCollection : List<Point3d>
