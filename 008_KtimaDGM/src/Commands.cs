@@ -813,15 +813,12 @@ namespace KtimaDGM
                 //redraw the pst kaek polygons that remain
                 foreach (var geot in pstDgmStill.ValidPolygons)
                 {
-                    if (!foundPolys.Any(x => x.Equals(geot)))
+                    Entity pstPolyline = Active.LowReverseConverter.GetEntity("AcDbPolyline", geot.ExteriorRing);
+                    pstPolyline.Layer = "PST_KAEK";
+                    IPoint pstCentroid = centroidPstChanged.FirstOrDefault(x => geot.Contains(x));
+                    if (pstCentroid != null)
                     {
-                        Entity pstPolyline = Active.LowReverseConverter.GetEntity("AcDbPolyline", geot.ExteriorRing);
-                        pstPolyline.Layer = "PST_KAEK";
-                        IPoint pstCentroid = centroidPstChanged.FirstOrDefault(x => geot.Contains(x));
-                        if (pstCentroid != null)
-                        {
-                            Active.AppendEntity(pstPolyline);
-                        }
+                        Active.AppendEntity(pstPolyline);
                     }
                 }
 

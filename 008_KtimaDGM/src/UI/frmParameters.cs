@@ -466,6 +466,7 @@ namespace KtimaDGM.UI
                 double.TryParse(txtBlockRefHeight.Text, out _dblTest) && _dblTest > 0 &&
                 double.TryParse(txtDistWidth.Text, out _dblTest) && _dblTest > 0 &&
                 double.TryParse(txtTableMaxHeight.Text, out _dblTest) && _dblTest > 0 &&
+                double.TryParse(txtDimHeight.Text, out _dblTest) && _dblTest > 0 &&
                 double.TryParse(txtOffsetValue.Text, out double val2) && 
                 double.TryParse(txtDasikaTolerance.Text, out double val3) &&
                 Enum.TryParse<DirectionEnum>(cmbPolylineDirectionCB.Text, out DirectionEnum dir_enum) &&
@@ -722,9 +723,7 @@ namespace KtimaDGM.UI
             if (checkBox_distCad != null)
                 checkBox_distCad.Enabled = checkBox.Checked && checkBox.Enabled;
 
-            IEnumerable<CheckBox> checkBoxes = groupBox2.Controls.OfType<CheckBox>().Where(x => x.Name.Contains("chkCreate"));
-
-            yesButton.Enabled = checkBoxes.Any(x => x.Checked && x.Enabled == true);
+            CheckOk(sender, e);
         }
 
         /// <summary>
@@ -3029,6 +3028,7 @@ namespace KtimaDGM.UI
         this.txtDasikaTolerance.TabIndex = 4;
         this.txtDasikaTolerance.Text = "0.01";
         this.txtDasikaTolerance.TextAlign = System.Windows.Forms.HorizontalAlignment.Right;
+        this.txtDasikaTolerance.TextChanged += new System.EventHandler(this.CheckOk);
         // 
         // btnSelectKyrosh
         // 

@@ -82,8 +82,8 @@ namespace KtimaDGM.Tests.Plugin
             Draw(dwgtype, delete: false);
 
             AssertParcels("DGM_PROP_FINAL", Box(0, 0, 14, 10), Box(14, 0, 20, 10), Box(20, 0, 30, 10));
-            // The cadastre keeps the parcels that changed, as they were, and every label.
-            AssertParcels("PST_KAEK", Box(0, 0, 10, 10), Box(10, 0, 20, 10));
+            // The cadastre keeps its parcels as they were, the unchanged C too, and every label.
+            AssertParcels("PST_KAEK", Box(0, 0, 10, 10), Box(10, 0, 20, 10), Box(20, 0, 30, 10));
             Assert.Equal(new Point3d(15, 5, 0), Labels("PST_KAEK")["B"]);
             Assert.Equal(new[] { "A", "B", "C" }, Labels("PST_KAEK").Keys.OrderBy(x => x));
             Assert.DoesNotContain("DGM_PROP_FINAL-TO_EXAMINE", Active.ListofAllLayers());

@@ -102,6 +102,36 @@ namespace KtimaDGM.Tests.Plugin
             }
         }
 
+        // OK waits for every size and the forest tolerance to be a number, whichever box the user changed last.
+        [Fact]
+        public void OkStaysOffWhileASizeOrTheForestToleranceIsNoNumber()
+        {
+            PluginCulture();
+            Application.DocumentManager.Add("");
+            Square("PST_KAEK", 0, 0, "050681203001");
+            Square("DGM_PROP_FINAL", 0, 0, "050681203001");
+
+            using (var f = new frmParameters(Commands.GetKthmClasses(), 0.001))
+            {
+                var ok = Find<Button>(f, "yesButton");
+                Find<RadioButton>(f, "radioBtnGeometrikiMetavoli").Checked = true;
+                Find<CheckBox>(f, "chkCreateDgm").Checked = true;
+                Assert.True(ok.Enabled);
+
+                Find<TextBox>(f, "txtAreasCol1Width").Text = "";
+                Find<CheckBox>(f, "chkCreatePst").Checked = true;
+                Assert.False(ok.Enabled);
+                Find<TextBox>(f, "txtAreasCol1Width").Text = "0.060";
+
+                Find<TextBox>(f, "txtDimHeight").Text = "";
+                Assert.False(ok.Enabled);
+                Find<TextBox>(f, "txtDimHeight").Text = "0.002";
+
+                Find<TextBox>(f, "txtDasikaTolerance").Text = "";
+                Assert.False(ok.Enabled);
+            }
+        }
+
         [Fact]
         public void LabelerNamesSharedVerticesOnceWithOneNumberingPerPrefix()
         {

@@ -166,7 +166,7 @@ namespace KtimaDGM.Utils.PdfSign
                     {
                         System.Windows.Forms.MessageBox.Show(save);
                     }
-                    var p = new Process
+                    using (var p = new Process
                     {
                         StartInfo =
                         {
@@ -175,8 +175,10 @@ namespace KtimaDGM.Utils.PdfSign
                             FileName = Environment.OSVersion.Platform == PlatformID.Unix ? "xdg-open" : save,
                             Arguments = Environment.OSVersion.Platform == PlatformID.Unix ? "\"" + save.Trim().Replace('\\', '/') + "\"" : save.Trim()
                         }
-                    };
-                    p.Start();
+                    })
+                    {
+                        p.Start();
+                    }
                 }
                 catch (Exception exception)
                 {

@@ -55,6 +55,7 @@ namespace KtimaDGM.Utils.PdfSign
                 }
                 catch (Exception)
                 {
+                    throw;
                 }
             }
         }
