@@ -34,7 +34,7 @@ namespace Sydevex.Maps.Controls
         }
         private void ProfilerChart_MouseMove(object sender, MouseEventArgs e)
         {
-            if (ShowCurrentPosition)
+            if (ShowCurrentPosition && lengthLocationMap != null)
             {
                 ChartArea chartArea = this.ChartAreas[0];
                 Axis x = chartArea.AxisX;
@@ -92,7 +92,7 @@ namespace Sydevex.Maps.Controls
         
             this.ChartAreas[AreaName].AxisY.IsStartedFromZero = false;
             this.ChartAreas[AreaName].AxisY.MajorGrid.Enabled = false;
-            this.ChartAreas[AreaName].AxisX.IntervalType = DateTimeIntervalType.Number;
+            this.ChartAreas[AreaName].AxisY.IntervalType = DateTimeIntervalType.Number;
             this.ChartAreas[AreaName].AxisY.Interval = 0;
             this.ChartAreas[AreaName].AxisY.LabelStyle.Format = LABEL_FORMAT;
 

@@ -216,10 +216,13 @@ namespace Sydevex.Maps.Dxf
             if (bom[0] == 0xfe && bom[1] == 0xff) return Encoding.BigEndianUnicode; //UTF-16BE
             if (bom[0] == 0 && bom[1] == 0 && bom[2] == 0xfe && bom[3] == 0xff) return Encoding.UTF32;
 
-            using (StreamReader sr = new StreamReader(filename))
+            //read strictly as UTF-8: a file in a single-byte code page fails and is read in that code page
+            using (StreamReader sr = new StreamReader(filename, new UTF8Encoding(false, true)))
             {
-                var Text = sr.ReadToEnd();
-                bool Include = Text.Any(x => Strings.Asc(x) > 127);
+                string Text;
+                try { Text = sr.ReadToEnd(); }
+                catch (DecoderFallbackException) { return Encoding.Default; }
+                bool Include = Text.Any(x => x > 127);
                 if (Include)
                     return Encoding.UTF8;
                 else

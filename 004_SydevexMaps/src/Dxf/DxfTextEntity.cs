@@ -2,8 +2,10 @@ using OSGeo.OGR;
 using System;
 using System.Collections.Generic;
 using System.Drawing;
+using System.Globalization;
 using System.Linq;
 using System.Text;
+using System.Text.RegularExpressions;
 
 namespace Sydevex.Maps.Dxf
 {
@@ -20,12 +22,14 @@ namespace Sydevex.Maps.Dxf
             {
                 if (StyleString.StartsWith("LABEL(") == true)
                 {
-                    var lst = StyleString.Split(',').ToList();
+                    //split at the commas outside the quoted values, as the text may hold commas
+                    var lst = Regex.Split(StyleString, @",(?=(?:(?:[^""\\]|\\.)*""(?:[^""\\]|\\.)*"")*(?:[^""\\]|\\.)*$)").ToList();
                     if (lst.Any(x => x.StartsWith("a:")) == true)
                     {
-                        Rotation = Convert.ToDouble(lst.FirstOrDefault(x => x.StartsWith("a:")).Substring(2));
+                        Rotation = Convert.ToDouble(lst.FirstOrDefault(x => x.StartsWith("a:")).Substring(2), CultureInfo.InvariantCulture);
                     }
-                    this.Height = Convert.ToDouble(lst.FirstOrDefault(x => x.StartsWith("s:")).Substring(2));
+                    //the size ends with its unit, g (ground units)
+                    this.Height = Convert.ToDouble(lst.FirstOrDefault(x => x.StartsWith("s:")).Substring(2).TrimEnd('g'), CultureInfo.InvariantCulture);
                     this.Color = ColorTranslator.FromHtml(lst.FirstOrDefault(x => x.StartsWith("c:")).Substring(2, 7));
                     this.TextString = lst.FirstOrDefault(x => x.StartsWith("t:")).Substring(2);
                     this.TextString = this.TextString.Substring(1, this.TextString.Length - 2);

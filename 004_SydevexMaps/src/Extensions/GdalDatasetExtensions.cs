@@ -52,8 +52,9 @@ namespace Sydevex.Maps.Extensions
 
             if (!env.Intersects(coordinate))
                 return null;
-            int rasterRow = (int)Math.Floor((coordinate.Y - env.MaxY) / dy);
-            int rasterColumn = (int)Math.Ceiling((coordinate.X - env.MinX) / dx - 1);
+            //a coordinate on the right or bottom edge lies in the last column or row
+            int rasterRow = Math.Min((int)Math.Floor((coordinate.Y - env.MaxY) / dy), image.RasterYSize - 1);
+            int rasterColumn = Math.Min((int)Math.Floor((coordinate.X - env.MinX) / dx), image.RasterXSize - 1);
 
             Band b = image.GetRasterBand(bandindex);
 
@@ -101,7 +102,7 @@ namespace Sydevex.Maps.Extensions
             {
                 for (int i = 0; i < affinetransform.Length; i++)
                 {
-                    sw.WriteLine(affinetransform[i].ToString());
+                    sw.WriteLine(affinetransform[i].ToString(System.Globalization.CultureInfo.InvariantCulture));
                 }
                 sw.Close();
             }

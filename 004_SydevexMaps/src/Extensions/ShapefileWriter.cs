@@ -108,7 +108,7 @@ namespace Sydevex.Maps.Extensions
 
         public static bool DeleteShapefile(string ShapeFile)
         {
-            var shapefilestodelete = Directory.GetFiles(Path.GetDirectoryName(ShapeFile)).Where(x => Path.GetFileNameWithoutExtension(ShapeFile) == Path.GetFileNameWithoutExtension(x) && ShapeFileExtensions.Contains(Path.GetExtension(x).ToLower())).ToList();
+            var shapefilestodelete = Directory.GetFiles(Path.GetDirectoryName(Path.GetFullPath(ShapeFile))).Where(x => Path.GetFileNameWithoutExtension(ShapeFile) == Path.GetFileNameWithoutExtension(x) && ShapeFileExtensions.Contains(Path.GetExtension(x).ToLower())).ToList();
             foreach (var item in shapefilestodelete)
             {
                 if (IsFileLocked(new FileInfo(item)))

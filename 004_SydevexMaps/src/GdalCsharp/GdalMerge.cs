@@ -55,25 +55,30 @@ namespace Sydevex.Maps.GdalCsharp
                 outputset = CreateNewOutputDataset(numberOfBands);
             }
 
-            if (_args.OutputBandsNoDataValue.HasValue)
+            try
             {
-                SetNoDataValueToOutputset(outputset);
-            }
+                if (_args.OutputBandsNoDataValue.HasValue)
+                {
+                    SetNoDataValueToOutputset(outputset);
+                }
 
-            if (_args.PreInitializedValues != null)
+                if (_args.PreInitializedValues != null)
+                {
+                    PreInitializeOutputset(outputset);
+                }
+
+                if (_args.CreateOnly)
+                {
+                    return _outputfile;
+                }
+
+                CopyFilesFromSourceToInput(outputset, numberOfBands);
+            }
+            finally
             {
-                PreInitializeOutputset(outputset);
+                _sets.ToList().ForEach(x => x.Dispose());
+                outputset.Dispose();
             }
-
-            if (_args.CreateOnly)
-            {
-                return _outputfile;
-            }
-
-            CopyFilesFromSourceToInput(outputset, numberOfBands);
-
-            _sets.ToList().ForEach(x => x.Dispose());
-            outputset.Dispose();
 
             return _outputfile;
         }        
@@ -319,13 +324,15 @@ namespace Sydevex.Maps.GdalCsharp
                 return;
             }
 
-            Band srcBand = Gdal.Open(source.File, Access.GA_ReadOnly).GetRasterBand(s_band_n);
+            Dataset srcSet = Gdal.Open(source.File, Access.GA_ReadOnly);
+            Band srcBand = srcSet.GetRasterBand(s_band_n);
             Band dstBand = target.GetRasterBand(t_band_n);
 
             CopyMachine worker = new CopyMachine(srcBand, xOffsetInSource, yOffsetInSource, xWidthInSource, yWidthInSource,
                                                           dstBand, newXoffsetInOutput, newYoffsetInOutput, newXlength, newYlength,
                                                           noDataValue);
             worker.RasterCopy();
+            srcSet.Dispose();
         }
 
         #endregion

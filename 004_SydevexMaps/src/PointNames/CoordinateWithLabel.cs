@@ -11,7 +11,7 @@ namespace Sydevex.Maps.PointNames
     public class CoordinateWithLabel : Coordinate
     {
         static Font Font = new Font("Arial", 10, GraphicsUnit.Point);
-        static Graphics g = new PrintDocument().PrinterSettings.CreateMeasurementGraphics();
+        static Graphics g = Graphics.FromImage(new Bitmap(1, 1));
         private double width;
         private double height;
         private Envelope envelope;

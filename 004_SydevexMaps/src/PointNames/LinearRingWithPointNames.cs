@@ -68,7 +68,7 @@ namespace Sydevex.Maps.PointNames
 
                             collides = collides || newgeoms.Any(x => x.Intersects(coo.Envelope));
 
-                            if (collides)
+                            if (collides && k < 15)
                             {
                                 var angle = Math.Cos(bis + angles[k]);
                                 var cangle = Math.Sin(bis + angles[k]);
@@ -81,7 +81,7 @@ namespace Sydevex.Maps.PointNames
                             }
 
                             k++;
-                        } while (collides && k < 15);
+                        } while (collides && k <= 15); //the position set with the last angle is tested too
 
                         distance++;
 
@@ -202,7 +202,7 @@ namespace Sydevex.Maps.PointNames
 
             if (i == 0)
             {
-                sequence.Add(Coordinates[Coordinates.Length - 1]);
+                sequence.Add(Coordinates[Coordinates.Length - 2]); //the last coordinate repeats the first
             }
             else
             {
@@ -213,7 +213,7 @@ namespace Sydevex.Maps.PointNames
 
             if (i == Coordinates.Length - 1)
             {
-                sequence.Add(Coordinates[0]);
+                sequence.Add(Coordinates[1]);
             }
             else
             {

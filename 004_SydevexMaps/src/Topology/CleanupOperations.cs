@@ -151,11 +151,14 @@ namespace Sydevex.Maps.Topology
         /// <returns></returns>
         public static ILinearRing ChangeOrigin(ILinearRing ring, int origin, Orientation orientation)
         {
-            if (origin > ring.Coordinates.Count())
+            if (origin >= ring.Coordinates.Count())
             {
                 throw new Exception("origin not in ring");
             }
+            Coordinate o = ring.Coordinates[origin];
             ring = DeleteZeroLengthSegments(new IGeometry[] { ring }).First() as ILinearRing;
+            //the origin's index in the ring without its repeated vertexes
+            origin = Array.FindIndex(ring.Coordinates, x => x.Equals2D(o));
             Coordinate[] cs = ring.Coordinates;
             List<Coordinate> newcoos = new List<Coordinate>();
             for (int i = origin; i < cs.Length - 1; i++)

@@ -28,7 +28,7 @@ namespace Sydevex.Maps.Topology
         {
             if (obj == null || GetType() != obj.GetType())
                 return false;
-            return base.Equals(obj) && UserData.Equals(((LineSegmentData) obj).UserData);
+            return base.Equals(obj) && object.Equals(UserData, ((LineSegmentData) obj).UserData);
         }
     }
 }

@@ -103,9 +103,9 @@ namespace Sydevex.Maps.Topology
 
                 return polygons;
             }
-            catch
+            catch (Exception ex)
             {
-                return new List<IPolygon>();
+                throw new InvalidOperationException("the polygons could not be formed from the lines: " + ex.Message, ex);
             }
         }
 

@@ -40,6 +40,7 @@ namespace Sydevex.Maps.Topology
             MissingCentroidsTable = CreateTableFromPoints(MissingCentroids);
             DublicateCentroidsTable = CreateTableFromPoints(DublicateCentroids);
             PolygonSingleCentroidTable = CreateTableFromDictionary();
+            PolygonMissingCentroidTable = CreateTableFromPolygons(PolygonsMissingCentroid);
             _dublicateIds = GetKeyErrors();
             DublicateIdsTable = CreateTableFromPoints(DublicateIds);
         }
@@ -102,6 +103,19 @@ namespace Sydevex.Maps.Topology
 
                 table.ImportRow(row);
                 ((FeatureDataRow) table.Rows[table.Rows.Count - 1]).Geometry = polygon;
+            }
+
+            return table;
+        }
+
+        private FeatureDataTable CreateTableFromPolygons(IEnumerable<IPolygon> polygons)
+        {
+            FeatureDataTable table = _cTable.Clone();
+            foreach (var polygon in polygons)
+            {
+                FeatureDataRow row = table.NewRow();
+                row.Geometry = polygon;
+                table.AddRow(row);
             }
 
             return table;

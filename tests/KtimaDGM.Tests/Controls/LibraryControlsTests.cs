@@ -50,6 +50,25 @@ namespace KtimaDGM.Tests.Controls
         }
 
         [Fact]
+        public void ProfilerChartIgnoresTheMouseUntilALineIsSet()
+        {
+            using (var form = new Form { ClientSize = new Size(500, 300) })
+            {
+                var chart = new ProfilerChart { Dock = DockStyle.Fill };
+                chart.ChartAreas.Add(new ChartArea("ChartArea1"));
+                chart.ChartAreas[0].AxisX.Minimum = 0; // a range of the user's own
+                chart.ChartAreas[0].AxisX.Maximum = 100;
+                form.Controls.Add(chart);
+                form.Show();
+
+                Raise(chart, "OnClick", EventArgs.Empty);
+                Raise(chart, "OnMouseMove", new MouseEventArgs(MouseButtons.None, 0, 250, 100, 0));
+                Assert.True(chart.ShowCurrentPosition);
+                Assert.Empty(chart.Series);
+            }
+        }
+
+        [Fact]
         public void ZoomablePictureBoxDrawsASmallPictureOverTheWholeBox()
         {
             using (var picture = new Bitmap(200, 150))

@@ -3,8 +3,10 @@ using System.Collections.Generic;
 using System.Linq;
 using NetTopologySuite.Geometries;
 using NetTopologySuite.IO;
+using SharpMap.Data;
 using Sydevex.Maps;
 using Sydevex.Maps.Extensions;
+using Sydevex.Maps.PointNames;
 using Sydevex.Maps.Topology;
 using Xunit;
 
@@ -81,6 +83,8 @@ namespace KtimaDGM.Tests.SydevexMaps
             Assert.False(cw.IsCCW);
             Assert.True(ccw.IsCCW);
             Assert.Equal(5, cw.NumPoints);
+            // an index of the ring as given, repeated vertex and all
+            Assert.Equal(new Coordinate(10, 10), CleanupOperations.ChangeOrigin(ring, 3, CleanupOperations.Orientation.CW).StartPoint.Coordinate);
         }
 
         [Fact]
@@ -101,6 +105,50 @@ namespace KtimaDGM.Tests.SydevexMaps
             var twice = new PolygonTopology(lines, new List<Point> { P(5, 5), P(6, 6), P(15, 5) });
             Assert.Equal(2, twice.DublicateCentroids.Count);
             Assert.False(twice.IsValid);
+        }
+
+        [Fact]
+        public void PolygonTopology_fails_on_a_closed_line_that_forms_no_ring()
+        {
+            var lines = new List<LineString> { L("LINESTRING(0 0,0 10,10 10,10 0,0 0)"), L("LINESTRING(20 20,20 20)") };
+            Assert.Throws<InvalidOperationException>(() => new PolygonTopology(lines, new List<Point>(), true));
+        }
+
+        [Fact]
+        public void PolygonTopologyWithTables_keeps_the_polygons_missing_a_centroid_in_a_table()
+        {
+            var lines = new List<LineString> { L("LINESTRING(10 0,0 0,0 10,10 10)"), L("LINESTRING(10 0,20 0,20 10,10 10)"),
+                L("LINESTRING(10 0,10 10)") };
+            var centroids = new FeatureDataTable();
+            centroids.Columns.Add("KAEK", typeof(string));
+            FeatureDataRow row = centroids.NewRow();
+            row["KAEK"] = "050120";
+            row.Geometry = new Point(5, 5);
+            centroids.AddRow(row);
+
+            var topology = new PolygonTopologyWithTables(lines, centroids, "KAEK");
+            Assert.Equal(15, topology.PolygonMissingCentroidTable[0].Geometry.Centroid.X, 9);
+            Assert.Equal(1, topology.PolygonMissingCentroidTable.Count);
+        }
+
+        static LinearRingWithPointNames LabelledSquare(double size)
+        {
+            var type = new PointNameType();
+            var corners = new[] { new Coordinate(0, 0), new Coordinate(0, size), new Coordinate(size, size), new Coordinate(size, 0) }
+                .Select((c, i) => new CoordinateWithLabel(c, "Σ" + (i + 1), type)).ToList();
+            corners.Add(corners[0]);
+            return new LinearRingWithPointNames(corners.ToArray());
+        }
+
+        [Fact]
+        public void CalculateLabelCenters_puts_the_first_vertex_label_outside_on_its_bisectrix()
+        {
+            var ring = LabelledSquare(100);
+            ring.CalculateLabelCenters(2);
+            var first = ring.Coordinates[0];
+            Assert.True(first.Width > 0); // measured with no printer
+            Assert.True(first.LabelCenter.X < 0);
+            Assert.Equal(first.LabelCenter.X, first.LabelCenter.Y, 9);
         }
 
         [Fact]
