@@ -26,11 +26,7 @@ namespace KtimaDGM.Geometries
 
         public int GetHashCode(Point obj)
         {
-            if (obj == null)
-            {
-                return 0;
-            }
-            // points within the tolerance differ in their coordinates: one hash for all, so Equals decides
+            // points within the tolerance differ in their coordinates: one hash for all (null too), so Equals decides
             return 0;
         }
     }
