@@ -1,6 +1,6 @@
 // Stand-in for ProjNet4GeoAPI's MathTransform, whose Transform(double[]) could be overridden: ProjNET 2
 // made it non-virtual and added Transform(ref x, ref y, ref z), which Visual Basic cannot override beside
-// its by-value twin. Custom transforms (002's MathTransformBase) inherit this class and override
+// its by-value twin. Custom transforms (SydevexMapsTransforms' MathTransformBase) inherit this class and override
 // Transform(double[]); every other ProjNET 2 entry point routes through it.
 namespace ProjNet.CoordinateSystems.Transformations
 {

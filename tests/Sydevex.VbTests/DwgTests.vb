@@ -6,7 +6,7 @@ Imports Sydevex.Maps.Dwg
 Imports Polyline = Gssoft.Gscad.DatabaseServices.Polyline
 Imports Point3d = Gssoft.Gscad.Geometry.Point3d
 
-' 005 SydevexMapsDwg: CAD entities <-> geometries, on entities of the CAD stand-in (stubs/Gscad).
+' SydevexMapsDwg: CAD entities <-> geometries, on entities of the CAD stand-in (stubs/Gscad).
 Public Class DwgTests
 
     Private Shared Function Square(closed As Boolean) As Polyline

@@ -1,7 +1,7 @@
 Imports OSGeo.GDAL
 Imports Sydevex.Maps.Grids
 
-' 003 SydevexMapsGrids on small grids the tests write.
+' SydevexMapsGrids on small grids the tests write.
 Public Class GridTests
 
     ' 6 x 5 cells of 10 m from (1000, 2000); the node in column u, row w holds 0.5 u^2 + 2.5 w.

@@ -2,7 +2,7 @@ Imports ProjNet.CoordinateSystems
 Imports Sydevex.Maps.Grids
 Imports Sydevex.Maps.Transforms
 
-' 002 SydevexMapsTransforms. Expected values come from PROJ's cs2cs (EPSG:2100, EPSG:4326, EPSG:4120,
+' SydevexMapsTransforms. Expected values come from PROJ's cs2cs (EPSG:2100, EPSG:4326, EPSG:4120,
 ' +proj=aeqd / +proj=tmerc on the Bessel ellipsoid for HATT and TM3).
 Public Class TransformTests
 

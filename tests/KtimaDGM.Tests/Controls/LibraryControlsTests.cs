@@ -13,7 +13,7 @@ using Xunit;
 
 namespace KtimaDGM.Tests.Controls
 {
-    /// <summary>The libraries' public controls on a form: ProfilerChart (004), ZoomablePictureBox and LanguageResourceManager (007).</summary>
+    /// <summary>The libraries' public controls on a form: ProfilerChart (SydevexMaps), ZoomablePictureBox and LanguageResourceManager (SydevexWinForm).</summary>
     public class LibraryControlsTests
     {
         static void Raise(Control control, string method, EventArgs e) =>
