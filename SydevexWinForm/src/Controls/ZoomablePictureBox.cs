@@ -85,8 +85,8 @@ namespace Sydevex.WinForm.Controls {
         }
 
         public PointF CurrentViewToPicture(int x, int y) { //given x and y within your viewport (like from a mouse event) reports back where the corresponding x/y value is in the actual picture.
-            var x1 = (float)(x / this.ZoomInfo.Zoom + this.ZoomInfo.X);
-            var y1 = (float)(y / this.ZoomInfo.Zoom + this.ZoomInfo.Y);
+            var x1 = x / this.ZoomInfo.Zoom + this.ZoomInfo.X;
+            var y1 = y / this.ZoomInfo.Zoom + this.ZoomInfo.Y;
             return new PointF(x1, y1);
         }
         public System.Drawing.Point PictureToCurrentView(double x, double y) {

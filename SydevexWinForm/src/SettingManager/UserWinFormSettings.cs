@@ -99,7 +99,7 @@ namespace Sydevex.WinForm.SettingManager
             if (c is SplitterPanel)
             {
                 var split = (SplitContainer) c.Parent;
-                return Convert.ToString(c.Equals(split.Panel1) ? "SC1" : "SC2");
+                return c.Equals(split.Panel1) ? "SC1" : "SC2";
             }
 
             if (c is ToolStripContentPanel || c is ToolStripPanel)
@@ -381,7 +381,7 @@ namespace Sydevex.WinForm.SettingManager
         private static XmlNode GetControlValue(XmlNode m, ComboBox c)
         {
             var node = m.OwnerDocument.CreateElement(c.Name);
-            node.AppendChild(GetControlValue(m, "Text", Convert.ToString(c.Text)));
+            node.AppendChild(GetControlValue(m, "Text", c.Text));
             if (Convert.ToString(c.Tag).Equals(TEXTBOX_WITH_HISTORY_TAG))
                 node.AppendChild(GetControlValue(m, "Items", ComboBoxGetItems(c)));
             return node;
