@@ -66,8 +66,7 @@ namespace Sydevex.WinForm.SettingManager
             c.Items.Clear();
             foreach (var t in items)
             {
-                s = t;
-                c.Items.Add(s);
+                c.Items.Add(t);
             }
         }
 
@@ -571,7 +570,6 @@ namespace Sydevex.WinForm.SettingManager
             {
                 if (c != null)
                 {
-                    var v = m.InnerText;
                     if (c is CheckBox && c.DataBindings.Count == 0)
                         SetControlValue((CheckBox) c, m);
 
@@ -651,30 +649,29 @@ namespace Sydevex.WinForm.SettingManager
         }
         private static void SetControlValue(UserControl c, XmlNode m)
         {
-            var ctl = (UserControl)c;
             var child = m.SelectSingleNode("Size");
             if (child != null)
             {
-                var size = ctl.Size;
+                var size = c.Size;
                 var xc = child.SelectSingleNode("Width");
                 if (xc != null) size.Width = Convert.ToInt32(xc.InnerText);
                 xc = child.SelectSingleNode("Height");
                 if (xc != null) size.Height = Convert.ToInt32(xc.InnerText);
-                ctl.Size = size;
+                c.Size = size;
             }
 
             child = m.SelectSingleNode("Location");
             if (child != null)
             {
-                var point = ctl.Location;
+                var point = c.Location;
                 var xc = child.SelectSingleNode("X");
                 if (xc != null) point.X = Convert.ToInt32(xc.InnerText);
                 xc = child.SelectSingleNode("Y");
                 if (xc != null) point.Y = Convert.ToInt32(xc.InnerText);
-                ctl.Location = point;
+                c.Location = point;
 
-                if (!Screen.AllScreens.Any(x => x.Bounds.Contains(ctl.Bounds)))
-                    ctl.Location = new Point();
+                if (!Screen.AllScreens.Any(x => x.Bounds.Contains(c.Bounds)))
+                    c.Location = new Point();
             }
         }
         private static void SetControlValue(CheckBox c, XmlNode m)
@@ -777,35 +774,34 @@ namespace Sydevex.WinForm.SettingManager
 
         private static void SetControlValue(Form c, XmlNode m)
         {
-            var ctl = c;
             XmlNode i;
             var node = m.SelectSingleNode("WindowState");
             if (node != null && Enum.TryParse(node.InnerText, true, out FormWindowState state))
-                ctl.WindowState = state;
+                c.WindowState = state;
 
             i = m.SelectSingleNode("Size");
             if (i != null)
             {
-                var size = ctl.Size;
+                var size = c.Size;
                 var xc = i.SelectSingleNode("Width");
                 if (xc != null) size.Width = Convert.ToInt32(xc.InnerText);
                 xc = i.SelectSingleNode("Height");
                 if (xc != null) size.Height = Convert.ToInt32(xc.InnerText);
-                ctl.Size = size;
+                c.Size = size;
             }
 
             i = m.SelectSingleNode("Location");
             if (i != null)
             {
-                var point = ctl.Location;
+                var point = c.Location;
                 var xc = i.SelectSingleNode("X");
                 if (xc != null) point.X = Convert.ToInt32(xc.InnerText);
                 xc = i.SelectSingleNode("Y");
                 if (xc != null) point.Y = Convert.ToInt32(xc.InnerText);
-                ctl.Location = point;
+                c.Location = point;
 
-                if (!Screen.AllScreens.Any(x => x.Bounds.Contains(ctl.Bounds)))
-                    ctl.Location = new Point();
+                if (!Screen.AllScreens.Any(x => x.Bounds.Contains(c.Bounds)))
+                    c.Location = new Point();
             }
         }
 
