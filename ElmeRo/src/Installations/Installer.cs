@@ -68,7 +68,7 @@ namespace ElmeRo.Installations
 						{
 							installationFolderFullPathActcad = Path.Combine(installationFolder, @"..\", "ActCAD2022");
 							if (Directory.Exists(installationFolderFullPathActcad))
-								new ActCADInstallationHelper().installToActCAD(ProductName, Path.Combine(installationFolder, @"..\"), dllInfo);
+								new ActCAD2022InstallationHelper().installToActCAD(ProductName, Path.Combine(installationFolder, @"..\"), dllInfo);
 						}
 						else if (dllInfo.CadProgram.StartsWith("ActCAD2023"))
 						{

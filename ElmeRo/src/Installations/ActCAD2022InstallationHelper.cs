@@ -6,7 +6,7 @@ using System.Linq;
 
 namespace ElmeRo.Installations
 {
-    internal class ActCADInstallationHelper
+    internal class ActCAD2022InstallationHelper
     {
         private static readonly RegistryKey _regCurrentUser = Registry.CurrentUser;
         private static readonly Version _actCADVersion2022 = new Version("22.0");
