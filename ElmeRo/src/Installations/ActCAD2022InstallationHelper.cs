@@ -33,13 +33,13 @@ namespace ElmeRo.Installations
 
         private string GetMainActCADFolderPath(DllInformation dllInfo)
         {
-            string text = "";
+            string configKey = "";
             if (dllInfo.IsActCAD2022())
             {
-                text = GetActCADReleaseKeys().SelectMany(r => GetActCADSubfolderKeys(r)).FirstOrDefault();
+                configKey = GetActCADReleaseKeys().SelectMany(r => GetActCADSubfolderKeys(r)).FirstOrDefault();
             }
 
-            RegistryKey registryKey = _regCurrentUser.CreateSubKey(text ?? "");
+            RegistryKey registryKey = _regCurrentUser.CreateSubKey(configKey ?? "");
             if (registryKey.GetValue("HELPPREFIX") == null)
                 return null;
             return Path.Combine(registryKey.GetValue("HELPPREFIX").ToString(), @"..\");
