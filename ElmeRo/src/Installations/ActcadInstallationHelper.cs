@@ -137,9 +137,9 @@ namespace ElmeRo.Installations
         }
         private static IEnumerable<string> GetActCADSubfolderKeys(string releaseKey)
         {
-            var progeCADSubKey = Path.Combine(_actRegistryRoot, releaseKey);
+            var actCADSubKey = Path.Combine(_actRegistryRoot, releaseKey);
             return _regCurrentUser
-                .OpenSubKey(progeCADSubKey)
+                .OpenSubKey(actCADSubKey)
                 .GetSubKeyNames()
                 .Select(key => Path.Combine(_actRegistryRoot, releaseKey,"Profiles", "Default", "Config"));
         }
