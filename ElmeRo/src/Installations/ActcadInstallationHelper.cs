@@ -112,8 +112,7 @@ namespace ElmeRo.Installations
             RegistryKey processKey = _regCurrentUser.CreateSubKey(currentUserRegistry);
             if (processKey.GetValue("HELPPREFIX") != null)
             {
-                var b = Path.Combine(processKey.GetValue("HELPPREFIX").ToString(), @"..\");
-                return b;
+                return Path.Combine(processKey.GetValue("HELPPREFIX").ToString(), @"..\");
             }
             return null;
 
