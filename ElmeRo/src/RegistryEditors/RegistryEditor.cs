@@ -220,7 +220,7 @@ namespace ElmeRo.RegistryEditors
 
         private IEnumerable<string> GetReleaseSubKeys()
         {
-            IEnumerable<string> progesubkeys = new List<string>();
+            IEnumerable<string> zwcadSubKeys = new List<string>();
             if (_dllInfo.IsAcad2012())
             {
                 return GetAcadReleaseKeys_2012().SelectMany(r => GetAcadReleaseSubKeysPaths(r));
@@ -238,14 +238,14 @@ namespace ElmeRo.RegistryEditors
             {
                 if (_regCurrentUser.OpenSubKey(_zwcadRegistryRoot) != null)
                 {
-                    progesubkeys = GetZwcadReleaseKeys(_zwcadRegistryRoot).SelectMany(r => GetZwcadReleaseSubKeys(r, _zwcadRegistryRoot));
+                    zwcadSubKeys = GetZwcadReleaseKeys(_zwcadRegistryRoot).SelectMany(r => GetZwcadReleaseSubKeys(r, _zwcadRegistryRoot));
                 }
                 if (_regCurrentUser.OpenSubKey(_zwcadMRegistryRoot) != null)
                 {
                     var zwMkeys = GetZwcadReleaseKeys(_zwcadMRegistryRoot).SelectMany(r => GetZwcadReleaseSubKeys(r, _zwcadMRegistryRoot));
-                    progesubkeys = (progesubkeys ?? Enumerable.Empty<string>()).Concat(zwMkeys ?? Enumerable.Empty<string>());
+                    zwcadSubKeys = (zwcadSubKeys ?? Enumerable.Empty<string>()).Concat(zwMkeys ?? Enumerable.Empty<string>());
                 }
-                return progesubkeys;
+                return zwcadSubKeys;
             }
 
             if (_dllInfo.IsProgeCad())
