@@ -35,7 +35,7 @@ namespace ElmeRo
         public void InstallMenus()
         {
             //Get CUI data
-            var (prefix, version, commandName) = GetCuiInstallationData(); 
+            var (prefix, version, supportPathVariable) = GetCuiInstallationData(); 
 
             //Get user CUI folder
             var menuFilePath = GetUserCuiPath(prefix, version);
@@ -51,19 +51,19 @@ namespace ElmeRo
             {
                 if (ClientIsAcad())
                 {
-                    InstallMenusProgeAcad(menuFilePath, commandName, version, _cadType);
+                    InstallMenusProgeAcad(menuFilePath, supportPathVariable, version, _cadType);
                 }
                 else if (ClientIsZwcad())
                 {
-                    InstallMenusZwcad(menuFilePath, commandName);
+                    InstallMenusZwcad(menuFilePath, supportPathVariable);
                 }
                 else if (ClientIsIntelicad())
                 {
-                    InstallMenusProgeAcad(menuFilePath, commandName, version, _cadType);
+                    InstallMenusProgeAcad(menuFilePath, supportPathVariable, version, _cadType);
                 }
                 else if (ClientIsGstarcad())
                 {
-                    InstallMenusProgeAcad(menuFilePath, commandName, version, _cadType);
+                    InstallMenusProgeAcad(menuFilePath, supportPathVariable, version, _cadType);
                 }
 
                 MessageBox.Show($"Η εγκατάσταση του {_productName} ολοκληρώθηκε επιτυχώς");
@@ -162,25 +162,25 @@ namespace ElmeRo
 
         private bool ClientIsGstarcad() => _clientType.FullName.Contains("Gssoft");
 
-        private void InstallMenusProgeAcad(string menuFilePath, string commandName, string version, string cadType)
+        private void InstallMenusProgeAcad(string menuFilePath, string supportPathVariable, string version, string cadType)
         {
             var menuFile = UninstallMenusProgeAutoCAD(menuFilePath);
             try
             {
-                CopyCuixToSupportPath(menuFilePath, commandName, version, cadType);
+                CopyCuixToSupportPath(menuFilePath, supportPathVariable, version, cadType);
 
             }
             catch (Exception e)
             {
                 MessageBox.Show("CopyCuixToSupportPath" + "\n"
                 + menuFilePath + "\n" +
-                commandName + "\n" +
+                supportPathVariable + "\n" +
                 version);
 
             }
             _clientType.GetMethod("LoadPartialMenu").Invoke(null, new object[] { menuFile });
         }
-        private void InstallMenusZwcad(string menuFilePath, string commandName)
+        private void InstallMenusZwcad(string menuFilePath, string supportPathVariable)
         {
 
             dynamic app = _clientType.GetProperty("ZcadApplication").GetValue(null, null);
@@ -194,7 +194,7 @@ namespace ElmeRo
                         undefinedMenuGroup.Unload();
                     }
                 }
-                CopyCuixToSupportPath(menuFilePath, commandName);
+                CopyCuixToSupportPath(menuFilePath, supportPathVariable);
                 app.MenuGroups.Load(Path.Combine(menuFilePath, _cuiFileName));
 
 
@@ -212,13 +212,13 @@ namespace ElmeRo
             return menuFile;
         }
 
-        private void CopyCuixToSupportPath(string menuFilePath, string commandName, string version = "", string cadType = "")
+        private void CopyCuixToSupportPath(string menuFilePath, string supportPathVariable, string version = "", string cadType = "")
         {
             //Folder name
             var folderName = _productName;
 
             var clientType = GetClientType(version, cadType);
-            var supportPath = clientType.GetMethod("GetSystemVariable").Invoke(null, new object[] { commandName })
+            var supportPath = clientType.GetMethod("GetSystemVariable").Invoke(null, new object[] { supportPathVariable })
                 .ToString().Trim().Split(';')[0];
             var supPathDir = Path.GetDirectoryName(Path.Combine(supportPath,@"..\..\..\"));
             var brandName = new DirectoryInfo(supPathDir).Name;
