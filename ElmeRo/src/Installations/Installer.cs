@@ -104,9 +104,9 @@ namespace ElmeRo.Installations
         {
             if (File.Exists(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), productName+".txt")))
             {
-                var installProductNameBtopath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), productName + ".txt");
-                var linesInBFile = File.ReadLines(installProductNameBtopath);
-                foreach (var line in linesInBFile)
+                var cuiListPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), productName + ".txt");
+                var cuiListLines = File.ReadLines(cuiListPath);
+                foreach (var line in cuiListLines)
                 {
                     if (!string.IsNullOrEmpty(line) && (line.EndsWith(".cuix") || line.EndsWith(".cui")))
                     {
@@ -128,7 +128,7 @@ namespace ElmeRo.Installations
                         }
                     }
                 }
-                File.Delete(installProductNameBtopath);
+                File.Delete(cuiListPath);
             }
         }
     }
