@@ -30,7 +30,6 @@ namespace ElmeRo
         .Where(cls => ClassIsCommandContainer(cls))
         .SelectMany(cls => cls.Methods)
         .Where(m => MethodIsCadCommand(m))
-        .Select(m => m)
         .ToList();
 
       var commands = new List<string>();
