@@ -112,8 +112,7 @@ namespace ElmeRo.Installations
             RegistryKey processKey = _regCurrentUser.CreateSubKey(currentUserRegistry);
             if (processKey.GetValue("HELPPREFIX") != null)
             {
-                var b = Path.Combine(processKey.GetValue("HELPPREFIX").ToString(), @"..\");
-                return b;
+                return Path.Combine(processKey.GetValue("HELPPREFIX").ToString(), @"..\");
             }
             return null;
 
@@ -137,9 +136,9 @@ namespace ElmeRo.Installations
         }
         private static IEnumerable<string> GetActCADSubfolderKeys(string releaseKey)
         {
-            var progeCADSubKey = Path.Combine(_actRegistryRoot, releaseKey);
+            var actCADSubKey = Path.Combine(_actRegistryRoot, releaseKey);
             return _regCurrentUser
-                .OpenSubKey(progeCADSubKey)
+                .OpenSubKey(actCADSubKey)
                 .GetSubKeyNames()
                 .Select(key => Path.Combine(_actRegistryRoot, releaseKey,"Profiles", "Default", "Config"));
         }

@@ -68,7 +68,7 @@ namespace ElmeRo.Installations
 						{
 							installationFolderFullPathActcad = Path.Combine(installationFolder, @"..\", "ActCAD2022");
 							if (Directory.Exists(installationFolderFullPathActcad))
-								new ActCADInstallationHelper().installToActCAD(ProductName, Path.Combine(installationFolder, @"..\"), dllInfo);
+								new ActCAD2022InstallationHelper().installToActCAD(ProductName, Path.Combine(installationFolder, @"..\"), dllInfo);
 						}
 						else if (dllInfo.CadProgram.StartsWith("ActCAD2023"))
 						{
@@ -104,9 +104,9 @@ namespace ElmeRo.Installations
         {
             if (File.Exists(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), productName+".txt")))
             {
-                var installProductNameBtopath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), productName + ".txt");
-                var linesInBFile = File.ReadLines(installProductNameBtopath);
-                foreach (var line in linesInBFile)
+                var cuiListPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), productName + ".txt");
+                var cuiListLines = File.ReadLines(cuiListPath);
+                foreach (var line in cuiListLines)
                 {
                     if (!string.IsNullOrEmpty(line) && (line.EndsWith(".cuix") || line.EndsWith(".cui")))
                     {
@@ -128,7 +128,7 @@ namespace ElmeRo.Installations
                         }
                     }
                 }
-                File.Delete(installProductNameBtopath);
+                File.Delete(cuiListPath);
             }
         }
     }

@@ -6,7 +6,7 @@ using System.Linq;
 
 namespace ElmeRo.Installations
 {
-    internal class ActCADInstallationHelper
+    internal class ActCAD2022InstallationHelper
     {
         private static readonly RegistryKey _regCurrentUser = Registry.CurrentUser;
         private static readonly Version _actCADVersion2022 = new Version("22.0");
@@ -33,13 +33,13 @@ namespace ElmeRo.Installations
 
         private string GetMainActCADFolderPath(DllInformation dllInfo)
         {
-            string text = "";
+            string configKey = "";
             if (dllInfo.IsActCAD2022())
             {
-                text = GetActCADReleaseKeys().SelectMany(r => GetActCADSubfolderKeys(r)).FirstOrDefault();
+                configKey = GetActCADReleaseKeys().SelectMany(r => GetActCADSubfolderKeys(r)).FirstOrDefault();
             }
 
-            RegistryKey registryKey = _regCurrentUser.CreateSubKey(text ?? "");
+            RegistryKey registryKey = _regCurrentUser.CreateSubKey(configKey ?? "");
             if (registryKey.GetValue("HELPPREFIX") == null)
                 return null;
             return Path.Combine(registryKey.GetValue("HELPPREFIX").ToString(), @"..\");
