@@ -123,7 +123,7 @@ Partial Public Class SimpleValueGrid
                     End If
                     ' A stretch running along a triangle edge is found by both triangles: keep one.
                     If Not seen.Add(String.Join(";", pts.Select(Function(p) p.X.ToString("R") & "," & p.Y.ToString("R")))) Then Continue For
-                    pieces.Add(Tuple.Create(from, CType(line.Factory.CreateLineString(pts), ILineString)))
+                    pieces.Add(Tuple.Create(from, line.Factory.CreateLineString(pts)))
                 Next
             Next
         Next

@@ -40,7 +40,7 @@ Partial Public Class SimpleValueGrid
         End If
         Try
             Using fs As New StreamReader(FileName)
-                Dim grd = SimpleValueGrid.FromFile(CType(fs, TextReader))
+                Dim grd = SimpleValueGrid.FromFile(fs)
                 fs.Close()
                 Return grd
             End Using
