@@ -465,16 +465,14 @@ Partial Public Class SimpleValueGrid
         Dim XStart = NearestCells.Min(Function(n) n.Column)
         Dim pcStart = GetCoords(YStart, XStart)
 
-        ' XEnd holds the largest row and YEnd the largest column; the z values below are
-        ' indexed (row, column) with them.
-        Dim XEnd = NearestCells.Max(Function(n) n.Row)
-        Dim YEnd = NearestCells.Max(Function(n) n.Column)
-        Dim pcEnd = GetCoords(XEnd, YEnd)
+        Dim YEnd = NearestCells.Max(Function(n) n.Row)
+        Dim XEnd = NearestCells.Max(Function(n) n.Column)
+        Dim pcEnd = GetCoords(YEnd, XEnd)
 
         Dim zStartStart As Double? = Me.values(YStart, XStart)
-        Dim zStartEnd As Double? = Me.values(XEnd, XStart)
-        Dim zEndStart As Double? = Me.values(YStart, YEnd)
-        Dim zEndEnd As Double? = Me.values(XEnd, YEnd)
+        Dim zStartEnd As Double? = Me.values(YEnd, XStart)
+        Dim zEndStart As Double? = Me.values(YStart, XEnd)
+        Dim zEndEnd As Double? = Me.values(YEnd, XEnd)
 
         Dim distX As Double
 
