@@ -13,15 +13,15 @@ Partial Public Class SimpleValueGrid
     ''' </summary>
     Public Property NODATA_value As Double = -9999
 
-    Public Sub New(ncols As Integer, nrows As Integer, xllCorcer As Double, yllcorner As Double, cellSize As Double, nodatavalue As Double)
-        MyBase.New(ncols, nrows, xllCorcer, yllcorner, cellSize)
+    Public Sub New(ncols As Integer, nrows As Integer, xllCorner As Double, yllcorner As Double, cellSize As Double, nodatavalue As Double)
+        MyBase.New(ncols, nrows, xllCorner, yllcorner, cellSize)
         Me.NODATA_value = nodatavalue
         ' The array is indexed (row, column).
         ReDim values(nrows - 1, ncols - 1)
     End Sub
 
-    Public Sub New(ncols As Integer, nrows As Integer, xllCorcer As Double, yllcorner As Double, cellSize As Double)
-        MyBase.New(ncols, nrows, xllCorcer, yllcorner, cellSize)
+    Public Sub New(ncols As Integer, nrows As Integer, xllCorner As Double, yllcorner As Double, cellSize As Double)
+        MyBase.New(ncols, nrows, xllCorner, yllcorner, cellSize)
         ReDim values(nrows - 1, ncols - 1)
     End Sub
 
