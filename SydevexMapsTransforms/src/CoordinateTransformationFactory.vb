@@ -30,7 +30,7 @@ Public Class CoordinateTransformationFactory
             Dim d As CoordinateSystemBase = destination
             mathTransform = New MathTransformCustom(f, d)
             ' Only the destination is custom here, so the source is passed through unchanged.
-            coordTranformation = CoordinateTransformationFactory.Create(f, CType(destination, CoordinateSystemBase).BaseCS)
+            coordTranformation = CoordinateTransformationFactory.Create(f, d.BaseCS)
         ElseIf TypeOf [from] Is CoordinateSystem AndAlso TypeOf destination Is CoordinateSystem Then
             Return ProjFactory.CreateFromCoordinateSystems([from], destination)
         End If

@@ -540,7 +540,7 @@ Public Class MathTransformCustom
 
         ' RemoveGrid subtracts the shift and ApplyGrid adds it, so grid values are stored as
         ' BaseCS-to-grid corrections. The Z of the result is always 0.0.
-        point = {CDbl(point(0) - valGridX), CDbl(point(1) - valGridY), 0.0}
+        point = {point(0) - valGridX, point(1) - valGridY, 0.0}
         Return point
     End Function
 
@@ -610,7 +610,7 @@ Public Class MathTransformCustom
             valGridZ = system.GeoidGrid.GetValue(gridSys(0), gridSys(1), Grids.InterpolationMethod.Bicubic).GetValueOrDefault
         End If
 
-        point = {CDbl(point(0) + valGridX), CDbl(point(1) + valGridY), 0.0}
+        point = {point(0) + valGridX, point(1) + valGridY, 0.0}
         Return point
     End Function
 #End Region
