@@ -793,17 +793,13 @@ Public Class MathTransformCustom
     Public Overrides Function Inverse() As IMathTransform
         Dim inv As IMathTransform
         If TypeOf Me.sourceCS Is CoordinateSystemBase AndAlso TypeOf Me.destCS Is CoordinateSystemBase Then
-            Dim bvda As CoordinateSystemBase = DirectCast(Me.sourceCS, CoordinateSystemBase)
-            inv = New MathTransformCustom(DirectCast(Me.destCS, CoordinateSystemBase), bvda)
+            inv = New MathTransformCustom(DirectCast(Me.destCS, CoordinateSystemBase), DirectCast(Me.sourceCS, CoordinateSystemBase))
         ElseIf TypeOf Me.sourceCS Is CoordinateSystemBase AndAlso TypeOf Me.destCS Is ProjNet.CoordinateSystems.CoordinateSystem Then
-            Dim bsa As CoordinateSystemBase = DirectCast(Me.sourceCS, CoordinateSystemBase)
-            inv = New MathTransformCustom(DirectCast(Me.destCS, ProjNet.CoordinateSystems.CoordinateSystem), bsa)
+            inv = New MathTransformCustom(DirectCast(Me.destCS, ProjNet.CoordinateSystems.CoordinateSystem), DirectCast(Me.sourceCS, CoordinateSystemBase))
         ElseIf TypeOf Me.sourceCS Is ProjNet.CoordinateSystems.CoordinateSystem AndAlso TypeOf Me.destCS Is CoordinateSystemBase Then
-            Dim bsa As ProjNet.CoordinateSystems.CoordinateSystem = DirectCast(Me.sourceCS, ProjNet.CoordinateSystems.CoordinateSystem)
-            inv = New MathTransformCustom(DirectCast(Me.destCS, CoordinateSystemBase), bsa)
+            inv = New MathTransformCustom(DirectCast(Me.destCS, CoordinateSystemBase), DirectCast(Me.sourceCS, ProjNet.CoordinateSystems.CoordinateSystem))
         ElseIf TypeOf Me.sourceCS Is ProjNet.CoordinateSystems.CoordinateSystem AndAlso TypeOf Me.destCS Is ProjNet.CoordinateSystems.CoordinateSystem Then
-            Dim bsa As ProjNet.CoordinateSystems.CoordinateSystem = DirectCast(Me.sourceCS, ProjNet.CoordinateSystems.CoordinateSystem)
-            inv = New MathTransformCustom(DirectCast(Me.destCS, ProjNet.CoordinateSystems.CoordinateSystem), bsa)
+            inv = New MathTransformCustom(DirectCast(Me.destCS, ProjNet.CoordinateSystems.CoordinateSystem), DirectCast(Me.sourceCS, ProjNet.CoordinateSystems.CoordinateSystem))
         Else
             inv = Nothing
         End If
