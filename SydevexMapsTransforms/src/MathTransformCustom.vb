@@ -409,29 +409,29 @@ Public Class MathTransformCustom
     Private Function Hatt_To_Emp3(point As Double(), dest As CoordinateSystemEmp3) As Double()
         ' Requires sourceCS to be a Hatt system. Its origin is the one the input point is measured
         ' from.
-        Dim baseNamedHatt As CoordinateSystemHatt = DirectCast(Me.sourceCS, CoordinateSystemHatt)
-        point = Hatt_To_Bessel(baseNamedHatt, point)
+        Dim source_Hatt As CoordinateSystemHatt = DirectCast(Me.sourceCS, CoordinateSystemHatt)
+        point = Hatt_To_Bessel(source_Hatt, point)
         point = Bessel_To_Emp3(point, dest)
         Return point
     End Function
 
     Private Function Hatt_To_Hatt(point As Double(), dest As CoordinateSystemHatt) As Double()
-        Dim baseNamedHatt As CoordinateSystemHatt = DirectCast(Me.sourceCS, CoordinateSystemHatt)
-        point = Hatt_To_Bessel(baseNamedHatt, point)
+        Dim source_Hatt As CoordinateSystemHatt = DirectCast(Me.sourceCS, CoordinateSystemHatt)
+        point = Hatt_To_Bessel(source_Hatt, point)
         point = Bessel_To_Hatt(point, dest)
         Return point
     End Function
 
     Private Function Hatt_To_WithGrid(point As Double(), dest As CoordinateSystemWithGrid) As Double()
-        Dim baseNamedHatt As CoordinateSystemHatt = DirectCast(Me.sourceCS, CoordinateSystemHatt)
-        point = Hatt_To_Bessel(baseNamedHatt, point)
+        Dim source_Hatt As CoordinateSystemHatt = DirectCast(Me.sourceCS, CoordinateSystemHatt)
+        point = Hatt_To_Bessel(source_Hatt, point)
         point = Bessel_To_WithGrid(point, dest)
         Return point
     End Function
 
     Private Function Hatt_To_System(point As Double(), dest As CoordinateSystem) As Double()
-        Dim baseNamedHatt As CoordinateSystemHatt = DirectCast(Me.sourceCS, CoordinateSystemHatt)
-        point = Hatt_To_Bessel(baseNamedHatt, point)
+        Dim source_Hatt As CoordinateSystemHatt = DirectCast(Me.sourceCS, CoordinateSystemHatt)
+        point = Hatt_To_Bessel(source_Hatt, point)
         point = Bessel_To_System(point, dest)
         Return point
     End Function
