@@ -113,10 +113,7 @@ Public Class FillaXartou
     End Function
     Private Shared Function Deserialize() As List(Of CoordinateSystemNamedHatt)
         ' The sheet list comes from the embedded filla_xartou_json resource.
-        Dim sr As New IO.StringReader(My.Resources.filla_xartou_json)
-        Dim json = sr.ReadToEnd
-        sr.Close()
-        Dim list = Newtonsoft.Json.JsonConvert.DeserializeObject(Of List(Of FillaXartou))(json)
+        Dim list = Newtonsoft.Json.JsonConvert.DeserializeObject(Of List(Of FillaXartou))(My.Resources.filla_xartou_json)
         Return list.Select(Function(x) x.ToNamedHatt).ToList
     End Function
 End Class
