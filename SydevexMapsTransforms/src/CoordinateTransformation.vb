@@ -11,16 +11,16 @@ Public Class CoordinateTransformation
     ''' Private, so that instances are only created through the constructor that also takes the
     ''' two transforms.
     ''' </summary>
-    Private Sub New(source As ICoordinateSystem, targerCS As ICoordinateSystem)
+    Private Sub New(source As ICoordinateSystem, targetCS As ICoordinateSystem)
         Me._SourceCS = source
-        Me._TargetCS = targerCS
+        Me._TargetCS = targetCS
     End Sub
-    Sub New(source As ICoordinateSystem, targerCS As ICoordinateSystem, mathTransform As IMathTransform, coordTranformation As ICoordinateTransformation)
-        MyClass.New(source, targerCS)
+    Sub New(source As ICoordinateSystem, targetCS As ICoordinateSystem, mathTransform As IMathTransform, coordTransformation As ICoordinateTransformation)
+        MyClass.New(source, targetCS)
         Me._MathTransform = mathTransform
-        ' coordTranformation must not be Nothing, because every descriptive property reads
+        ' coordTransformation must not be Nothing, because every descriptive property reads
         ' from it.
-        BaseTransformation = coordTranformation
+        BaseTransformation = coordTransformation
     End Sub
 
     Private ReadOnly BaseTransformation As ICoordinateTransformation

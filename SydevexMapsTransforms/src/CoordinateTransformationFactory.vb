@@ -12,30 +12,30 @@ Public Class CoordinateTransformationFactory
     ''' </summary>
     Public Shared Function Create([from] As ICoordinateSystem, destination As ICoordinateSystem) As ICoordinateTransformation
         Dim mathTransform As IMathTransform = Nothing
-        Dim coordTranformation As ICoordinateTransformation = Nothing
+        Dim coordTransformation As ICoordinateTransformation = Nothing
         ' Branches that test for CoordinateSystemBase come first, so such systems never take
         ' the plain ProjNet path.
         If TypeOf [from] Is CoordinateSystemBase AndAlso TypeOf destination Is CoordinateSystemBase Then
             Dim f As CoordinateSystemBase = [from]
             Dim d As CoordinateSystemBase = destination
             mathTransform = New MathTransformCustom(f, d)
-            coordTranformation = CoordinateTransformationFactory.Create(f.BaseCS, d.BaseCS)
+            coordTransformation = CoordinateTransformationFactory.Create(f.BaseCS, d.BaseCS)
         ElseIf TypeOf [from] Is CoordinateSystemBase AndAlso TypeOf destination Is CoordinateSystem Then
             Dim f As CoordinateSystemBase = [from]
             Dim d As CoordinateSystem = destination
             mathTransform = New MathTransformCustom(f, d)
-            coordTranformation = CoordinateTransformationFactory.Create(f.BaseCS, d)
+            coordTransformation = CoordinateTransformationFactory.Create(f.BaseCS, d)
         ElseIf TypeOf [from] Is CoordinateSystem AndAlso TypeOf destination Is CoordinateSystemBase Then
             Dim f As CoordinateSystem = [from]
             Dim d As CoordinateSystemBase = destination
             mathTransform = New MathTransformCustom(f, d)
             ' Only the destination is custom here, so the source is passed through unchanged.
-            coordTranformation = CoordinateTransformationFactory.Create(f, d.BaseCS)
+            coordTransformation = CoordinateTransformationFactory.Create(f, d.BaseCS)
         ElseIf TypeOf [from] Is CoordinateSystem AndAlso TypeOf destination Is CoordinateSystem Then
             Return ProjFactory.CreateFromCoordinateSystems([from], destination)
         End If
         ' Inputs that match no branch leave both values Nothing.
-        Return New CoordinateTransformation([from], destination, mathTransform, coordTranformation)
+        Return New CoordinateTransformation([from], destination, mathTransform, coordTransformation)
     End Function
 
 End Class
