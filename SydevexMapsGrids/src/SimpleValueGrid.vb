@@ -13,15 +13,15 @@ Partial Public Class SimpleValueGrid
     ''' </summary>
     Public Property NODATA_value As Double = -9999
 
-    Public Sub New(ncols As Integer, nrows As Integer, xllCorcer As Double, yllcorner As Double, cellSize As Double, nodatavalue As Double)
-        MyBase.New(ncols, nrows, xllCorcer, yllcorner, cellSize)
+    Public Sub New(ncols As Integer, nrows As Integer, xllCorner As Double, yllcorner As Double, cellSize As Double, nodatavalue As Double)
+        MyBase.New(ncols, nrows, xllCorner, yllcorner, cellSize)
         Me.NODATA_value = nodatavalue
         ' The array is indexed (row, column).
         ReDim values(nrows - 1, ncols - 1)
     End Sub
 
-    Public Sub New(ncols As Integer, nrows As Integer, xllCorcer As Double, yllcorner As Double, cellSize As Double)
-        MyBase.New(ncols, nrows, xllCorcer, yllcorner, cellSize)
+    Public Sub New(ncols As Integer, nrows As Integer, xllCorner As Double, yllcorner As Double, cellSize As Double)
+        MyBase.New(ncols, nrows, xllCorner, yllcorner, cellSize)
         ReDim values(nrows - 1, ncols - 1)
     End Sub
 
@@ -40,7 +40,7 @@ Partial Public Class SimpleValueGrid
         End If
         Try
             Using fs As New StreamReader(FileName)
-                Dim grd = SimpleValueGrid.FromFile(CType(fs, TextReader))
+                Dim grd = SimpleValueGrid.FromFile(fs)
                 fs.Close()
                 Return grd
             End Using
@@ -465,16 +465,14 @@ Partial Public Class SimpleValueGrid
         Dim XStart = NearestCells.Min(Function(n) n.Column)
         Dim pcStart = GetCoords(YStart, XStart)
 
-        ' XEnd holds the largest row and YEnd the largest column; the z values below are
-        ' indexed (row, column) with them.
-        Dim XEnd = NearestCells.Max(Function(n) n.Row)
-        Dim YEnd = NearestCells.Max(Function(n) n.Column)
-        Dim pcEnd = GetCoords(XEnd, YEnd)
+        Dim YEnd = NearestCells.Max(Function(n) n.Row)
+        Dim XEnd = NearestCells.Max(Function(n) n.Column)
+        Dim pcEnd = GetCoords(YEnd, XEnd)
 
         Dim zStartStart As Double? = Me.values(YStart, XStart)
-        Dim zStartEnd As Double? = Me.values(XEnd, XStart)
-        Dim zEndStart As Double? = Me.values(YStart, YEnd)
-        Dim zEndEnd As Double? = Me.values(XEnd, YEnd)
+        Dim zStartEnd As Double? = Me.values(YEnd, XStart)
+        Dim zEndStart As Double? = Me.values(YStart, XEnd)
+        Dim zEndEnd As Double? = Me.values(YEnd, XEnd)
 
         Dim distX As Double
 

@@ -409,29 +409,29 @@ Public Class MathTransformCustom
     Private Function Hatt_To_Emp3(point As Double(), dest As CoordinateSystemEmp3) As Double()
         ' Requires sourceCS to be a Hatt system. Its origin is the one the input point is measured
         ' from.
-        Dim baseNamedHatt As CoordinateSystemHatt = DirectCast(Me.sourceCS, CoordinateSystemHatt)
-        point = Hatt_To_Bessel(baseNamedHatt, point)
+        Dim source_Hatt As CoordinateSystemHatt = DirectCast(Me.sourceCS, CoordinateSystemHatt)
+        point = Hatt_To_Bessel(source_Hatt, point)
         point = Bessel_To_Emp3(point, dest)
         Return point
     End Function
 
     Private Function Hatt_To_Hatt(point As Double(), dest As CoordinateSystemHatt) As Double()
-        Dim baseNamedHatt As CoordinateSystemHatt = DirectCast(Me.sourceCS, CoordinateSystemHatt)
-        point = Hatt_To_Bessel(baseNamedHatt, point)
+        Dim source_Hatt As CoordinateSystemHatt = DirectCast(Me.sourceCS, CoordinateSystemHatt)
+        point = Hatt_To_Bessel(source_Hatt, point)
         point = Bessel_To_Hatt(point, dest)
         Return point
     End Function
 
     Private Function Hatt_To_WithGrid(point As Double(), dest As CoordinateSystemWithGrid) As Double()
-        Dim baseNamedHatt As CoordinateSystemHatt = DirectCast(Me.sourceCS, CoordinateSystemHatt)
-        point = Hatt_To_Bessel(baseNamedHatt, point)
+        Dim source_Hatt As CoordinateSystemHatt = DirectCast(Me.sourceCS, CoordinateSystemHatt)
+        point = Hatt_To_Bessel(source_Hatt, point)
         point = Bessel_To_WithGrid(point, dest)
         Return point
     End Function
 
     Private Function Hatt_To_System(point As Double(), dest As CoordinateSystem) As Double()
-        Dim baseNamedHatt As CoordinateSystemHatt = DirectCast(Me.sourceCS, CoordinateSystemHatt)
-        point = Hatt_To_Bessel(baseNamedHatt, point)
+        Dim source_Hatt As CoordinateSystemHatt = DirectCast(Me.sourceCS, CoordinateSystemHatt)
+        point = Hatt_To_Bessel(source_Hatt, point)
         point = Bessel_To_System(point, dest)
         Return point
     End Function
@@ -540,7 +540,7 @@ Public Class MathTransformCustom
 
         ' RemoveGrid subtracts the shift and ApplyGrid adds it, so grid values are stored as
         ' BaseCS-to-grid corrections. The Z of the result is always 0.0.
-        point = {CDbl(point(0) - valGridX), CDbl(point(1) - valGridY), 0.0}
+        point = {point(0) - valGridX, point(1) - valGridY, 0.0}
         Return point
     End Function
 
@@ -610,7 +610,7 @@ Public Class MathTransformCustom
             valGridZ = system.GeoidGrid.GetValue(gridSys(0), gridSys(1), Grids.InterpolationMethod.Bicubic).GetValueOrDefault
         End If
 
-        point = {CDbl(point(0) + valGridX), CDbl(point(1) + valGridY), 0.0}
+        point = {point(0) + valGridX, point(1) + valGridY, 0.0}
         Return point
     End Function
 #End Region
@@ -793,17 +793,13 @@ Public Class MathTransformCustom
     Public Overrides Function Inverse() As IMathTransform
         Dim inv As IMathTransform
         If TypeOf Me.sourceCS Is CoordinateSystemBase AndAlso TypeOf Me.destCS Is CoordinateSystemBase Then
-            Dim bvda As CoordinateSystemBase = DirectCast(Me.sourceCS, CoordinateSystemBase)
-            inv = New MathTransformCustom(DirectCast(Me.destCS, CoordinateSystemBase), bvda)
+            inv = New MathTransformCustom(DirectCast(Me.destCS, CoordinateSystemBase), DirectCast(Me.sourceCS, CoordinateSystemBase))
         ElseIf TypeOf Me.sourceCS Is CoordinateSystemBase AndAlso TypeOf Me.destCS Is ProjNet.CoordinateSystems.CoordinateSystem Then
-            Dim bsa As CoordinateSystemBase = DirectCast(Me.sourceCS, CoordinateSystemBase)
-            inv = New MathTransformCustom(DirectCast(Me.destCS, ProjNet.CoordinateSystems.CoordinateSystem), bsa)
+            inv = New MathTransformCustom(DirectCast(Me.destCS, ProjNet.CoordinateSystems.CoordinateSystem), DirectCast(Me.sourceCS, CoordinateSystemBase))
         ElseIf TypeOf Me.sourceCS Is ProjNet.CoordinateSystems.CoordinateSystem AndAlso TypeOf Me.destCS Is CoordinateSystemBase Then
-            Dim bsa As ProjNet.CoordinateSystems.CoordinateSystem = DirectCast(Me.sourceCS, ProjNet.CoordinateSystems.CoordinateSystem)
-            inv = New MathTransformCustom(DirectCast(Me.destCS, CoordinateSystemBase), bsa)
+            inv = New MathTransformCustom(DirectCast(Me.destCS, CoordinateSystemBase), DirectCast(Me.sourceCS, ProjNet.CoordinateSystems.CoordinateSystem))
         ElseIf TypeOf Me.sourceCS Is ProjNet.CoordinateSystems.CoordinateSystem AndAlso TypeOf Me.destCS Is ProjNet.CoordinateSystems.CoordinateSystem Then
-            Dim bsa As ProjNet.CoordinateSystems.CoordinateSystem = DirectCast(Me.sourceCS, ProjNet.CoordinateSystems.CoordinateSystem)
-            inv = New MathTransformCustom(DirectCast(Me.destCS, ProjNet.CoordinateSystems.CoordinateSystem), bsa)
+            inv = New MathTransformCustom(DirectCast(Me.destCS, ProjNet.CoordinateSystems.CoordinateSystem), DirectCast(Me.sourceCS, ProjNet.CoordinateSystems.CoordinateSystem))
         Else
             inv = Nothing
         End If
