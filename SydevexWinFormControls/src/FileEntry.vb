@@ -38,7 +38,7 @@ Partial Public Class FileEntry
     ''' Transforms read values into TopographicPoint instance
     ''' if value is unavaible then set nan or at least 0 as value
     ''' </summary>
-    Public Function ToMyPoint() As TopographicPoint
+    Public Function ToTopographicPoint() As TopographicPoint
 
         If IsValid() Then
             Return New TopographicPoint(Code, Name, Double.Parse(X, Globalization.CultureInfo.InvariantCulture), Double.Parse(Y, Globalization.CultureInfo.InvariantCulture), Double.Parse(Z, Globalization.CultureInfo.InvariantCulture))

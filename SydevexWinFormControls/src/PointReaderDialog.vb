@@ -239,7 +239,7 @@ Class PointReaderDialog
         ' OrElse means the confirmation only appears when duplicates exist; any answer except
         ' Cancel accepts them.
         If AreNamesUnique(SecondaryList) OrElse MsgBox(GetDuplicateNameEntriesDialogMessage, MsgBoxStyle.OkCancel, "Non unique names") <> MsgBoxResult.Cancel Then
-            ReturnList = SecondaryList.Select(Function(x) x.ToMyPoint()).ToList()
+            ReturnList = SecondaryList.Select(Function(x) x.ToTopographicPoint()).ToList()
             ' ReturnList is filled only on this path; after Cancel it stays as it was.
             DialogResult = DialogResult.OK
             Close()

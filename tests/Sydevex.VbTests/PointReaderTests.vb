@@ -76,7 +76,7 @@ Public Class PointReaderTests
     Public Sub RowWithNonNumericXIsInvalid()
         Dim entry As New FileEntry({"P1", "abc", "4205123.10", "100.5", "TR"})
         Assert.False(entry.IsValid())
-        Assert.Equal(0, entry.ToMyPoint().X)
+        Assert.Equal(0, entry.ToTopographicPoint().X)
         ' Empty coordinates read as 0 and pass.
         Assert.True(New FileEntry({"P1", "476123.45", "4205123.10", "", "TR"}).IsValid())
     End Sub
