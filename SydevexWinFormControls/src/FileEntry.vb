@@ -64,12 +64,10 @@ Partial Public Class FileEntry
 
         ' Otherwise the result has one entry per box, which may differ from five.
         Dim selections(cmBoxes.Count - 1) As String
-        Dim length As Integer = cmBoxes.Count - 1
 
-        For i As Integer = 0 To length
+        For i As Integer = 0 To cmBoxes.Count - 1
 
-            Dim sel As String = If(cmBoxes(i).SelectedItem IsNot Nothing, cmBoxes(i).SelectedItem.ToString(), String.Empty)
-            selections(i) = sel
+            selections(i) = If(cmBoxes(i).SelectedItem IsNot Nothing, cmBoxes(i).SelectedItem.ToString(), String.Empty)
         Next
 
         Return selections

@@ -140,7 +140,6 @@ Class PointReaderDialog
             End If
             My.Settings.Save()
         Catch ex As Exception
-            Dim t = ex.Message
         End Try
     End Sub
     Private Sub CmbField_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbFieldName.SelectedIndexChanged, cmbFieldCode.SelectedIndexChanged, cmbFieldZ.SelectedIndexChanged, cmbFieldY.SelectedIndexChanged, cmbFieldX.SelectedIndexChanged
@@ -494,7 +493,7 @@ Class PointReaderDialog
         ' The while loop needs a row -by-row addition rather than a column-by -column 
         For Each row As DataGridViewRow In grid.Rows
             Dim dataGridValues = FileEntry.MapIndexesToGridRowValues(ColumnPlacement, row, AutoNumbering, DefaultZ, DefaultCodeValue)
-            SecondaryList.Add(New FileEntry(dataGridValues.ToArray))
+            SecondaryList.Add(New FileEntry(dataGridValues))
 
         Next
 
@@ -522,8 +521,7 @@ Class PointReaderDialog
     End Function
     Private Function GetDuplicateNamesLabelMessage() As String
         Dim groupedByName = SecondaryList.GroupBy(Function(x) x.Name)
-        Dim q = groupedByName.Where(Function(grb) grb.Count > 1)
-        Dim otherNames As List(Of IGrouping(Of String, FileEntry)) = q.ToList
+        Dim otherNames As List(Of IGrouping(Of String, FileEntry)) = groupedByName.Where(Function(grb) grb.Count > 1).ToList
         If (otherNames.Count = 0) Then
             Return String.Empty
         Else
@@ -534,8 +532,7 @@ Class PointReaderDialog
     End Function
     Private Function GetDuplicateNameEntriesDialogMessage() As String
         Dim groupedByName = SecondaryList.GroupBy(Function(x) x.Name)
-        Dim q = groupedByName.Where(Function(grb) grb.Count > 1)
-        Dim otherNames As List(Of IGrouping(Of String, FileEntry)) = q.ToList()
+        Dim otherNames As List(Of IGrouping(Of String, FileEntry)) = groupedByName.Where(Function(grb) grb.Count > 1).ToList()
 
         If (otherNames.Count = 0) Then
             Return String.Empty

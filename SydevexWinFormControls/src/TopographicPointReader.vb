@@ -21,7 +21,6 @@ Public Class TopographicPointReader
 End Class
 
 Public Class FileEntry
-    Inherits Object
 
     'properties
     ''' <summary>
