@@ -521,24 +521,24 @@ Class PointReaderDialog
     End Function
     Private Function GetDuplicateNamesLabelMessage() As String
         Dim groupedByName = SecondaryList.GroupBy(Function(x) x.Name)
-        Dim otherNames As List(Of IGrouping(Of String, FileEntry)) = groupedByName.Where(Function(grb) grb.Count > 1).ToList
-        If (otherNames.Count = 0) Then
+        Dim repeatedNames As List(Of IGrouping(Of String, FileEntry)) = groupedByName.Where(Function(grb) grb.Count > 1).ToList
+        If (repeatedNames.Count = 0) Then
             Return String.Empty
         Else
             ' E.g. "P1 - P7" when both names occur more than once.
-            Return String.Join(" - ", otherNames.Select(Function(x) x.Key).ToArray)
+            Return String.Join(" - ", repeatedNames.Select(Function(x) x.Key).ToArray)
         End If
 
     End Function
     Private Function GetDuplicateNameEntriesDialogMessage() As String
         Dim groupedByName = SecondaryList.GroupBy(Function(x) x.Name)
-        Dim otherNames As List(Of IGrouping(Of String, FileEntry)) = groupedByName.Where(Function(grb) grb.Count > 1).ToList()
+        Dim repeatedNames As List(Of IGrouping(Of String, FileEntry)) = groupedByName.Where(Function(grb) grb.Count > 1).ToList()
 
-        If (otherNames.Count = 0) Then
+        If (repeatedNames.Count = 0) Then
             Return String.Empty
         Else
             Dim namesText As String = String.Empty
-            For Each namesGroup As IGrouping(Of String, FileEntry) In otherNames
+            For Each namesGroup As IGrouping(Of String, FileEntry) In repeatedNames
                 ' Each line reads as the name followed by its count, e.g. "P1  [3]".
                 namesText = namesText + Environment.NewLine + namesGroup.Key + String.Format("  [{0}]", namesGroup.Count())
             Next
