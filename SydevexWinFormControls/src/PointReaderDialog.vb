@@ -255,7 +255,7 @@ Class PointReaderDialog
 #Region "supportive"
 
     Private Sub InitializeDelimeterCombobox()
-        ' Update the DELIMETER_STRINGS array with the UserDefined Delimeter
+        ' Update the DelimeterStrings array with the UserDefined Delimeter
         UpdateDelimeterStringsWithUserDefinedValue(My.Settings.UserDefinedDelimeterSymbol)
 
         ' Add all delimeters to the combobox's Item list
