@@ -140,7 +140,6 @@ Class PointReaderDialog
             End If
             My.Settings.Save()
         Catch ex As Exception
-            Dim t = ex.Message
         End Try
     End Sub
     Private Sub CmbField_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbFieldName.SelectedIndexChanged, cmbFieldCode.SelectedIndexChanged, cmbFieldZ.SelectedIndexChanged, cmbFieldY.SelectedIndexChanged, cmbFieldX.SelectedIndexChanged
@@ -239,7 +238,7 @@ Class PointReaderDialog
         ' OrElse means the confirmation only appears when duplicates exist; any answer except
         ' Cancel accepts them.
         If AreNamesUnique(SecondaryList) OrElse MsgBox(GetDuplicateNameEntriesDialogMessage, MsgBoxStyle.OkCancel, "Non unique names") <> MsgBoxResult.Cancel Then
-            ReturnList = SecondaryList.Select(Function(x) x.ToMyPoint()).ToList()
+            ReturnList = SecondaryList.Select(Function(x) x.ToTopographicPoint()).ToList()
             ' ReturnList is filled only on this path; after Cancel it stays as it was.
             DialogResult = DialogResult.OK
             Close()
@@ -256,7 +255,7 @@ Class PointReaderDialog
 #Region "supportive"
 
     Private Sub InitializeDelimeterCombobox()
-        ' Update the DELIMETER_STRINGS array with the UserDefined Delimeter
+        ' Update the DelimeterStrings array with the UserDefined Delimeter
         UpdateDelimeterStringsWithUserDefinedValue(My.Settings.UserDefinedDelimeterSymbol)
 
         ' Add all delimeters to the combobox's Item list
@@ -494,7 +493,7 @@ Class PointReaderDialog
         ' The while loop needs a row -by-row addition rather than a column-by -column 
         For Each row As DataGridViewRow In grid.Rows
             Dim dataGridValues = FileEntry.MapIndexesToGridRowValues(ColumnPlacement, row, AutoNumbering, DefaultZ, DefaultCodeValue)
-            SecondaryList.Add(New FileEntry(dataGridValues.ToArray))
+            SecondaryList.Add(New FileEntry(dataGridValues))
 
         Next
 
@@ -522,26 +521,24 @@ Class PointReaderDialog
     End Function
     Private Function GetDuplicateNamesLabelMessage() As String
         Dim groupedByName = SecondaryList.GroupBy(Function(x) x.Name)
-        Dim q = groupedByName.Where(Function(grb) grb.Count > 1)
-        Dim otherNames As List(Of IGrouping(Of String, FileEntry)) = q.ToList
-        If (otherNames.Count = 0) Then
+        Dim repeatedNames As List(Of IGrouping(Of String, FileEntry)) = groupedByName.Where(Function(grb) grb.Count > 1).ToList
+        If (repeatedNames.Count = 0) Then
             Return String.Empty
         Else
             ' E.g. "P1 - P7" when both names occur more than once.
-            Return String.Join(" - ", otherNames.Select(Function(x) x.Key).ToArray)
+            Return String.Join(" - ", repeatedNames.Select(Function(x) x.Key).ToArray)
         End If
 
     End Function
     Private Function GetDuplicateNameEntriesDialogMessage() As String
         Dim groupedByName = SecondaryList.GroupBy(Function(x) x.Name)
-        Dim q = groupedByName.Where(Function(grb) grb.Count > 1)
-        Dim otherNames As List(Of IGrouping(Of String, FileEntry)) = q.ToList()
+        Dim repeatedNames As List(Of IGrouping(Of String, FileEntry)) = groupedByName.Where(Function(grb) grb.Count > 1).ToList()
 
-        If (otherNames.Count = 0) Then
+        If (repeatedNames.Count = 0) Then
             Return String.Empty
         Else
             Dim namesText As String = String.Empty
-            For Each namesGroup As IGrouping(Of String, FileEntry) In otherNames
+            For Each namesGroup As IGrouping(Of String, FileEntry) In repeatedNames
                 ' Each line reads as the name followed by its count, e.g. "P1  [3]".
                 namesText = namesText + Environment.NewLine + namesGroup.Key + String.Format("  [{0}]", namesGroup.Count())
             Next
