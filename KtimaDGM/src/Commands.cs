@@ -238,13 +238,13 @@ namespace KtimaDGM
                 return;
             }
 
-            var frmPrepareDwgDetachXrefs = new frmPrepareDwg();
-            if (frmPrepareDwgDetachXrefs.ShowDialog() != DialogResult.OK) { return; }
-            (var areImagesDetached, var atLeastSomethingFoundAndPathTypeIsWrong) =
+            var prepareForm = new frmPrepareDwg();
+            if (prepareForm.ShowDialog() != DialogResult.OK) { return; }
+            (var imagesDetachedCount, var lockedImagesCount) =
                 (0, 0);
-            (var xrefsPathsFixedCount, var failedCounts) = (0, 0);
-            (var blocksRedefinedCount, var atLeastSomethingInfoFound) = (0, 0);
-            (int, int) ripsAttachedXrefsCounts = (0, 0);
+            (var xrefsBoundCount, var failedCounts) = (0, 0);
+            (var blocksExplodedCount, var lockedBlocksCount) = (0, 0);
+            (int, int) xrefsDetachedCounts = (0, 0);
             (int, int) oleCounts = (0, 0);
             (int, int) proxyCounts = (0, 0);
 
@@ -255,49 +255,49 @@ namespace KtimaDGM
                 limit = true;
 
                 //detach images
-                if (frmPrepareDwgDetachXrefs.returnDetachAllImages)
+                if (prepareForm.returnDetachAllImages)
                 {
-                    var (countFoundImages, countFoundWrongPathImages) = Active.DetachAllImages();
-                    areImagesDetached += countFoundImages;
-                    atLeastSomethingFoundAndPathTypeIsWrong = countFoundWrongPathImages;
+                    var (countFoundImages, countLockedImages) = Active.DetachAllImages();
+                    imagesDetachedCount += countFoundImages;
+                    lockedImagesCount = countLockedImages;
                     if(countFoundImages > 0) { limit = false; }
                 }
 
                 //explode blocks
-                if (frmPrepareDwgDetachXrefs.returnExplodeAllBlocks)
+                if (prepareForm.returnExplodeAllBlocks)
                 {
                   
-                    var (countFoundAndRedefinedBlocks, countFoundInfoBlocks) = Active.BurstAllBlocks();
-                    blocksRedefinedCount += countFoundAndRedefinedBlocks;
-                    atLeastSomethingInfoFound = countFoundInfoBlocks;
-                    if (countFoundAndRedefinedBlocks > 0) { limit = false; }
+                    var (countExplodedBlocks, countLockedBlocks) = Active.BurstAllBlocks();
+                    blocksExplodedCount += countExplodedBlocks;
+                    lockedBlocksCount = countLockedBlocks;
+                    if (countExplodedBlocks > 0) { limit = false; }
                 }
                 //detach ole
-                if (frmPrepareDwgDetachXrefs.returnDetachAllOLE)
+                if (prepareForm.returnDetachAllOLE)
                 {
-                    var (countFoundAndRedefinedBlocks, countFoundInfoBlocks) =
+                    var (countRemovedOle, countLockedOle) =
                         Active.DetachAllOle();
-                    oleCounts.Item1 += countFoundAndRedefinedBlocks;
-                    oleCounts.Item2 = countFoundInfoBlocks;
-                    if (countFoundAndRedefinedBlocks > 0) { limit = false; }
+                    oleCounts.Item1 += countRemovedOle;
+                    oleCounts.Item2 = countLockedOle;
+                    if (countRemovedOle > 0) { limit = false; }
                 }
                 //proxy count
-                if (frmPrepareDwgDetachXrefs.returnRemoveAllProxy)
+                if (prepareForm.returnRemoveAllProxy)
                 {
-                    var (countFoundAndRedefinedBlocks, countFoundInfoBlocks) =
+                    var (countRemovedProxy, countLockedProxy) =
                         Active.RemoveAllProxy();
-                    proxyCounts.Item1 += countFoundAndRedefinedBlocks;
-                    proxyCounts.Item2 = countFoundInfoBlocks;
-                    if (countFoundAndRedefinedBlocks > 0) { limit = false; }
+                    proxyCounts.Item1 += countRemovedProxy;
+                    proxyCounts.Item2 = countLockedProxy;
+                    if (countRemovedProxy > 0) { limit = false; }
                 }
 
                 //bind xrefs
-                if (frmPrepareDwgDetachXrefs.returnBindAllXrefs)
+                if (prepareForm.returnBindAllXrefs)
                 {
                     try
                     {
                         var (bindCount, bindLockedCount) = Active.BindAllXrefs();
-                        xrefsPathsFixedCount += bindCount;
+                        xrefsBoundCount += bindCount;
                         failedCounts += bindLockedCount;
                         if (bindCount > 0) { limit = false; }
                     }
@@ -309,24 +309,24 @@ namespace KtimaDGM
 
                 }
                 //detach xrefs
-                else if (frmPrepareDwgDetachXrefs.returnDetachAllXrefs)
+                else if (prepareForm.returnDetachAllXrefs)
                 {
                     var (countFound, countLockedLayerFound) = Active.DetachAllXrefs();
-                    ripsAttachedXrefsCounts.Item1 += countFound;
-                    ripsAttachedXrefsCounts.Item2 += countLockedLayerFound;
+                    xrefsDetachedCounts.Item1 += countFound;
+                    xrefsDetachedCounts.Item2 += countLockedLayerFound;
                     if (countFound > 0) { limit = false; }
                 }
             }
 
             Active.Editor.WriteMessage(
-                        "\n" + $"Detached {areImagesDetached} image(s), Detached {ripsAttachedXrefsCounts.Item1} xref(s), Detached {oleCounts.Item1} OLE , " +
-                        $"Removed {proxyCounts.Item1} Proxy Entities, Binded {xrefsPathsFixedCount} xref(s), Exploded {blocksRedefinedCount} block(s)");
+                        "\n" + $"Detached {imagesDetachedCount} image(s), Detached {xrefsDetachedCounts.Item1} xref(s), Detached {oleCounts.Item1} OLE , " +
+                        $"Removed {proxyCounts.Item1} Proxy Entities, Binded {xrefsBoundCount} xref(s), Exploded {blocksExplodedCount} block(s)");
 
 
-            if (atLeastSomethingFoundAndPathTypeIsWrong > 0 || atLeastSomethingInfoFound > 0)
+            if (lockedImagesCount > 0 || lockedBlocksCount > 0)
             {
                 Active.Editor.WriteMessage(
-                    "\n" + $"On Locked Layer : {atLeastSomethingFoundAndPathTypeIsWrong} image(s) , {atLeastSomethingInfoFound} block(s), " +
+                    "\n" + $"On Locked Layer : {lockedImagesCount} image(s) , {lockedBlocksCount} block(s), " +
                     $"{oleCounts.Item2} OLE, {proxyCounts.Item2} Proxy Entities to Explode");
             }
         }
