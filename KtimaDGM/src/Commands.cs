@@ -1467,22 +1467,20 @@ namespace KtimaDGM
             }
 
 
-            var version = "KtimaDGM.pdf";
+            var manualFileName = "KtimaDGM.pdf";
 
-            string txtPath = "";
-
-            txtPath = (Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), @"..\", "Help", version));
-            if (System.IO.File.Exists(txtPath))
+            string manualPath = Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), @"..\", "Help", manualFileName);
+            if (System.IO.File.Exists(manualPath))
             {
                 if (Environment.OSVersion.Platform == PlatformID.Unix)
-                    Process.Start("xdg-open", "\"" + txtPath.Replace('\\', '/') + "\"");// Mono hands no document to the desktop's viewer itself
+                    Process.Start("xdg-open", "\"" + manualPath.Replace('\\', '/') + "\"");// Mono hands no document to the desktop's viewer itself
                 else
-                    Process.Start(txtPath);
+                    Process.Start(manualPath);
 
             }
             else
             {
-                MessageBox.Show("Το αρχείο δεν βρήθηκε", version, MessageBoxButtons.OK, MessageBoxIcon.Information);
+                MessageBox.Show("Το αρχείο δεν βρήθηκε", manualFileName, MessageBoxButtons.OK, MessageBoxIcon.Information);
             }
 
         }
@@ -1668,10 +1666,10 @@ namespace KtimaDGM
         [CommandMethod("KTMLOADMENU")]
         public void KTMLOADMENU()
         {
-            var cadMenuOnDirectory = "KtimaDGM.cuix";
-            var menuPdf = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location), @"..\\", @"cui", cadMenuOnDirectory);
-            var psfPath = "";
-            new ElmeRo.CadMenuInstaller(typeof(Application), "KtimaDGM", new FileInfo(menuPdf), psfPath).InstallMenus();
+            var menuFileName = "KtimaDGM.cuix";
+            var menuPath = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location), @"..\\", @"cui", menuFileName);
+            var cadType = "";
+            new ElmeRo.CadMenuInstaller(typeof(Application), "KtimaDGM", new FileInfo(menuPath), cadType).InstallMenus();
         }
 
         [CommandMethod("KTM_ShowLicense")]
