@@ -340,7 +340,7 @@ namespace KtimaDGM
                 return;
             }
             var hashOp = new KtimaDGM.Classes.HashOperations();
-            string HasedDxfPath = null;
+            string dxfPath = null;
             SaveFileDialog fileDlg = new SaveFileDialog();
             fileDlg.Filter = "DXF files |*.dxf";
             if (File.Exists(Active.Database.Filename))
@@ -350,11 +350,11 @@ namespace KtimaDGM
             }
 
             if (fileDlg.ShowDialog() != DialogResult.OK) return;
-            HasedDxfPath = fileDlg.FileName;
+            dxfPath = fileDlg.FileName;
 
             try
             {
-                Active.Database.DxfOut(HasedDxfPath, 16, DwgVersion.AC1800);
+                Active.Database.DxfOut(dxfPath, 16, DwgVersion.AC1800);
             }
             catch (System.Exception ex)
             {
@@ -362,10 +362,10 @@ namespace KtimaDGM
                         MessageBoxButtons.OK, MessageBoxIcon.Error);
                 return;
             }
-            var hash = hashOp.CreateHash(HasedDxfPath);
+            var hash = hashOp.CreateHash(dxfPath);
             MigraDoc.DocumentObjectModel.Document hashPdf = hashOp.GetHashPdf(hash);
 
-            var pdfPath = Path.Combine(Path.GetDirectoryName(HasedDxfPath), Path.GetFileNameWithoutExtension(HasedDxfPath) + "-dxfcode.pdf");
+            var pdfPath = Path.Combine(Path.GetDirectoryName(dxfPath), Path.GetFileNameWithoutExtension(dxfPath) + "-dxfcode.pdf");
 
             var newPdfPath = Path.Combine(Path.GetDirectoryName(pdfPath), Path.GetFileNameWithoutExtension(pdfPath) + "-signed.pdf");
             try
@@ -575,9 +575,9 @@ namespace KtimaDGM
             using (Transaction acTrans = Active.Database.TransactionManager.StartTransaction())
             {
                 Entity selEntity = acTrans.GetObject(entRes.ObjectId, OpenMode.ForRead) as Entity;
-                Polyline selectectPolyline = selEntity as Polyline;
+                Polyline selectedPolyline = selEntity as Polyline;
                 var isClosed = false;
-                if (selectectPolyline.Closed || selectectPolyline.StartPoint == selectectPolyline.EndPoint)
+                if (selectedPolyline.Closed || selectedPolyline.StartPoint == selectedPolyline.EndPoint)
                 {
                     isClosed = true;
                 }
@@ -591,7 +591,7 @@ namespace KtimaDGM
                 //Polyline to polygon
                 if (isClosed == true)
                 {
-                    polyGeom = Active.LowConverter.GeometryFactory.CreatePolygon(Active.LowConverter.GetLineString(selectectPolyline).CoordinateSequence);
+                    polyGeom = Active.LowConverter.GeometryFactory.CreatePolygon(Active.LowConverter.GetLineString(selectedPolyline).CoordinateSequence);
                 }
                 else
                 {
@@ -610,7 +610,7 @@ namespace KtimaDGM
                 // process the result
                 polysInArea = FillResultsLst(topo, centroids, polyGeom);
 
-                HelpingTools.AppendResults(textHeight, selectectPolyline, frmGetKaek.ReturnIfCrop, polysInArea);
+                HelpingTools.AppendResults(textHeight, selectedPolyline, frmGetKaek.ReturnIfCrop, polysInArea);
 
                 if (polysInArea != null && polysInArea.Count != 0)
                 {
@@ -1822,8 +1822,8 @@ namespace KtimaDGM
                 if (line.StartsWith("/")) { continue; }
 
                 //Init kthm class
-                KthmClass tres = KthmClass.FromString(line);
-                lst.Add(tres);
+                KthmClass kthmClass = KthmClass.FromString(line);
+                lst.Add(kthmClass);
 
             }
 
@@ -1894,15 +1894,15 @@ namespace KtimaDGM
         internal static int CheckErrorPhase1(List<KthmClass> lst)
         {
             var errorLayerCount = 0;
-            foreach (KthmClass tres in lst)
+            foreach (KthmClass kthmClass in lst)
             {
-                if (tres.IsOk == false)
+                if (kthmClass.IsOk == false)
                 {
-                    if ((!tres.Layers.Contains("DGM_PROP_FINAL")) || !(tres.Layers.Contains("PST_KAEK")))
+                    if ((!kthmClass.Layers.Contains("DGM_PROP_FINAL")) || !(kthmClass.Layers.Contains("PST_KAEK")))
                     {
-                        if ((!tres.Layers.Contains("AREA_A-labels")) && (!tres.Layers.Contains("AREA_D-labels")))
+                        if ((!kthmClass.Layers.Contains("AREA_A-labels")) && (!kthmClass.Layers.Contains("AREA_D-labels")))
                         {
-                            Active.Editor.WriteMessage("\n {0} : Παρουσιάστηκαν σφάλματα", string.Join(",", tres.Layers));
+                            Active.Editor.WriteMessage("\n {0} : Παρουσιάστηκαν σφάλματα", string.Join(",", kthmClass.Layers));
                             errorLayerCount++;
                         }
 
