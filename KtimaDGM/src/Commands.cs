@@ -413,16 +413,15 @@ namespace KtimaDGM
             // Attribute version number to future zip file
             String highestV = NextVersionName(pdfPath, folderPathParent, folderPathZip);
 
-            string newHashPdfPathZipAddedtemp = Path.Combine(Path.GetDirectoryName(pdfPath), Path.GetFileNameWithoutExtension(highestV));
+            string versionPathBesidePdf = Path.Combine(Path.GetDirectoryName(pdfPath), Path.GetFileNameWithoutExtension(highestV));
 
 
             //temp folder on %temp%
-            string newHashPdfPathAddedTemp = Path.Combine(Path.GetTempPath(), Path.GetFileNameWithoutExtension(highestV));
+            string versionPathOnTemp = Path.Combine(Path.GetTempPath(), Path.GetFileNameWithoutExtension(highestV));
             Directory.CreateDirectory(Path.GetTempPath() + "Hash");
-            string newHashPdfPathOnTempDxF = Path.GetTempPath() + "Hash\\" + Path.GetFileNameWithoutExtension(highestV);
-            string newHashPdfPathAdded = newHashPdfPathAddedTemp;
+            string versionPathInTempHash = Path.GetTempPath() + "Hash\\" + Path.GetFileNameWithoutExtension(highestV);
 
-            string dxfPathOnCad = newHashPdfPathZipAddedtemp + ".dxf";
+            string dxfPathOnCad = versionPathBesidePdf + ".dxf";
 
             try
             {
@@ -437,17 +436,16 @@ namespace KtimaDGM
             var hashtemp = hashOp.CreateHash(dxfPathOnCad);
             var hashPdftemp = hashOp.GetHashPdf(hashtemp);
 
-            var hashPdfPathTemp = newHashPdfPathOnTempDxF + "-hashcode.pdf";
-            var newPdfPathZipAddedTemp0 = hashPdfPathTemp.Remove(hashPdfPathTemp.Length - 13) + ".pdf";
-            var newPdfPathZipAdded = pdfPath;
+            var hashPdfPathTemp = versionPathInTempHash + "-hashcode.pdf";
+            var signedHashPdfPath = hashPdfPathTemp.Remove(hashPdfPathTemp.Length - 13) + ".pdf";
 
             //copy file to temp with the new name
-            string pdfPathOnTemp = Path.Combine(Path.GetTempPath(), Path.GetFileNameWithoutExtension(newHashPdfPathAdded) + ".pdf");
+            string pdfPathOnTemp = Path.Combine(Path.GetTempPath(), Path.GetFileNameWithoutExtension(versionPathOnTemp) + ".pdf");
 
             try
             {
                 hashOp.SavePdf(hashPdfPathTemp, hashPdftemp);
-                String[,] pdfStringsToSign = { { newPdfPathZipAdded, pdfPathOnTemp }, { hashPdfPathTemp, newPdfPathZipAddedTemp0 } };
+                String[,] pdfStringsToSign = { { pdfPath, pdfPathOnTemp }, { hashPdfPathTemp, signedHashPdfPath } };
                 string zipPath = "";
 
                 if (new KtimaDGM.Utils.PdfSign.FrmPdfSign(pdfStringsToSign).ShowDialog() == DialogResult.OK)
@@ -455,7 +453,7 @@ namespace KtimaDGM
                     zipPath = Path.Combine(folderPathZip, highestV + ".zip");
 
                     ZipFile zip = new ZipFile(Encoding.UTF8);
-                    zip.AddFile(newPdfPathZipAddedTemp0, "");
+                    zip.AddFile(signedHashPdfPath, "");
                     zip.AddFile(dxfPathOnCad, "");
 
                     if (File.Exists(zipPath))
