@@ -256,7 +256,7 @@ namespace KtimaDGM.UI
         public ObdevikLabeler.PointNameTypeEnum ReturnPropPointNameType => Enum.TryParse<ObdevikLabeler.PointNameTypeEnum>(cmbNameProp.Text, out ObdevikLabeler.PointNameTypeEnum result) ? result : 0;
         public ObdevikLabeler.PointNameTypeEnum ReturnPropNewPointNameType => Enum.TryParse<ObdevikLabeler.PointNameTypeEnum>(cmbNamePropNew.Text, out ObdevikLabeler.PointNameTypeEnum result) ? result : 0;
         public ObdevikLabeler.PointNameTypeEnum ReturnDgmPropFinalNameType => Enum.TryParse<ObdevikLabeler.PointNameTypeEnum>(cmbNameDgmPropFinal.Text, out ObdevikLabeler.PointNameTypeEnum result) ? result : 0;
-        public ObdevikLabeler.PointNameTypeEnum ReturnItersectionPointNameType => Enum.TryParse<ObdevikLabeler.PointNameTypeEnum>(cmbNameAreas.Text, out ObdevikLabeler.PointNameTypeEnum result) ? result : 0;
+        public ObdevikLabeler.PointNameTypeEnum ReturnIntersectionPointNameType => Enum.TryParse<ObdevikLabeler.PointNameTypeEnum>(cmbNameAreas.Text, out ObdevikLabeler.PointNameTypeEnum result) ? result : 0;
         public ObdevikLabeler.PointNameTypeEnum ReturnBldPointNameType => Enum.TryParse<ObdevikLabeler.PointNameTypeEnum>(cmbNameBld.Text, out ObdevikLabeler.PointNameTypeEnum result) ? result : 0;
         public ObdevikLabeler.PointNameTypeEnum ReturnVstPointNameType => Enum.TryParse<ObdevikLabeler.PointNameTypeEnum>(cmbNameVst.Text, out ObdevikLabeler.PointNameTypeEnum result) ? result : 0;
         public ObdevikLabeler.PointNameTypeEnum ReturnVstFinalPointNameType => Enum.TryParse<ObdevikLabeler.PointNameTypeEnum>(cmbNameVstFinal.Text, out ObdevikLabeler.PointNameTypeEnum result) ? result : 0;
@@ -275,7 +275,7 @@ namespace KtimaDGM.UI
         public string ReturnPrefixVst => txtNameProthemaVst.Text;
         public string ReturnPrefixVstFinal => txtNameProthemaVstFinal.Text;
         public string ReturnPrefixEas => txtNameProthemaEas.Text;
-        public string ReturnPrefixEAsFinal => txtNameProthemaEasFinal.Text;
+        public string ReturnPrefixEasFinal => txtNameProthemaEasFinal.Text;
         public string ReturnPrefixLineXmVst => txtNameProthemaLineXmVst.Text;
         public string ReturnPrefixDasika => txtNameProthemaDasika.Text;
 
