@@ -871,48 +871,48 @@ namespace KtimaDGM.UI
 
         return (textBox, shpEncoding, filePath);
     }
-    private (string, string) TestForAnarthshOrKyrosh(TextBox label, string filePath,string shpEncoding="")
+    private (string, string) TestForAnarthshOrKyrosh(TextBox fileTextBox, string filePath,string shpEncoding="")
     {
         string errorMessage="";
-        bool isAnarthshLoadedFromButton = Dasika.ShpTest(filePath, out errorMessage, shpEncoding);
+        bool isValid = Dasika.ShpTest(filePath, out errorMessage, shpEncoding);
 
-        if (!isAnarthshLoadedFromButton)
+        if (!isValid)
         {
             shpEncoding = "windows-1253";
-            isAnarthshLoadedFromButton = Dasika.ShpTest(filePath, out errorMessage, shpEncoding);
-            if (!isAnarthshLoadedFromButton)
+            isValid = Dasika.ShpTest(filePath, out errorMessage, shpEncoding);
+            if (!isValid)
             {
                 shpEncoding = "utf-8";
-                isAnarthshLoadedFromButton = Dasika.ShpTest(filePath, out errorMessage, shpEncoding);
-                if (!isAnarthshLoadedFromButton)
+                isValid = Dasika.ShpTest(filePath, out errorMessage, shpEncoding);
+                if (!isValid)
                 {
                     shpEncoding = "ibm737";
-                    isAnarthshLoadedFromButton = Dasika.ShpTest(filePath, out errorMessage, shpEncoding);
+                    isValid = Dasika.ShpTest(filePath, out errorMessage, shpEncoding);
                 }
-                if (!isAnarthshLoadedFromButton)
-                    isAnarthshLoadedFromButton = Dasika.ShpTest(filePath, out errorMessage, shpEncoding);
+                if (!isValid)
+                    isValid = Dasika.ShpTest(filePath, out errorMessage, shpEncoding);
 
             }
         }        
 
-        if (!isAnarthshLoadedFromButton)
+        if (!isValid)
         {
-            if (label == txtDasikaFileAnarthsh)
+            if (fileTextBox == txtDasikaFileAnarthsh)
             {
                 lblDasShpAnaStatus.Text = "Μη έγκυρο";
             } 
-            else if(label == txtDasikaFileKyrosh)
+            else if(fileTextBox == txtDasikaFileKyrosh)
             {
                 lblDasShpKyrStatus.Text = "Μη έγκυρο";
             }
             return (errorMessage, shpEncoding);
         } 
 
-        if (label == txtDasikaFileAnarthsh)
+        if (fileTextBox == txtDasikaFileAnarthsh)
         {
             lblDasShpAnaStatus.Text = "Έγκυρο";
         }
-        else if (label == txtDasikaFileKyrosh)
+        else if (fileTextBox == txtDasikaFileKyrosh)
         {
             lblDasShpKyrStatus.Text = "Έγκυρο";
         }
@@ -924,16 +924,16 @@ namespace KtimaDGM.UI
         (TextBox textBox, string shpEncoding, string filePath) = GetShpEncodingAndPath(sender);
         if (filePath != "")
         {
-            (string errorMessage_Ana, string shpEncoding_Ana) = TestForAnarthshOrKyrosh(textBox, filePath, shpEncoding);
+            (string errorMessage, string testedEncoding) = TestForAnarthshOrKyrosh(textBox, filePath, shpEncoding);
 
-            if (errorMessage_Ana != "")
+            if (errorMessage != "")
             {
-                MessageBox.Show(errorMessage_Ana, "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                MessageBox.Show(errorMessage, "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
             }
             if (textBox == txtDasikaFileAnarthsh)
-                cmbShpEncodingAna.SelectedItem = shpEncoding_Ana;
+                cmbShpEncodingAna.SelectedItem = testedEncoding;
             else if(textBox == txtDasikaFileKyrosh)
-                cmbShpEncodingKyr.SelectedItem = shpEncoding_Ana;
+                cmbShpEncodingKyr.SelectedItem = testedEncoding;
 
         } else
         {
