@@ -929,7 +929,7 @@ namespace KtimaDGM
             }
             if ((CheckErrorPhase1(lst) == 0))
             {
-                List<string> missingAreaA = new List<string> {
+                List<string> excludedMsgs = new List<string> {
                     "\nAREA_D : Δεν υπάρχει στο διάγραμμα",
                     "\nAREA_A : Δεν υπάρχει στο διάγραμμα",
                     "\nΤο διάγραμμα θα πρέπει να περιέχει τουλάχιστον ένα εκ των AREA_A και AREA_D",
@@ -937,7 +937,7 @@ namespace KtimaDGM
 
                 bool IsAtKtima = true;
 
-                if (CheckErrorPhase2(lst, topoTypeSelected, IsAtKtima, tolerType, missingAreaA) == 0)
+                if (CheckErrorPhase2(lst, topoTypeSelected, IsAtKtima, tolerType, excludedMsgs) == 0)
                 {
 
 
@@ -1963,11 +1963,11 @@ namespace KtimaDGM
         internal static List<ILineString> CleanUpGivenToBaseLayer(double precValue, string givenLayer, string BaseLayer)
         {
             List<ILineString> IlgivenLayer;
-            var topoPropLs1 = HelpingTools.ReadLineGeometry(BaseLayer).Select(x => (ILineString)x).ToList();
+            var baseLines = HelpingTools.ReadLineGeometry(BaseLayer).Select(x => (ILineString)x).ToList();
             //Find problematics
             IlgivenLayer = CleanUpSingleLayer(precValue, givenLayer);
             if (IlgivenLayer == null || IlgivenLayer.Count == 0) { return null; }
-            IlgivenLayer = CleanupOperations.NodeLines(topoPropLs1.Cast<IGeometry>().ToList(), IlgivenLayer.Cast<IGeometry>().ToList(), precValue);
+            IlgivenLayer = CleanupOperations.NodeLines(baseLines.Cast<IGeometry>().ToList(), IlgivenLayer.Cast<IGeometry>().ToList(), precValue);
             //and delete them
             var givenIdList = HelpingTools.GetEntities(givenLayer);
 
@@ -2064,9 +2064,9 @@ namespace KtimaDGM
             }
         }
 
-        private static void EraseAllLinesInList(List<ObjectId> delboundImplUnimpl)
+        private static void EraseAllLinesInList(List<ObjectId> ids)
         {
-            foreach (var item in delboundImplUnimpl)
+            foreach (var item in ids)
             {
                 var value = item.GetObject(OpenMode.ForWrite);
                 value.Erase(true);
