@@ -171,9 +171,9 @@ namespace KtimaDGM
             PromptDoubleOptions numberOptions = new PromptDoubleOptions(string.Format("\n Επιλέξτε την τιμή της ανοχής για το Snapping <{0}>",
                 Settings.Default.defaultPrecisionValue.ToString("N8")));
             numberOptions.AllowNegative = false; numberOptions.AllowNone = true; numberOptions.AllowZero = false;
-            PromptDoubleResult point_res = Active.Editor.GetDouble(numberOptions);
-            if (point_res.Status == PromptStatus.OK) { precValue = point_res.Value; }
-            if (point_res.Status == PromptStatus.OK || point_res.Status == PromptStatus.None)
+            PromptDoubleResult precResult = Active.Editor.GetDouble(numberOptions);
+            if (precResult.Status == PromptStatus.OK) { precValue = precResult.Value; }
+            if (precResult.Status == PromptStatus.OK || precResult.Status == PromptStatus.None)
             {
                 //bound impl-unimpl
                 CleanUpBoundImplUnimpl(precValue);
