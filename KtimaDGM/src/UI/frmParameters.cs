@@ -316,9 +316,9 @@ namespace KtimaDGM.UI
         /// <summary>
         /// Returns the number format chosen for the decimals, as a string
         /// </summary>
-        public string ReturnDecimalNum => Convert.ToString(this.cmbDecimalNum.Text);
-        public string ReturnDecimalNumForDist => Convert.ToString(this.cmbDecimalNumForDist.Text);
-        public string ReturnDecimalNumForAreas => Convert.ToString(this.cmbDecimalNumForAreas.Text);
+        public string ReturnDecimalNum => this.cmbDecimalNum.Text;
+        public string ReturnDecimalNumForDist => this.cmbDecimalNumForDist.Text;
+        public string ReturnDecimalNumForAreas => this.cmbDecimalNumForAreas.Text;
 
         /// <summary>
         /// Returns the "Max Height" of the tables multiplied by scale
