@@ -171,9 +171,9 @@ namespace KtimaDGM
             PromptDoubleOptions numberOptions = new PromptDoubleOptions(string.Format("\n Επιλέξτε την τιμή της ανοχής για το Snapping <{0}>",
                 Settings.Default.defaultPrecisionValue.ToString("N8")));
             numberOptions.AllowNegative = false; numberOptions.AllowNone = true; numberOptions.AllowZero = false;
-            PromptDoubleResult point_res = Active.Editor.GetDouble(numberOptions);
-            if (point_res.Status == PromptStatus.OK) { precValue = point_res.Value; }
-            if (point_res.Status == PromptStatus.OK || point_res.Status == PromptStatus.None)
+            PromptDoubleResult precResult = Active.Editor.GetDouble(numberOptions);
+            if (precResult.Status == PromptStatus.OK) { precValue = precResult.Value; }
+            if (precResult.Status == PromptStatus.OK || precResult.Status == PromptStatus.None)
             {
                 //bound impl-unimpl
                 CleanUpBoundImplUnimpl(precValue);
@@ -238,13 +238,13 @@ namespace KtimaDGM
                 return;
             }
 
-            var frmPrepareDwgDetachXrefs = new frmPrepareDwg();
-            if (frmPrepareDwgDetachXrefs.ShowDialog() != DialogResult.OK) { return; }
-            (var areImagesDetached, var atLeastSomethingFoundAndPathTypeIsWrong) =
+            var prepareForm = new frmPrepareDwg();
+            if (prepareForm.ShowDialog() != DialogResult.OK) { return; }
+            (var imagesDetachedCount, var lockedImagesCount) =
                 (0, 0);
-            (var xrefsPathsFixedCount, var failedCounts) = (0, 0);
-            (var blocksRedefinedCount, var atLeastSomethingInfoFound) = (0, 0);
-            (int, int) ripsAttachedXrefsCounts = (0, 0);
+            (var xrefsBoundCount, var failedCounts) = (0, 0);
+            (var blocksExplodedCount, var lockedBlocksCount) = (0, 0);
+            (int, int) xrefsDetachedCounts = (0, 0);
             (int, int) oleCounts = (0, 0);
             (int, int) proxyCounts = (0, 0);
 
@@ -255,49 +255,49 @@ namespace KtimaDGM
                 limit = true;
 
                 //detach images
-                if (frmPrepareDwgDetachXrefs.returnDetachAllImages)
+                if (prepareForm.returnDetachAllImages)
                 {
-                    var (countFoundImages, countFoundWrongPathImages) = Active.DetachAllImages();
-                    areImagesDetached += countFoundImages;
-                    atLeastSomethingFoundAndPathTypeIsWrong = countFoundWrongPathImages;
+                    var (countFoundImages, countLockedImages) = Active.DetachAllImages();
+                    imagesDetachedCount += countFoundImages;
+                    lockedImagesCount = countLockedImages;
                     if(countFoundImages > 0) { limit = false; }
                 }
 
                 //explode blocks
-                if (frmPrepareDwgDetachXrefs.returnExplodeAllBlocks)
+                if (prepareForm.returnExplodeAllBlocks)
                 {
                   
-                    var (countFoundAndRedefinedBlocks, countFoundInfoBlocks) = Active.BurstAllBlocks();
-                    blocksRedefinedCount += countFoundAndRedefinedBlocks;
-                    atLeastSomethingInfoFound = countFoundInfoBlocks;
-                    if (countFoundAndRedefinedBlocks > 0) { limit = false; }
+                    var (countExplodedBlocks, countLockedBlocks) = Active.BurstAllBlocks();
+                    blocksExplodedCount += countExplodedBlocks;
+                    lockedBlocksCount = countLockedBlocks;
+                    if (countExplodedBlocks > 0) { limit = false; }
                 }
                 //detach ole
-                if (frmPrepareDwgDetachXrefs.returnDetachAllOLE)
+                if (prepareForm.returnDetachAllOLE)
                 {
-                    var (countFoundAndRedefinedBlocks, countFoundInfoBlocks) =
+                    var (countRemovedOle, countLockedOle) =
                         Active.DetachAllOle();
-                    oleCounts.Item1 += countFoundAndRedefinedBlocks;
-                    oleCounts.Item2 = countFoundInfoBlocks;
-                    if (countFoundAndRedefinedBlocks > 0) { limit = false; }
+                    oleCounts.Item1 += countRemovedOle;
+                    oleCounts.Item2 = countLockedOle;
+                    if (countRemovedOle > 0) { limit = false; }
                 }
                 //proxy count
-                if (frmPrepareDwgDetachXrefs.returnRemoveAllProxy)
+                if (prepareForm.returnRemoveAllProxy)
                 {
-                    var (countFoundAndRedefinedBlocks, countFoundInfoBlocks) =
+                    var (countRemovedProxy, countLockedProxy) =
                         Active.RemoveAllProxy();
-                    proxyCounts.Item1 += countFoundAndRedefinedBlocks;
-                    proxyCounts.Item2 = countFoundInfoBlocks;
-                    if (countFoundAndRedefinedBlocks > 0) { limit = false; }
+                    proxyCounts.Item1 += countRemovedProxy;
+                    proxyCounts.Item2 = countLockedProxy;
+                    if (countRemovedProxy > 0) { limit = false; }
                 }
 
                 //bind xrefs
-                if (frmPrepareDwgDetachXrefs.returnBindAllXrefs)
+                if (prepareForm.returnBindAllXrefs)
                 {
                     try
                     {
                         var (bindCount, bindLockedCount) = Active.BindAllXrefs();
-                        xrefsPathsFixedCount += bindCount;
+                        xrefsBoundCount += bindCount;
                         failedCounts += bindLockedCount;
                         if (bindCount > 0) { limit = false; }
                     }
@@ -309,24 +309,24 @@ namespace KtimaDGM
 
                 }
                 //detach xrefs
-                else if (frmPrepareDwgDetachXrefs.returnDetachAllXrefs)
+                else if (prepareForm.returnDetachAllXrefs)
                 {
                     var (countFound, countLockedLayerFound) = Active.DetachAllXrefs();
-                    ripsAttachedXrefsCounts.Item1 += countFound;
-                    ripsAttachedXrefsCounts.Item2 += countLockedLayerFound;
+                    xrefsDetachedCounts.Item1 += countFound;
+                    xrefsDetachedCounts.Item2 += countLockedLayerFound;
                     if (countFound > 0) { limit = false; }
                 }
             }
 
             Active.Editor.WriteMessage(
-                        "\n" + $"Detached {areImagesDetached} image(s), Detached {ripsAttachedXrefsCounts.Item1} xref(s), Detached {oleCounts.Item1} OLE , " +
-                        $"Removed {proxyCounts.Item1} Proxy Entities, Binded {xrefsPathsFixedCount} xref(s), Exploded {blocksRedefinedCount} block(s)");
+                        "\n" + $"Detached {imagesDetachedCount} image(s), Detached {xrefsDetachedCounts.Item1} xref(s), Detached {oleCounts.Item1} OLE , " +
+                        $"Removed {proxyCounts.Item1} Proxy Entities, Binded {xrefsBoundCount} xref(s), Exploded {blocksExplodedCount} block(s)");
 
 
-            if (atLeastSomethingFoundAndPathTypeIsWrong > 0 || atLeastSomethingInfoFound > 0)
+            if (lockedImagesCount > 0 || lockedBlocksCount > 0)
             {
                 Active.Editor.WriteMessage(
-                    "\n" + $"On Locked Layer : {atLeastSomethingFoundAndPathTypeIsWrong} image(s) , {atLeastSomethingInfoFound} block(s), " +
+                    "\n" + $"On Locked Layer : {lockedImagesCount} image(s) , {lockedBlocksCount} block(s), " +
                     $"{oleCounts.Item2} OLE, {proxyCounts.Item2} Proxy Entities to Explode");
             }
         }
@@ -340,7 +340,7 @@ namespace KtimaDGM
                 return;
             }
             var hashOp = new KtimaDGM.Classes.HashOperations();
-            string HasedDxfPath = null;
+            string dxfPath = null;
             SaveFileDialog fileDlg = new SaveFileDialog();
             fileDlg.Filter = "DXF files |*.dxf";
             if (File.Exists(Active.Database.Filename))
@@ -350,11 +350,11 @@ namespace KtimaDGM
             }
 
             if (fileDlg.ShowDialog() != DialogResult.OK) return;
-            HasedDxfPath = fileDlg.FileName;
+            dxfPath = fileDlg.FileName;
 
             try
             {
-                Active.Database.DxfOut(HasedDxfPath, 16, DwgVersion.AC1800);
+                Active.Database.DxfOut(dxfPath, 16, DwgVersion.AC1800);
             }
             catch (System.Exception ex)
             {
@@ -362,10 +362,10 @@ namespace KtimaDGM
                         MessageBoxButtons.OK, MessageBoxIcon.Error);
                 return;
             }
-            var hash = hashOp.CreateHash(HasedDxfPath);
+            var hash = hashOp.CreateHash(dxfPath);
             MigraDoc.DocumentObjectModel.Document hashPdf = hashOp.GetHashPdf(hash);
 
-            var pdfPath = Path.Combine(Path.GetDirectoryName(HasedDxfPath), Path.GetFileNameWithoutExtension(HasedDxfPath) + "-dxfcode.pdf");
+            var pdfPath = Path.Combine(Path.GetDirectoryName(dxfPath), Path.GetFileNameWithoutExtension(dxfPath) + "-dxfcode.pdf");
 
             var newPdfPath = Path.Combine(Path.GetDirectoryName(pdfPath), Path.GetFileNameWithoutExtension(pdfPath) + "-signed.pdf");
             try
@@ -413,16 +413,15 @@ namespace KtimaDGM
             // Attribute version number to future zip file
             String highestV = NextVersionName(pdfPath, folderPathParent, folderPathZip);
 
-            string newHashPdfPathZipAddedtemp = Path.Combine(Path.GetDirectoryName(pdfPath), Path.GetFileNameWithoutExtension(highestV));
+            string versionPathBesidePdf = Path.Combine(Path.GetDirectoryName(pdfPath), Path.GetFileNameWithoutExtension(highestV));
 
 
             //temp folder on %temp%
-            string newHashPdfPathAddedTemp = Path.Combine(Path.GetTempPath(), Path.GetFileNameWithoutExtension(highestV));
+            string versionPathOnTemp = Path.Combine(Path.GetTempPath(), Path.GetFileNameWithoutExtension(highestV));
             Directory.CreateDirectory(Path.GetTempPath() + "Hash");
-            string newHashPdfPathOnTempDxF = Path.GetTempPath() + "Hash\\" + Path.GetFileNameWithoutExtension(highestV);
-            string newHashPdfPathAdded = newHashPdfPathAddedTemp;
+            string versionPathInTempHash = Path.GetTempPath() + "Hash\\" + Path.GetFileNameWithoutExtension(highestV);
 
-            string dxfPathOnCad = newHashPdfPathZipAddedtemp + ".dxf";
+            string dxfPathOnCad = versionPathBesidePdf + ".dxf";
 
             try
             {
@@ -437,17 +436,16 @@ namespace KtimaDGM
             var hashtemp = hashOp.CreateHash(dxfPathOnCad);
             var hashPdftemp = hashOp.GetHashPdf(hashtemp);
 
-            var hashPdfPathTemp = newHashPdfPathOnTempDxF + "-hashcode.pdf";
-            var newPdfPathZipAddedTemp0 = hashPdfPathTemp.Remove(hashPdfPathTemp.Length - 13) + ".pdf";
-            var newPdfPathZipAdded = pdfPath;
+            var hashPdfPathTemp = versionPathInTempHash + "-hashcode.pdf";
+            var signedHashPdfPath = hashPdfPathTemp.Remove(hashPdfPathTemp.Length - 13) + ".pdf";
 
             //copy file to temp with the new name
-            string pdfPathOnTemp = Path.Combine(Path.GetTempPath(), Path.GetFileNameWithoutExtension(newHashPdfPathAdded) + ".pdf");
+            string pdfPathOnTemp = Path.Combine(Path.GetTempPath(), Path.GetFileNameWithoutExtension(versionPathOnTemp) + ".pdf");
 
             try
             {
                 hashOp.SavePdf(hashPdfPathTemp, hashPdftemp);
-                String[,] pdfStringsToSign = { { newPdfPathZipAdded, pdfPathOnTemp }, { hashPdfPathTemp, newPdfPathZipAddedTemp0 } };
+                String[,] pdfStringsToSign = { { pdfPath, pdfPathOnTemp }, { hashPdfPathTemp, signedHashPdfPath } };
                 string zipPath = "";
 
                 if (new KtimaDGM.Utils.PdfSign.FrmPdfSign(pdfStringsToSign).ShowDialog() == DialogResult.OK)
@@ -455,7 +453,7 @@ namespace KtimaDGM
                     zipPath = Path.Combine(folderPathZip, highestV + ".zip");
 
                     ZipFile zip = new ZipFile(Encoding.UTF8);
-                    zip.AddFile(newPdfPathZipAddedTemp0, "");
+                    zip.AddFile(signedHashPdfPath, "");
                     zip.AddFile(dxfPathOnCad, "");
 
                     if (File.Exists(zipPath))
@@ -575,9 +573,9 @@ namespace KtimaDGM
             using (Transaction acTrans = Active.Database.TransactionManager.StartTransaction())
             {
                 Entity selEntity = acTrans.GetObject(entRes.ObjectId, OpenMode.ForRead) as Entity;
-                Polyline selectectPolyline = selEntity as Polyline;
+                Polyline selectedPolyline = selEntity as Polyline;
                 var isClosed = false;
-                if (selectectPolyline.Closed || selectectPolyline.StartPoint == selectectPolyline.EndPoint)
+                if (selectedPolyline.Closed || selectedPolyline.StartPoint == selectedPolyline.EndPoint)
                 {
                     isClosed = true;
                 }
@@ -591,7 +589,7 @@ namespace KtimaDGM
                 //Polyline to polygon
                 if (isClosed == true)
                 {
-                    polyGeom = Active.LowConverter.GeometryFactory.CreatePolygon(Active.LowConverter.GetLineString(selectectPolyline).CoordinateSequence);
+                    polyGeom = Active.LowConverter.GeometryFactory.CreatePolygon(Active.LowConverter.GetLineString(selectedPolyline).CoordinateSequence);
                 }
                 else
                 {
@@ -610,7 +608,7 @@ namespace KtimaDGM
                 // process the result
                 polysInArea = FillResultsLst(topo, centroids, polyGeom);
 
-                HelpingTools.AppendResults(textHeight, selectectPolyline, frmGetKaek.ReturnIfCrop, polysInArea);
+                HelpingTools.AppendResults(textHeight, selectedPolyline, frmGetKaek.ReturnIfCrop, polysInArea);
 
                 if (polysInArea != null && polysInArea.Count != 0)
                 {
@@ -931,7 +929,7 @@ namespace KtimaDGM
             }
             if ((CheckErrorPhase1(lst) == 0))
             {
-                List<string> missingAreaA = new List<string> {
+                List<string> excludedMsgs = new List<string> {
                     "\nAREA_D : Δεν υπάρχει στο διάγραμμα",
                     "\nAREA_A : Δεν υπάρχει στο διάγραμμα",
                     "\nΤο διάγραμμα θα πρέπει να περιέχει τουλάχιστον ένα εκ των AREA_A και AREA_D",
@@ -939,7 +937,7 @@ namespace KtimaDGM
 
                 bool IsAtKtima = true;
 
-                if (CheckErrorPhase2(lst, topoTypeSelected, IsAtKtima, tolerType, missingAreaA) == 0)
+                if (CheckErrorPhase2(lst, topoTypeSelected, IsAtKtima, tolerType, excludedMsgs) == 0)
                 {
 
 
@@ -1467,22 +1465,20 @@ namespace KtimaDGM
             }
 
 
-            var version = "KtimaDGM.pdf";
+            var manualFileName = "KtimaDGM.pdf";
 
-            string txtPath = "";
-
-            txtPath = (Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), @"..\", "Help", version));
-            if (System.IO.File.Exists(txtPath))
+            string manualPath = Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), @"..\", "Help", manualFileName);
+            if (System.IO.File.Exists(manualPath))
             {
                 if (Environment.OSVersion.Platform == PlatformID.Unix)
-                    Process.Start("xdg-open", "\"" + txtPath.Replace('\\', '/') + "\"");// Mono hands no document to the desktop's viewer itself
+                    Process.Start("xdg-open", "\"" + manualPath.Replace('\\', '/') + "\"");// Mono hands no document to the desktop's viewer itself
                 else
-                    Process.Start(txtPath);
+                    Process.Start(manualPath);
 
             }
             else
             {
-                MessageBox.Show("Το αρχείο δεν βρήθηκε", version, MessageBoxButtons.OK, MessageBoxIcon.Information);
+                MessageBox.Show("Το αρχείο δεν βρήθηκε", manualFileName, MessageBoxButtons.OK, MessageBoxIcon.Information);
             }
 
         }
@@ -1668,10 +1664,10 @@ namespace KtimaDGM
         [CommandMethod("KTMLOADMENU")]
         public void KTMLOADMENU()
         {
-            var cadMenuOnDirectory = "KtimaDGM.cuix";
-            var menuPdf = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location), @"..\\", @"cui", cadMenuOnDirectory);
-            var psfPath = "";
-            new ElmeRo.CadMenuInstaller(typeof(Application), "KtimaDGM", new FileInfo(menuPdf), psfPath).InstallMenus();
+            var menuFileName = "KtimaDGM.cuix";
+            var menuPath = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location), @"..\\", @"cui", menuFileName);
+            var cadType = "";
+            new ElmeRo.CadMenuInstaller(typeof(Application), "KtimaDGM", new FileInfo(menuPath), cadType).InstallMenus();
         }
 
         [CommandMethod("KTM_ShowLicense")]
@@ -1824,8 +1820,8 @@ namespace KtimaDGM
                 if (line.StartsWith("/")) { continue; }
 
                 //Init kthm class
-                KthmClass tres = KthmClass.FromString(line);
-                lst.Add(tres);
+                KthmClass kthmClass = KthmClass.FromString(line);
+                lst.Add(kthmClass);
 
             }
 
@@ -1896,15 +1892,15 @@ namespace KtimaDGM
         internal static int CheckErrorPhase1(List<KthmClass> lst)
         {
             var errorLayerCount = 0;
-            foreach (KthmClass tres in lst)
+            foreach (KthmClass kthmClass in lst)
             {
-                if (tres.IsOk == false)
+                if (kthmClass.IsOk == false)
                 {
-                    if ((!tres.Layers.Contains("DGM_PROP_FINAL")) || !(tres.Layers.Contains("PST_KAEK")))
+                    if ((!kthmClass.Layers.Contains("DGM_PROP_FINAL")) || !(kthmClass.Layers.Contains("PST_KAEK")))
                     {
-                        if ((!tres.Layers.Contains("AREA_A-labels")) && (!tres.Layers.Contains("AREA_D-labels")))
+                        if ((!kthmClass.Layers.Contains("AREA_A-labels")) && (!kthmClass.Layers.Contains("AREA_D-labels")))
                         {
-                            Active.Editor.WriteMessage("\n {0} : Παρουσιάστηκαν σφάλματα", string.Join(",", tres.Layers));
+                            Active.Editor.WriteMessage("\n {0} : Παρουσιάστηκαν σφάλματα", string.Join(",", kthmClass.Layers));
                             errorLayerCount++;
                         }
 
@@ -1967,11 +1963,11 @@ namespace KtimaDGM
         internal static List<ILineString> CleanUpGivenToBaseLayer(double precValue, string givenLayer, string BaseLayer)
         {
             List<ILineString> IlgivenLayer;
-            var topoPropLs1 = HelpingTools.ReadLineGeometry(BaseLayer).Select(x => (ILineString)x).ToList();
+            var baseLines = HelpingTools.ReadLineGeometry(BaseLayer).Select(x => (ILineString)x).ToList();
             //Find problematics
             IlgivenLayer = CleanUpSingleLayer(precValue, givenLayer);
             if (IlgivenLayer == null || IlgivenLayer.Count == 0) { return null; }
-            IlgivenLayer = CleanupOperations.NodeLines(topoPropLs1.Cast<IGeometry>().ToList(), IlgivenLayer.Cast<IGeometry>().ToList(), precValue);
+            IlgivenLayer = CleanupOperations.NodeLines(baseLines.Cast<IGeometry>().ToList(), IlgivenLayer.Cast<IGeometry>().ToList(), precValue);
             //and delete them
             var givenIdList = HelpingTools.GetEntities(givenLayer);
 
@@ -2068,9 +2064,9 @@ namespace KtimaDGM
             }
         }
 
-        private static void EraseAllLinesInList(List<ObjectId> delboundImplUnimpl)
+        private static void EraseAllLinesInList(List<ObjectId> ids)
         {
-            foreach (var item in delboundImplUnimpl)
+            foreach (var item in ids)
             {
                 var value = item.GetObject(OpenMode.ForWrite);
                 value.Erase(true);

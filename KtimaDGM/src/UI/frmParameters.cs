@@ -256,7 +256,7 @@ namespace KtimaDGM.UI
         public ObdevikLabeler.PointNameTypeEnum ReturnPropPointNameType => Enum.TryParse<ObdevikLabeler.PointNameTypeEnum>(cmbNameProp.Text, out ObdevikLabeler.PointNameTypeEnum result) ? result : 0;
         public ObdevikLabeler.PointNameTypeEnum ReturnPropNewPointNameType => Enum.TryParse<ObdevikLabeler.PointNameTypeEnum>(cmbNamePropNew.Text, out ObdevikLabeler.PointNameTypeEnum result) ? result : 0;
         public ObdevikLabeler.PointNameTypeEnum ReturnDgmPropFinalNameType => Enum.TryParse<ObdevikLabeler.PointNameTypeEnum>(cmbNameDgmPropFinal.Text, out ObdevikLabeler.PointNameTypeEnum result) ? result : 0;
-        public ObdevikLabeler.PointNameTypeEnum ReturnItersectionPointNameType => Enum.TryParse<ObdevikLabeler.PointNameTypeEnum>(cmbNameAreas.Text, out ObdevikLabeler.PointNameTypeEnum result) ? result : 0;
+        public ObdevikLabeler.PointNameTypeEnum ReturnIntersectionPointNameType => Enum.TryParse<ObdevikLabeler.PointNameTypeEnum>(cmbNameAreas.Text, out ObdevikLabeler.PointNameTypeEnum result) ? result : 0;
         public ObdevikLabeler.PointNameTypeEnum ReturnBldPointNameType => Enum.TryParse<ObdevikLabeler.PointNameTypeEnum>(cmbNameBld.Text, out ObdevikLabeler.PointNameTypeEnum result) ? result : 0;
         public ObdevikLabeler.PointNameTypeEnum ReturnVstPointNameType => Enum.TryParse<ObdevikLabeler.PointNameTypeEnum>(cmbNameVst.Text, out ObdevikLabeler.PointNameTypeEnum result) ? result : 0;
         public ObdevikLabeler.PointNameTypeEnum ReturnVstFinalPointNameType => Enum.TryParse<ObdevikLabeler.PointNameTypeEnum>(cmbNameVstFinal.Text, out ObdevikLabeler.PointNameTypeEnum result) ? result : 0;
@@ -275,7 +275,7 @@ namespace KtimaDGM.UI
         public string ReturnPrefixVst => txtNameProthemaVst.Text;
         public string ReturnPrefixVstFinal => txtNameProthemaVstFinal.Text;
         public string ReturnPrefixEas => txtNameProthemaEas.Text;
-        public string ReturnPrefixEAsFinal => txtNameProthemaEasFinal.Text;
+        public string ReturnPrefixEasFinal => txtNameProthemaEasFinal.Text;
         public string ReturnPrefixLineXmVst => txtNameProthemaLineXmVst.Text;
         public string ReturnPrefixDasika => txtNameProthemaDasika.Text;
 
@@ -316,9 +316,9 @@ namespace KtimaDGM.UI
         /// <summary>
         /// Returns the number format chosen for the decimals, as a string
         /// </summary>
-        public string ReturnDecimalNum => Convert.ToString(this.cmbDecimalNum.Text);
-        public string ReturnDecimalNumForDist => Convert.ToString(this.cmbDecimalNumForDist.Text);
-        public string ReturnDecimalNumForAreas => Convert.ToString(this.cmbDecimalNumForAreas.Text);
+        public string ReturnDecimalNum => this.cmbDecimalNum.Text;
+        public string ReturnDecimalNumForDist => this.cmbDecimalNumForDist.Text;
+        public string ReturnDecimalNumForAreas => this.cmbDecimalNumForAreas.Text;
 
         /// <summary>
         /// Returns the "Max Height" of the tables multiplied by scale
@@ -871,48 +871,48 @@ namespace KtimaDGM.UI
 
         return (textBox, shpEncoding, filePath);
     }
-    private (string, string) TestForAnarthshOrKyrosh(TextBox label, string filePath,string shpEncoding="")
+    private (string, string) TestForAnarthshOrKyrosh(TextBox fileTextBox, string filePath,string shpEncoding="")
     {
         string errorMessage="";
-        bool isAnarthshLoadedFromButton = Dasika.ShpTest(filePath, out errorMessage, shpEncoding);
+        bool isValid = Dasika.ShpTest(filePath, out errorMessage, shpEncoding);
 
-        if (!isAnarthshLoadedFromButton)
+        if (!isValid)
         {
             shpEncoding = "windows-1253";
-            isAnarthshLoadedFromButton = Dasika.ShpTest(filePath, out errorMessage, shpEncoding);
-            if (!isAnarthshLoadedFromButton)
+            isValid = Dasika.ShpTest(filePath, out errorMessage, shpEncoding);
+            if (!isValid)
             {
                 shpEncoding = "utf-8";
-                isAnarthshLoadedFromButton = Dasika.ShpTest(filePath, out errorMessage, shpEncoding);
-                if (!isAnarthshLoadedFromButton)
+                isValid = Dasika.ShpTest(filePath, out errorMessage, shpEncoding);
+                if (!isValid)
                 {
                     shpEncoding = "ibm737";
-                    isAnarthshLoadedFromButton = Dasika.ShpTest(filePath, out errorMessage, shpEncoding);
+                    isValid = Dasika.ShpTest(filePath, out errorMessage, shpEncoding);
                 }
-                if (!isAnarthshLoadedFromButton)
-                    isAnarthshLoadedFromButton = Dasika.ShpTest(filePath, out errorMessage, shpEncoding);
+                if (!isValid)
+                    isValid = Dasika.ShpTest(filePath, out errorMessage, shpEncoding);
 
             }
         }        
 
-        if (!isAnarthshLoadedFromButton)
+        if (!isValid)
         {
-            if (label == txtDasikaFileAnarthsh)
+            if (fileTextBox == txtDasikaFileAnarthsh)
             {
                 lblDasShpAnaStatus.Text = "Μη έγκυρο";
             } 
-            else if(label == txtDasikaFileKyrosh)
+            else if(fileTextBox == txtDasikaFileKyrosh)
             {
                 lblDasShpKyrStatus.Text = "Μη έγκυρο";
             }
             return (errorMessage, shpEncoding);
         } 
 
-        if (label == txtDasikaFileAnarthsh)
+        if (fileTextBox == txtDasikaFileAnarthsh)
         {
             lblDasShpAnaStatus.Text = "Έγκυρο";
         }
-        else if (label == txtDasikaFileKyrosh)
+        else if (fileTextBox == txtDasikaFileKyrosh)
         {
             lblDasShpKyrStatus.Text = "Έγκυρο";
         }
@@ -924,16 +924,16 @@ namespace KtimaDGM.UI
         (TextBox textBox, string shpEncoding, string filePath) = GetShpEncodingAndPath(sender);
         if (filePath != "")
         {
-            (string errorMessage_Ana, string shpEncoding_Ana) = TestForAnarthshOrKyrosh(textBox, filePath, shpEncoding);
+            (string errorMessage, string testedEncoding) = TestForAnarthshOrKyrosh(textBox, filePath, shpEncoding);
 
-            if (errorMessage_Ana != "")
+            if (errorMessage != "")
             {
-                MessageBox.Show(errorMessage_Ana, "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                MessageBox.Show(errorMessage, "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
             }
             if (textBox == txtDasikaFileAnarthsh)
-                cmbShpEncodingAna.SelectedItem = shpEncoding_Ana;
+                cmbShpEncodingAna.SelectedItem = testedEncoding;
             else if(textBox == txtDasikaFileKyrosh)
-                cmbShpEncodingKyr.SelectedItem = shpEncoding_Ana;
+                cmbShpEncodingKyr.SelectedItem = testedEncoding;
 
         } else
         {
