@@ -35,7 +35,7 @@ namespace Sydevex.Maps
 			}
 			else
 			{
-				faksa = Math.Atan(Math.Abs(p2.X - p1.X) / (double)Math.Abs(p2.Y - p1.Y));
+				faksa = Math.Atan(Math.Abs(p2.X - p1.X) / Math.Abs(p2.Y - p1.Y));
 			}
 
 			if ((p2.X - p1.X) >= 0 & (p2.Y - p1.Y) <= 0)

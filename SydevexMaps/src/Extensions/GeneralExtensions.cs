@@ -178,7 +178,7 @@ namespace Sydevex.Maps.Extensions
 
         public static List<T> Explode<T>(this IGeometry geom) where T : IGeometry
         {
-            return Explode(geom).OfType<T>().Cast<T>().ToList();
+            return Explode(geom).OfType<T>().ToList();
         }
         
         /// <summary>

@@ -113,7 +113,7 @@ namespace Sydevex.Maps.Topology
             List<IGeometry> geomout = new List<IGeometry>();
             foreach (IGeometry geom in geometries)
             {
-                IGeometry geomclone = (IGeometry)geom.Copy();
+                IGeometry geomclone = geom.Copy();
                 for (int i = 0; i < geomclone.Coordinates.Count(); i++)
                 {
                     geomclone.Coordinates[i].CoordinateValue = new CoordinateZ(geomclone.Coordinates[i].X,
@@ -614,7 +614,7 @@ namespace Sydevex.Maps.Topology
         {
             return DeleteDublicatesGivenOrderedSegments(segments.Select(x =>
                   x.P0.X <= x.P1.X ? new NetTopologySuite.Geometries.LineSegment(x.P0, x.P1) :
-                  new NetTopologySuite.Geometries.LineSegment(x.P1, x.P0)).Cast<NetTopologySuite.Geometries.LineSegment>().ToList(), tolerance, out removed);
+                  new NetTopologySuite.Geometries.LineSegment(x.P1, x.P0)).ToList(), tolerance, out removed);
         }
 
         /// <summary>
