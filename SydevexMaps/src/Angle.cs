@@ -28,37 +28,37 @@ namespace Sydevex.Maps
 
 		public Angle(NetTopologySuite.Geometries.Coordinate p1, NetTopologySuite.Geometries.Coordinate p2)
 		{
-			var faksa = 0.0;
+			var acuteAngle = 0.0;
 			if (p2.Y - p1.Y == 0)
 			{
-				faksa = PI_OVER_TWO; // = 90 deg 
+				acuteAngle = PI_OVER_TWO; // = 90 deg 
 			}
 			else
 			{
-				faksa = Math.Atan(Math.Abs(p2.X - p1.X) / Math.Abs(p2.Y - p1.Y));
+				acuteAngle = Math.Atan(Math.Abs(p2.X - p1.X) / Math.Abs(p2.Y - p1.Y));
 			}
 
 			if ((p2.X - p1.X) >= 0 & (p2.Y - p1.Y) <= 0)
 			{
-				Value = Math.PI - faksa;
+				Value = Math.PI - acuteAngle;
 			}
 			else if ((p2.X - p1.X) < 0 & (p2.Y - p1.Y) <= 0)
 			{
-				Value = faksa + Math.PI;
+				Value = acuteAngle + Math.PI;
 			}
 			else if ((p2.X - p1.X) < 0 & (p2.Y - p1.Y) >= 0)
 			{
-				Value = (PI2 - faksa);
+				Value = (PI2 - acuteAngle);
 			}
 			else
 			{
-				if (faksa == PI2)
+				if (acuteAngle == PI2)
 				{
 					Value = 0;
 				}
 				else
 				{
-					Value = faksa;
+					Value = acuteAngle;
 				}
 			}
 			Value = Value * r2a;
