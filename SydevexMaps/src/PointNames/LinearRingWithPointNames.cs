@@ -70,13 +70,13 @@ namespace Sydevex.Maps.PointNames
 
                             if (collides && k < 15)
                             {
-                                var angle = Math.Cos(bis + angles[k]);
-                                var cangle = Math.Sin(bis + angles[k]);
+                                var cos = Math.Cos(bis + angles[k]);
+                                var sin = Math.Sin(bis + angles[k]);
 
                                 coo.LabelCenter = new Coordinate()
                                 {
-                                    X = cangle * distancexBase + sequence[1].X,
-                                    Y = angle * distanceyBase + sequence[1].Y
+                                    X = sin * distancexBase + sequence[1].X,
+                                    Y = cos * distanceyBase + sequence[1].Y
                                 };
                             }
 
@@ -168,12 +168,12 @@ namespace Sydevex.Maps.PointNames
             if (parts % 2 != 0)
                 throw new Exception("only even parts accepted");
 
-            var pi = Math.PI * 2;
+            var fullCircle = Math.PI * 2;
 
             var angles = new List<double>();
             for (int i = 0; i < parts / 2; i++)
             {
-                angles.Add(-1 * ((i + 1) * 1d / parts) * pi); angles.Add(((i + 1) * 1d / parts) * pi);
+                angles.Add(-1 * ((i + 1) * 1d / parts) * fullCircle); angles.Add(((i + 1) * 1d / parts) * fullCircle);
             }
 
             return angles.Take(parts - 1).ToArray();
