@@ -34,8 +34,7 @@ namespace Sydevex.Maps.Dxf
                 byte[] WKB = new byte[Geometry.WkbSize() - 1 + 1];
                 Geometry.ExportToWkb(WKB);
 
-                IGeometry Func = SharpMap.Converters.WellKnownBinary.GeometryFromWKB.Parse(WKB, gf);
-                this.Geom = Func;
+                this.Geom = SharpMap.Converters.WellKnownBinary.GeometryFromWKB.Parse(WKB, gf);
                 Geometry.Dispose();
             }
         }

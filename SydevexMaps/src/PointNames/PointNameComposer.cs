@@ -67,9 +67,7 @@ namespace Sydevex.Maps.PointNames
 
             if (ci != null && ci.Any())
             {
-                var lai = ci.OrderBy(x => x.Coordinate.Distance(coo)).First().Data;
-
-                return lai;
+                return ci.OrderBy(x => x.Coordinate.Distance(coo)).First().Data;
             }
             else
             {
