@@ -52,7 +52,7 @@ namespace Sydevex.Maps.Topology
 
         private List<IPoint> GetKeyErrors()
         {
-            List<string> keyError = new List<string>();
+            List<string> keys = new List<string>();
             bool hasKeyField = _cTable.Columns.Contains(KeyField);
             if (hasKeyField)
             {
@@ -60,12 +60,12 @@ namespace Sydevex.Maps.Topology
                 {
                     if (x[KeyField] != System.DBNull.Value && x[KeyField].ToString() != "0")
                     {
-                        keyError.Add(x[KeyField].ToString());
+                        keys.Add(x[KeyField].ToString());
                     }
                 }
             }
 
-            var dublicateKeys = keyError.GroupBy(x => x).Where(x => x.Count() > 1).ToLookup(x => x.Key);
+            var dublicateKeys = keys.GroupBy(x => x).Where(x => x.Count() > 1).ToLookup(x => x.Key);
             List<IPoint> eligible = new List<IPoint>();
             if (hasKeyField)
             {
