@@ -31,7 +31,7 @@ namespace Sydevex.Maps.Dxf
             {
                 var Convertor = Geometry.GetGeometryType();
                 Geometry.FlattenTo2D();
-                byte[] WKB = new byte[Geometry.WkbSize() - 1 + 1];
+                byte[] WKB = new byte[Geometry.WkbSize()];
                 Geometry.ExportToWkb(WKB);
 
                 this.Geom = SharpMap.Converters.WellKnownBinary.GeometryFromWKB.Parse(WKB, gf);
