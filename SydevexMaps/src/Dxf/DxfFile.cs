@@ -36,17 +36,17 @@ namespace Sydevex.Maps.Dxf
 
             string TempFilename = Path.GetTempFileName() + ".dxf";
 
-            StreamReader SrTimer= new StreamReader(filename,GetEncoding(filename));
+            StreamReader SrReader= new StreamReader(filename,GetEncoding(filename));
             StreamWriter SrWriter= new StreamWriter(TempFilename);
 
-            while (SrTimer.EndOfStream == false)
+            while (SrReader.EndOfStream == false)
             {
-                string ReaderLine=SrTimer.ReadLine(); 
+                string ReaderLine=SrReader.ReadLine(); 
                 if (ReaderLine .Trim () == "$DWGCODEPAGE")                
                 {
                     SrWriter.WriteLine(ReaderLine);
-                    SrTimer.ReadLine();
-                    SrTimer .ReadLine ();
+                    SrReader.ReadLine();
+                    SrReader .ReadLine ();
                     SrWriter.WriteLine("  3");
                     SrWriter.WriteLine("UTF-8");
                     continue;
@@ -54,7 +54,7 @@ namespace Sydevex.Maps.Dxf
                 SrWriter.WriteLine(ReaderLine);                                
             }
 
-            SrTimer.Close ();
+            SrReader.Close ();
             SrWriter.Close ();
 
             _dataSource = Ogr.Open(TempFilename, 0);
