@@ -31,11 +31,10 @@ namespace Sydevex.Maps.Dxf
             {
                 var Convertor = Geometry.GetGeometryType();
                 Geometry.FlattenTo2D();
-                byte[] WKB = new byte[Geometry.WkbSize() - 1 + 1];
+                byte[] WKB = new byte[Geometry.WkbSize()];
                 Geometry.ExportToWkb(WKB);
 
-                IGeometry Func = SharpMap.Converters.WellKnownBinary.GeometryFromWKB.Parse(WKB, gf);
-                this.Geom = Func;
+                this.Geom = SharpMap.Converters.WellKnownBinary.GeometryFromWKB.Parse(WKB, gf);
                 Geometry.Dispose();
             }
         }
