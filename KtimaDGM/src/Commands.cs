@@ -97,7 +97,7 @@ namespace KtimaDGM
                 {
                     lst = GetKthmClasses();
                 }
-                catch (KthmClass.MyException ex)
+                catch (KthmClass.InvalidPolygonException ex)
                 {
                     System.Windows.Forms.MessageBox.Show(ex.Message, "Alert", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     return;
@@ -674,7 +674,7 @@ namespace KtimaDGM
             {
                 lst = GetKthmClasses();//get every type of class
             }
-            catch (KthmClass.MyException ex)
+            catch (KthmClass.InvalidPolygonException ex)
             {
                 System.Windows.Forms.MessageBox.Show(ex.Message);
                 return;
@@ -924,7 +924,7 @@ namespace KtimaDGM
             {
                 lst = GetKthmClasses();//get every type of class
             }
-            catch (KthmClass.MyException ex)
+            catch (KthmClass.InvalidPolygonException ex)
             {
                 System.Windows.Forms.MessageBox.Show(ex.Message);
                 return;
@@ -973,7 +973,7 @@ namespace KtimaDGM
             {
                 lst = GetKthmClasses();
             }
-            catch (KthmClass.MyException ex)
+            catch (KthmClass.InvalidPolygonException ex)
             {
                 System.Windows.Forms.MessageBox.Show(ex.Message);
                 return;
@@ -1016,7 +1016,7 @@ namespace KtimaDGM
             {
                 lst = GetKthmClasses();
             }
-            catch (KthmClass.MyException ex)
+            catch (KthmClass.InvalidPolygonException ex)
             {
                 System.Windows.Forms.MessageBox.Show(ex.Message);
                 return;

@@ -12,9 +12,9 @@ namespace KtimaDGM
 {
     public class KthmClass
     {
-        public class MyException : Exception
+        public class InvalidPolygonException : Exception
         {
-            public MyException(string message) : base(message) { }
+            public InvalidPolygonException(string message) : base(message) { }
         }
         private const string markedLayer = "Marks";
         private List<string> layers;
@@ -369,7 +369,7 @@ namespace KtimaDGM
             catch (Exception ex)
             {
                 string coordString = string.Join("\n", coos.Select(x => x.X.ToString() + "," + x.Y.ToString()));
-                throw new MyException($"Εμφανίζονται τα παρακάτω σφάλματα \n{ex.Message} \nγια το αντικείμενο με συντεταγμένες \n{coordString}");
+                throw new InvalidPolygonException($"Εμφανίζονται τα παρακάτω σφάλματα \n{ex.Message} \nγια το αντικείμενο με συντεταγμένες \n{coordString}");
             }
             return geom;
         }

@@ -54,7 +54,7 @@ namespace KtimaDGM.UI
                 {
                     classes = Commands.GetKthmClasses();
                 }
-                catch (KthmClass.MyException ex)
+                catch (KthmClass.InvalidPolygonException ex)
                 {
                     MessageBox.Show(ex.Message, "Alert", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     return;
