@@ -1865,7 +1865,7 @@ namespace KtimaDGM
                 {
                     List<Error> errors = dwgtype.Check(IsAtKtima, tolerValues[i]);
 
-                    EqualityComparer ec = new EqualityComparer();
+                    ErrorEqualityComparer ec = new ErrorEqualityComparer();
                     foreach (Error mssg in errors)
                     {
                         if (!Messages.Any(x => ec.Equals(x, mssg)))

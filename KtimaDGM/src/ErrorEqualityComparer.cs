@@ -3,7 +3,7 @@ namespace KtimaDGM
     /// <summary>
     /// Two errors are the same when they say the same.
     /// </summary>
-    public class EqualityComparer
+    public class ErrorEqualityComparer
     {
         public bool Equals(Error x, Error y)
         {
