@@ -196,7 +196,7 @@ namespace KtimaDGM
 			}
 		}
 
-		private string FormatBindingBox(IGeometry geometryFromUser)
+		private string FormatBoundingBox(IGeometry geometryFromUser)
 		{
 			var minX = geometryFromUser.EnvelopeInternal.MinX;
 			var minY = geometryFromUser.EnvelopeInternal.MinY;
@@ -207,7 +207,7 @@ namespace KtimaDGM
 
 		private string CreateURI(IGeometry geometryFromUser, string epsg)
 		{
-			var boundingBox = FormatBindingBox(geometryFromUser);
+			var boundingBox = FormatBoundingBox(geometryFromUser);
 			var uri = $"{Properties.Settings.Default.KaekServiceUrl}?SERVICE=WFS&REQUEST=GetFeature&VERSION=1.1.0&TYPENAME=cp:CadastralParcel&SRSNAME=urn:ogc:def:crs:EPSG::{epsg}&BBOX={boundingBox},urn:ogc:def:crs:EPSG::{epsg}";
 			return uri;
 		}

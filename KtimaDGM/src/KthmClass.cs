@@ -297,8 +297,8 @@ namespace KtimaDGM
                                     {
                                         var tr1Id = (Gssoft.Gscad.DatabaseServices.ObjectId)g1.UserData;
                                         var tr2Id = (Gssoft.Gscad.DatabaseServices.ObjectId)g2.UserData;
-                                        string text1 = createText(g1);
-                                        string text2 = createText(g2);
+                                        string text1 = ReadText(g1);
+                                        string text2 = ReadText(g2);
                                         if (text1 == text2)
                                             geometryOk = false;
                                     }
@@ -403,25 +403,25 @@ namespace KtimaDGM
             }
         }
     
-        public string createText(IGeometry geom)
+        public string ReadText(IGeometry geom)
         {
             using (var tr = Active.Database.TransactionManager.StartTransaction())
             {
-                string massageString  = null;
+                string result  = null;
                 
                 var objectId = (Gssoft.Gscad.DatabaseServices.ObjectId) geom.UserData;
                 if (objectId.ObjectClass.Name == "AcDbText")
                 {
                     var text = (Gssoft.Gscad.DatabaseServices.DBText) tr.GetObject(objectId, Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
-                    massageString = text.TextString;
+                    result = text.TextString;
                 }
                 else if (objectId.ObjectClass.Name == "AcDbMText")
                 {
                     var text = (Gssoft.Gscad.DatabaseServices.MText) tr.GetObject(objectId, Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
-                     massageString = text.Contents;
+                     result = text.Contents;
                 }
                 tr.Commit();
-                return massageString;
+                return result;
             }
         }
         public List<ILineString> getDangles(List<ILineString> geometries)

@@ -431,7 +431,7 @@ namespace KtimaDGM
                     IGeometry ActualGeometry = geom;
                     if (promptStat == PromptStatus.None)
                     {
-                        entsListFromBox(options, entities, ft, layer, elev, ActualGeometry,  createHatch);
+                        AddEntities(options, entities, ft, layer, elev, ActualGeometry,  createHatch);
 
                     }
                     else
@@ -446,7 +446,7 @@ namespace KtimaDGM
                                 ActualGeometry = intersectionResult;
                             }
 
-                            entsListFromBox(options, entities, ft, layer, elev, ActualGeometry, createHatch, cropOut);
+                            AddEntities(options, entities, ft, layer, elev, ActualGeometry, createHatch, cropOut);
 
                         } //if geom is fully/partially in an intersect region, then plot the shapefile polygon
                         else continue;
@@ -490,7 +490,7 @@ namespace KtimaDGM
         /// <param name="geom"></param>
         /// <param name="cropOut"></param>
         /// <param name="createHatch"></param>
-        private static void entsListFromBox(ReadOptions options, List<Entity> entities, FeatureDataRow ft, string layer, double elev, IGeometry geom, bool createHatch, bool cropOut = false)
+        private static void AddEntities(ReadOptions options, List<Entity> entities, FeatureDataRow ft, string layer, double elev, IGeometry geom, bool createHatch, bool cropOut = false)
         {
             if (geom.OgcGeometryType == OgcGeometryType.Point)
             {
