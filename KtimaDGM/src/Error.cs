@@ -51,11 +51,11 @@ namespace KtimaDGM
                             if (txNearToAkinita.Any
                                 (x => new Coordinate(x.Position.X, x.Position.Y).Equals2D(new Coordinate(((DBPoint)poly).Position.X, ((DBPoint)poly).Position.Y), 0.001)))
                             {
-                                var marksRadius = txNearToAkinita.Where(x => new Coordinate(x.Position.X, x.Position.Y).Equals2D(new Coordinate(((DBPoint)poly).Position.X, ((DBPoint)poly).Position.Y), 0.001)).ToList().FirstOrDefault();
+                                var kaekText = txNearToAkinita.Where(x => new Coordinate(x.Position.X, x.Position.Y).Equals2D(new Coordinate(((DBPoint)poly).Position.X, ((DBPoint)poly).Position.Y), 0.001)).ToList().FirstOrDefault();
 
                                 c.SetDatabaseDefaults();
                                 c.Center = ((DBPoint)poly).Position;
-                                c.Radius = marksRadius.GeometricExtents.MaxPoint.X - marksRadius.GeometricExtents.MinPoint.X;
+                                c.Radius = kaekText.GeometricExtents.MaxPoint.X - kaekText.GeometricExtents.MinPoint.X;
                                 c.Layer = markedLayer;
                                 Active.AppendEntity(c);
                             }

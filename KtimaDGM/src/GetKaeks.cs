@@ -26,8 +26,8 @@ namespace KtimaDGM
             env_egsa = GeometryTransform.TransformBox(env_egsa, Sydevex.Maps.Transforms.Predefined.Egsa2Wgs.MathTransform);
             List<GmlReader.Result> result = new List<GmlReader.Result>();
 
-            GmlReader g2 = new GmlReader();
-            List<GmlReader.Result> Results_4326 = g2.ReadGml(env_egsa.ToPolygon(), "4326");
+            GmlReader reader = new GmlReader();
+            List<GmlReader.Result> Results_4326 = reader.ReadGml(env_egsa.ToPolygon(), "4326");
 
             if (Results_4326 == null)
             {

@@ -159,7 +159,7 @@ namespace KtimaDGM.Classes
         {
             List<Obdevik> resultDasika = null;
 
-            var eliKyr = fDasikaFileAnarthsh;
+            var anarthshFile = fDasikaFileAnarthsh;
             if (string.IsNullOrEmpty(DasikaFileKyrosh))
             {
                 resultDasika = ComputeDasika(toler, new SharpMap.Data.Providers.ShapeFile(fDasikaFileAnarthsh)
@@ -180,9 +180,9 @@ namespace KtimaDGM.Classes
                 }
                 else
                 {
-                    eliKyr = DasikaFileKyrosh;
+                    anarthshFile = DasikaFileKyrosh;
                     var fEncodingA = fEncodingKyr;
-                    resultDasika = ComputeDasika(toler, new SharpMap.Data.Providers.ShapeFile(eliKyr)
+                    resultDasika = ComputeDasika(toler, new SharpMap.Data.Providers.ShapeFile(anarthshFile)
                     {
                         Encoding = System.Text.Encoding.GetEncoding(fEncodingA)
                     }, GeotemsTopoProp, fDasikaTolerance, new SharpMap.Data.Providers.ShapeFile(DasikaFileKyrosh)
@@ -193,7 +193,7 @@ namespace KtimaDGM.Classes
             }
             else
             {
-                resultDasika = ComputeDasika(toler, new SharpMap.Data.Providers.ShapeFile(eliKyr)
+                resultDasika = ComputeDasika(toler, new SharpMap.Data.Providers.ShapeFile(anarthshFile)
                 {
                     Encoding = System.Text.Encoding.GetEncoding(fEncodingAna)
                 }, GeotemsTopoProp, fDasikaTolerance, new SharpMap.Data.Providers.ShapeFile(DasikaFileKyrosh)
@@ -432,12 +432,12 @@ namespace KtimaDGM.Classes
 
         private static STRtree<DasikoObdevik> GetRTree(IEnumerable<DasikoObdevik> geoms)
         {
-            STRtree<DasikoObdevik> anarthshTree = new STRtree<DasikoObdevik>();
-            foreach (var dasikoTypeEnum in geoms)
+            STRtree<DasikoObdevik> tree = new STRtree<DasikoObdevik>();
+            foreach (var obdevik in geoms)
             {
-                anarthshTree.Insert(dasikoTypeEnum.Poly.EnvelopeInternal, dasikoTypeEnum);
+                tree.Insert(obdevik.Poly.EnvelopeInternal, obdevik);
             }
-            return anarthshTree;
+            return tree;
         }
 
         private static IGeometry Intersection(IGeometry x, IGeometry y)

@@ -14,8 +14,8 @@ namespace KtimaDGM.Classes
         public string CreateHash(string filePath)
         {
             byte[] bytes = File.ReadAllBytes(filePath);
-            SHA512Managed sHA512Managed = new SHA512Managed();
-            var sha512Str = ByteArrayToString(sHA512Managed.ComputeHash(bytes));
+            SHA512Managed sha512 = new SHA512Managed();
+            var sha512Str = ByteArrayToString(sha512.ComputeHash(bytes));
             return sha512Str.ToLower();
         }
 

@@ -22,11 +22,11 @@ namespace KtimaDGM.Classes
 
         public static List<LayerWithColor> GetLayerWithColors()
         {
-            var jsonStr = new StringReader(Properties.Resources.LayerColors);
+            var reader = new StringReader(Properties.Resources.LayerColors);
             var result = new List<LayerWithColor>();
             while (true)
             {
-                var line = jsonStr.ReadLine();
+                var line = reader.ReadLine();
                 if (line == null) break;
                 if (line.StartsWith("/")) continue;
                 var layerWC = ReadFromString(line);

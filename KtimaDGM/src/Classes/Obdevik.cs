@@ -381,34 +381,34 @@ namespace KtimaDGM.Classes
                     {
                         if (result.GetPoint(poly.Coordinates[i], toler) == null)
                         {
-                            var var = new Point
+                            var point = new Point
                             {
                                 CoordinateValue = poly.Coordinates[i]
                             };
 
-                            var triplecoo = new[] { poly.Coordinates[i == 0 ? poly.NumPoints - 2 : i - 1], var.CoordinateValue, poly.Coordinates[i == poly.NumPoints - 1 ? 1 : i + 1] };
-                            var.CreateLabel(triplecoo,
+                            var triplecoo = new[] { poly.Coordinates[i == 0 ? poly.NumPoints - 2 : i - 1], point.CoordinateValue, poly.Coordinates[i == poly.NumPoints - 1 ? 1 : i + 1] };
+                            point.CreateLabel(triplecoo,
                                 direction,
                                 labelPointDistance,
                                 avoidMasked,
                                 textHeight * 1.5,
                                 textHeight);
 
-                            var.Label.LabelIndex = ind++;
+                            point.Label.LabelIndex = ind++;
 
                             Obdevik.ObdevikTypeEnum type = obdevik.Obdevik.ObdevikType;
-                            var.PointNameType = obdevik.Type;
-                            var.SetPointLayer(type);
+                            point.PointNameType = obdevik.Type;
+                            point.SetPointLayer(type);
 
                             //mask the area!!
                             //masked areas to be avoided
-                            var areaOfLabel = textHeight * 0.75 * var.Label.Text.Length;
-                            var envelopeOfLabel = new Envelope(var.Label.LabelEnvelop.Centre.X - areaOfLabel / 2, var.Label.LabelEnvelop.Centre.X + areaOfLabel / 2,
-                                var.Label.LabelEnvelop.Centre.Y - textHeight / 2, var.Label.LabelEnvelop.Centre.Y + textHeight / 2);
+                            var areaOfLabel = textHeight * 0.75 * point.Label.Text.Length;
+                            var envelopeOfLabel = new Envelope(point.Label.LabelEnvelop.Centre.X - areaOfLabel / 2, point.Label.LabelEnvelop.Centre.X + areaOfLabel / 2,
+                                point.Label.LabelEnvelop.Centre.Y - textHeight / 2, point.Label.LabelEnvelop.Centre.Y + textHeight / 2);
 
                             avoidMasked.Add(envelopeOfLabel.ToPolygon().Boundary);
 
-                            result.Insert(var, var);
+                            result.Insert(point, point);
                         }
                     }
                 }
