@@ -260,7 +260,6 @@ namespace KtimaDGM
                     {
                         if (entid.ObjectClass == cls)
                         {
-                            Ole2Frame ole = (Ole2Frame)tr.GetObject(entid, OpenMode.ForRead);
                             oleGots.Add(entid);
                         }
                     }
@@ -387,8 +386,6 @@ namespace KtimaDGM
                     {
                         if (id.ObjectClass == cls)
                         {
-                            BlockReference bref = (BlockReference)id.GetObject(OpenMode.ForRead);
-                            BlockTableRecord bd = (BlockTableRecord)bref.BlockId.GetObject(OpenMode.ForRead);
                             l1.Add(id);
                         }
                     }
@@ -411,7 +408,7 @@ namespace KtimaDGM
                     foreach (var item in sset)
                     {
                         var breff = (BlockReference)tr.GetObject(item, OpenMode.ForRead, false);
-                        var result = deepExplode(Database, tr, cspace, breff as BlockReference);
+                        var result = deepExplode(Database, tr, cspace, breff);
                         done += result.Item1;
                         notdone += result.Item2;
                     }

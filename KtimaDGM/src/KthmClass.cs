@@ -44,10 +44,6 @@ namespace KtimaDGM
             {
                 using (var tr = Active.Database.TransactionManager.StartTransaction())
                 {
-                    var bt = (Gssoft.Gscad.DatabaseServices.BlockTable)Active.Database.BlockTableId.GetObject
-                    (Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
-                    var space = (Gssoft.Gscad.DatabaseServices.BlockTableRecord)bt[Gssoft.Gscad.DatabaseServices.BlockTableRecord.ModelSpace]
-                        .GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForWrite);
                     bool objectsOk = true;
                     this.Count = selRes.Value.GetObjectIds().Count();
                     foreach (var item in selRes.Value.GetObjectIds())
@@ -115,9 +111,6 @@ namespace KtimaDGM
             {
                 using (var tr = Active.Database.TransactionManager.StartTransaction())
                 {
-                    var bt = (Gssoft.Gscad.DatabaseServices.BlockTable)Active.Database.BlockTableId.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
-                    var space = (Gssoft.Gscad.DatabaseServices.BlockTableRecord)bt[Gssoft.Gscad.DatabaseServices.BlockTableRecord.ModelSpace]
-                        .GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForWrite);
     
                     foreach (var item in selRes.Value.GetObjectIds())
                     {
@@ -143,7 +136,6 @@ namespace KtimaDGM
                             else if (item.ObjectClass.Name == "AcDbPolyline" && this.AcceptPolyline == PolylineAcceptEnum.AcceptOnlyClosedPolyline
                                 && ((Gssoft.Gscad.DatabaseServices.Polyline)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead)).NumberOfVertices > 2)
                             {
-                                var ent = (Gssoft.Gscad.DatabaseServices.Entity)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
                                 geom = dwgToolbox.GetGeometry((Gssoft.Gscad.DatabaseServices.Entity)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead));
                                 var coos = geom.Coordinates;
                                 if (coos.Last().Equals2D(coos.Skip(coos.Length - 2).FirstOrDefault()))
@@ -155,7 +147,7 @@ namespace KtimaDGM
                             }
                             else if (concatlayers.Equals("BOUND_IMPL,BOUND_UNIMPL"))
                             {
-                                var pline = (Gssoft.Gscad.DatabaseServices.Polyline)(Gssoft.Gscad.DatabaseServices.Entity)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
+                                var pline = (Gssoft.Gscad.DatabaseServices.Polyline)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
                                 geom = dwgToolbox.GetGeometry((Gssoft.Gscad.DatabaseServices.Entity)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead));
                                 if (pline.Closed)
                                 {
@@ -295,8 +287,6 @@ namespace KtimaDGM
                                         continue;
                                     if (intersections.OgcGeometryType == OgcGeometryType.Point)
                                     {
-                                        var tr1Id = (Gssoft.Gscad.DatabaseServices.ObjectId)g1.UserData;
-                                        var tr2Id = (Gssoft.Gscad.DatabaseServices.ObjectId)g2.UserData;
                                         string text1 = ReadText(g1);
                                         string text2 = ReadText(g2);
                                         if (text1 == text2)
@@ -392,7 +382,7 @@ namespace KtimaDGM
         {
             using (Active.Document.LockDocument())
             {
-                Active.CreateLayer(layerName, Gssoft.Gscad.Colors.Color.FromColorIndex(Gssoft.Gscad.Colors.ColorMethod.ByAci, (short)1), (Gssoft.Gscad.DatabaseServices.LineWeight)100);
+                Active.CreateLayer(layerName, Gssoft.Gscad.Colors.Color.FromColorIndex(Gssoft.Gscad.Colors.ColorMethod.ByAci, 1), Gssoft.Gscad.DatabaseServices.LineWeight.LineWeight100);
                 if (ent.GetType() == typeof(Gssoft.Gscad.DatabaseServices.Polyline))
                 {
                     ((Gssoft.Gscad.DatabaseServices.Polyline)ent).ConstantWidth = 0.2;
@@ -508,11 +498,11 @@ namespace KtimaDGM
             var splitted = str.Split(';');
             var layers = splitted[0].Split(',').ToList();
             Enum.TryParse(splitted[1], out PolylineAcceptEnum polyAccept);
-            var facceptText = bool.TryParse(splitted[2], out bool acceptText);
-            var facceptOherEntities = bool.TryParse(splitted[3], out bool acceptOtherEntities);
-            var mustFormPolygon = bool.TryParse(splitted[4], out bool _mustFormPolygon);
-            var acceptPoint = bool.TryParse(splitted[5], out bool _acceptPoint);
-            return Create(layers, polyAccept, acceptText, acceptOtherEntities, _mustFormPolygon, _acceptPoint);
+            bool.TryParse(splitted[2], out bool acceptText);
+            bool.TryParse(splitted[3], out bool acceptOtherEntities);
+            bool.TryParse(splitted[4], out bool mustFormPolygon);
+            bool.TryParse(splitted[5], out bool acceptPoint);
+            return Create(layers, polyAccept, acceptText, acceptOtherEntities, mustFormPolygon, acceptPoint);
         }
     }
 }

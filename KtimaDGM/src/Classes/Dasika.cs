@@ -181,10 +181,9 @@ namespace KtimaDGM.Classes
                 else
                 {
                     anarthshFile = DasikaFileKyrosh;
-                    var fEncodingA = fEncodingKyr;
                     resultDasika = ComputeDasika(toler, new SharpMap.Data.Providers.ShapeFile(anarthshFile)
                     {
-                        Encoding = System.Text.Encoding.GetEncoding(fEncodingA)
+                        Encoding = System.Text.Encoding.GetEncoding(fEncodingKyr)
                     }, GeotemsTopoProp, fDasikaTolerance, new SharpMap.Data.Providers.ShapeFile(DasikaFileKyrosh)
                     {
                         Encoding = System.Text.Encoding.GetEncoding(fEncodingKyr)
