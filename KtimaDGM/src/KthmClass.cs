@@ -366,7 +366,7 @@ namespace KtimaDGM
     
         public static KthmClass Create(List<string> layerNames, PolylineAcceptEnum polylineAccept, bool acceptText, bool acceptOtherEntities, bool mustFormPolygon, bool acceptPoint)
         {
-            KthmClass kass = new KthmClass()
+            KthmClass kthmClass = new KthmClass()
             {
                 layers = layerNames,
                 AcceptOtherEntities = acceptOtherEntities,
@@ -375,8 +375,8 @@ namespace KtimaDGM
                 MustFormPolygon = mustFormPolygon,
                 AcceptPoint = acceptPoint
             };
-            kass.IsOk = kass.CheckObjects() && kass.CheckTopo();
-            return kass;
+            kthmClass.IsOk = kthmClass.CheckObjects() && kthmClass.CheckTopo();
+            return kthmClass;
         }
         private Gssoft.Gscad.DatabaseServices.Entity ToMarkNamedLayer(Gssoft.Gscad.DatabaseServices.Entity ent, string layerName)
         {

@@ -149,9 +149,9 @@ namespace KtimaDGM.Classes
             return Poly;
         }
 
-        public DirectionEnum GetPolyDirection(ILinearRing Poly)
+        public DirectionEnum GetPolyDirection(ILinearRing ring)
         {
-            if (!Poly.IsCCW)
+            if (!ring.IsCCW)
                 return DirectionEnum.CW;
             return DirectionEnum.CCW;
         }
@@ -239,20 +239,18 @@ namespace KtimaDGM.Classes
 
                 if (Vertices.Any())
                 {
-                    var items = Vertices;
-
                     labels = new List<string>();
                     var index = 0;
 
-                    var first = items[index].Label.Text;
+                    var first = Vertices[index].Label.Text;
                     var last = string.Empty;
                     var index_diff = 1;
 
-                    while (index < items.Count - 1)
+                    while (index < Vertices.Count - 1)
                     {
                         Point prop1, prop2;
-                        prop1 = items[index];
-                        prop2 = items[index += 1];
+                        prop1 = Vertices[index];
+                        prop2 = Vertices[index += 1];
 
                         if (prop2.IsNextInLabelPartFrom(prop1))
                         {
