@@ -97,7 +97,7 @@ namespace KtimaDGM
                 {
                     lst = GetKthmClasses();
                 }
-                catch (KthmClass.MyException ex)
+                catch (KthmClass.InvalidPolygonException ex)
                 {
                     System.Windows.Forms.MessageBox.Show(ex.Message, "Alert", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     return;
@@ -672,7 +672,7 @@ namespace KtimaDGM
             {
                 lst = GetKthmClasses();//get every type of class
             }
-            catch (KthmClass.MyException ex)
+            catch (KthmClass.InvalidPolygonException ex)
             {
                 System.Windows.Forms.MessageBox.Show(ex.Message);
                 return;
@@ -922,7 +922,7 @@ namespace KtimaDGM
             {
                 lst = GetKthmClasses();//get every type of class
             }
-            catch (KthmClass.MyException ex)
+            catch (KthmClass.InvalidPolygonException ex)
             {
                 System.Windows.Forms.MessageBox.Show(ex.Message);
                 return;
@@ -971,7 +971,7 @@ namespace KtimaDGM
             {
                 lst = GetKthmClasses();
             }
-            catch (KthmClass.MyException ex)
+            catch (KthmClass.InvalidPolygonException ex)
             {
                 System.Windows.Forms.MessageBox.Show(ex.Message);
                 return;
@@ -1014,7 +1014,7 @@ namespace KtimaDGM
             {
                 lst = GetKthmClasses();
             }
-            catch (KthmClass.MyException ex)
+            catch (KthmClass.InvalidPolygonException ex)
             {
                 System.Windows.Forms.MessageBox.Show(ex.Message);
                 return;
@@ -1861,7 +1861,7 @@ namespace KtimaDGM
                 {
                     List<Error> errors = dwgtype.Check(IsAtKtima, tolerValues[i]);
 
-                    EqualityComparer ec = new EqualityComparer();
+                    ErrorEqualityComparer ec = new ErrorEqualityComparer();
                     foreach (Error mssg in errors)
                     {
                         if (!Messages.Any(x => ec.Equals(x, mssg)))

@@ -12,9 +12,9 @@ namespace KtimaDGM
 {
     public class KthmClass
     {
-        public class MyException : Exception
+        public class InvalidPolygonException : Exception
         {
-            public MyException(string message) : base(message) { }
+            public InvalidPolygonException(string message) : base(message) { }
         }
         private const string markedLayer = "Marks";
         private List<string> layers;
@@ -44,10 +44,6 @@ namespace KtimaDGM
             {
                 using (var tr = Active.Database.TransactionManager.StartTransaction())
                 {
-                    var bt = (Gssoft.Gscad.DatabaseServices.BlockTable)Active.Database.BlockTableId.GetObject
-                    (Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
-                    var space = (Gssoft.Gscad.DatabaseServices.BlockTableRecord)bt[Gssoft.Gscad.DatabaseServices.BlockTableRecord.ModelSpace]
-                        .GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForWrite);
                     bool objectsOk = true;
                     this.Count = selRes.Value.GetObjectIds().Count();
                     foreach (var item in selRes.Value.GetObjectIds())
@@ -115,9 +111,6 @@ namespace KtimaDGM
             {
                 using (var tr = Active.Database.TransactionManager.StartTransaction())
                 {
-                    var bt = (Gssoft.Gscad.DatabaseServices.BlockTable)Active.Database.BlockTableId.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
-                    var space = (Gssoft.Gscad.DatabaseServices.BlockTableRecord)bt[Gssoft.Gscad.DatabaseServices.BlockTableRecord.ModelSpace]
-                        .GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForWrite);
     
                     foreach (var item in selRes.Value.GetObjectIds())
                     {
@@ -143,7 +136,6 @@ namespace KtimaDGM
                             else if (item.ObjectClass.Name == "AcDbPolyline" && this.AcceptPolyline == PolylineAcceptEnum.AcceptOnlyClosedPolyline
                                 && ((Gssoft.Gscad.DatabaseServices.Polyline)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead)).NumberOfVertices > 2)
                             {
-                                var ent = (Gssoft.Gscad.DatabaseServices.Entity)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
                                 geom = dwgToolbox.GetGeometry((Gssoft.Gscad.DatabaseServices.Entity)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead));
                                 var coos = geom.Coordinates;
                                 if (coos.Last().Equals2D(coos.Skip(coos.Length - 2).FirstOrDefault()))
@@ -155,7 +147,7 @@ namespace KtimaDGM
                             }
                             else if (concatlayers.Equals("BOUND_IMPL,BOUND_UNIMPL"))
                             {
-                                var pline = (Gssoft.Gscad.DatabaseServices.Polyline)(Gssoft.Gscad.DatabaseServices.Entity)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
+                                var pline = (Gssoft.Gscad.DatabaseServices.Polyline)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
                                 geom = dwgToolbox.GetGeometry((Gssoft.Gscad.DatabaseServices.Entity)item.GetObject(Gssoft.Gscad.DatabaseServices.OpenMode.ForRead));
                                 if (pline.Closed)
                                 {
@@ -295,10 +287,8 @@ namespace KtimaDGM
                                         continue;
                                     if (intersections.OgcGeometryType == OgcGeometryType.Point)
                                     {
-                                        var tr1Id = (Gssoft.Gscad.DatabaseServices.ObjectId)g1.UserData;
-                                        var tr2Id = (Gssoft.Gscad.DatabaseServices.ObjectId)g2.UserData;
-                                        string text1 = createText(g1);
-                                        string text2 = createText(g2);
+                                        string text1 = ReadText(g1);
+                                        string text2 = ReadText(g2);
                                         if (text1 == text2)
                                             geometryOk = false;
                                     }
@@ -369,14 +359,14 @@ namespace KtimaDGM
             catch (Exception ex)
             {
                 string coordString = string.Join("\n", coos.Select(x => x.X.ToString() + "," + x.Y.ToString()));
-                throw new MyException($"Εμφανίζονται τα παρακάτω σφάλματα \n{ex.Message} \nγια το αντικείμενο με συντεταγμένες \n{coordString}");
+                throw new InvalidPolygonException($"Εμφανίζονται τα παρακάτω σφάλματα \n{ex.Message} \nγια το αντικείμενο με συντεταγμένες \n{coordString}");
             }
             return geom;
         }
     
         public static KthmClass Create(List<string> layerNames, PolylineAcceptEnum polylineAccept, bool acceptText, bool acceptOtherEntities, bool mustFormPolygon, bool acceptPoint)
         {
-            KthmClass kass = new KthmClass()
+            KthmClass kthmClass = new KthmClass()
             {
                 layers = layerNames,
                 AcceptOtherEntities = acceptOtherEntities,
@@ -385,14 +375,14 @@ namespace KtimaDGM
                 MustFormPolygon = mustFormPolygon,
                 AcceptPoint = acceptPoint
             };
-            kass.IsOk = kass.CheckObjects() && kass.CheckTopo();
-            return kass;
+            kthmClass.IsOk = kthmClass.CheckObjects() && kthmClass.CheckTopo();
+            return kthmClass;
         }
         private Gssoft.Gscad.DatabaseServices.Entity ToMarkNamedLayer(Gssoft.Gscad.DatabaseServices.Entity ent, string layerName)
         {
             using (Active.Document.LockDocument())
             {
-                Active.CreateLayer(layerName, Gssoft.Gscad.Colors.Color.FromColorIndex(Gssoft.Gscad.Colors.ColorMethod.ByAci, (short)1), (Gssoft.Gscad.DatabaseServices.LineWeight)100);
+                Active.CreateLayer(layerName, Gssoft.Gscad.Colors.Color.FromColorIndex(Gssoft.Gscad.Colors.ColorMethod.ByAci, 1), Gssoft.Gscad.DatabaseServices.LineWeight.LineWeight100);
                 if (ent.GetType() == typeof(Gssoft.Gscad.DatabaseServices.Polyline))
                 {
                     ((Gssoft.Gscad.DatabaseServices.Polyline)ent).ConstantWidth = 0.2;
@@ -403,25 +393,25 @@ namespace KtimaDGM
             }
         }
     
-        public string createText(IGeometry geom)
+        public string ReadText(IGeometry geom)
         {
             using (var tr = Active.Database.TransactionManager.StartTransaction())
             {
-                string massageString  = null;
+                string result  = null;
                 
                 var objectId = (Gssoft.Gscad.DatabaseServices.ObjectId) geom.UserData;
                 if (objectId.ObjectClass.Name == "AcDbText")
                 {
                     var text = (Gssoft.Gscad.DatabaseServices.DBText) tr.GetObject(objectId, Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
-                    massageString = text.TextString;
+                    result = text.TextString;
                 }
                 else if (objectId.ObjectClass.Name == "AcDbMText")
                 {
                     var text = (Gssoft.Gscad.DatabaseServices.MText) tr.GetObject(objectId, Gssoft.Gscad.DatabaseServices.OpenMode.ForRead);
-                     massageString = text.Contents;
+                     result = text.Contents;
                 }
                 tr.Commit();
-                return massageString;
+                return result;
             }
         }
         public List<ILineString> getDangles(List<ILineString> geometries)
@@ -508,11 +498,11 @@ namespace KtimaDGM
             var splitted = str.Split(';');
             var layers = splitted[0].Split(',').ToList();
             Enum.TryParse(splitted[1], out PolylineAcceptEnum polyAccept);
-            var facceptText = bool.TryParse(splitted[2], out bool acceptText);
-            var facceptOherEntities = bool.TryParse(splitted[3], out bool acceptOtherEntities);
-            var mustFormPolygon = bool.TryParse(splitted[4], out bool _mustFormPolygon);
-            var acceptPoint = bool.TryParse(splitted[5], out bool _acceptPoint);
-            return Create(layers, polyAccept, acceptText, acceptOtherEntities, _mustFormPolygon, _acceptPoint);
+            bool.TryParse(splitted[2], out bool acceptText);
+            bool.TryParse(splitted[3], out bool acceptOtherEntities);
+            bool.TryParse(splitted[4], out bool mustFormPolygon);
+            bool.TryParse(splitted[5], out bool acceptPoint);
+            return Create(layers, polyAccept, acceptText, acceptOtherEntities, mustFormPolygon, acceptPoint);
         }
     }
 }
