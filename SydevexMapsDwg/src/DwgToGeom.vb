@@ -576,11 +576,11 @@ Public Class DwgToGeom
     Public Property ArcMaxVertices As Integer = 2
 
     Private Function GetApproximatedCurveCoordinates(ByVal curve As CircularArc3d) As Coordinate()
-        Dim cneterCoord As Coordinate = Me.GetCoordinate(curve.Center)
+        Dim centerCoord As Coordinate = Me.GetCoordinate(curve.Center)
         Dim startPointCoord As Coordinate = Me.GetCoordinate(curve.StartPoint)
         Dim endPointCoord As Coordinate = Me.GetCoordinate(curve.EndPoint)
-        Dim startAngle As Angle = Angle.TranslateToAutocad(New Angle(cneterCoord, startPointCoord))
-        Dim endAngle As Angle = Angle.TranslateToAutocad(New Angle(cneterCoord, endPointCoord))
+        Dim startAngle As Angle = Angle.TranslateToAutocad(New Angle(centerCoord, startPointCoord))
+        Dim endAngle As Angle = Angle.TranslateToAutocad(New Angle(centerCoord, endPointCoord))
         Dim coordinates As Coordinate()
         Dim arc As Arc
         ' Only an exact +Z normal is treated as counterclockwise. Otherwise the arc is built
@@ -616,17 +616,17 @@ Public Class DwgToGeom
 
     Private Function GetApproximatedCurveCoordinates(ByVal arc As Arc) As Coordinate()
         Dim radius As Double = arc.Radius
-        Dim a1 As Double = Me.ArcApproximationTolerance
+        Dim tolerance As Double = Me.ArcApproximationTolerance
         ' A tolerance at or above the radius would make the Acos argument zero or negative, so
         ' half the radius is used instead, giving 120° steps.
-        If radius - a1 <= 0 Then
-            a1 = radius / 2
+        If radius - tolerance <= 0 Then
+            tolerance = radius / 2
         End If
-        ' This is the angle step whose chord deviates from the arc by a1, computed as
-        ' 2·acos((r−a1)/r). For r = 10 and a1 = 0.05 it is about 0.2 rad.
-        Dim alpha = 2 * Acos((radius - a1) / radius)
+        ' This is the angle step whose chord deviates from the arc by the tolerance, computed as
+        ' 2·acos((r−tolerance)/r). For r = 10 and tolerance = 0.05 it is about 0.2 rad.
+        Dim alpha = 2 * Acos((radius - tolerance) / radius)
 
-        Dim startAngle2 As Double = arc.StartAngle
+        Dim startAngle As Double = arc.StartAngle
         If (alpha < 0.0) Then
             alpha = alpha + 2 * PI
         End If
@@ -640,24 +640,24 @@ Public Class DwgToGeom
         End If
 
         Dim coordinates As List(Of Coordinate) = New List(Of Coordinate)()
-        Dim nSegments As Integer
+        Dim pointCount As Integer
         If ((endAngle - arc.StartAngle) / alpha < Me.ArcMaxVertices - 1) Then
-            nSegments = Me.ArcMaxVertices
+            pointCount = Me.ArcMaxVertices
         Else
             ' The point count is the step count rounded up plus one, so both ends are
             ' included.
-            nSegments = CInt(Math.Ceiling((endAngle - arc.StartAngle) / alpha) + 1)
+            pointCount = CInt(Math.Ceiling((endAngle - arc.StartAngle) / alpha) + 1)
         End If
         ' The step is recomputed so the points are evenly spaced and the last one lands
         ' exactly on the end angle.
-        alpha = (endAngle - arc.StartAngle) / (nSegments - 1)
-        For i As Integer = 0 To nSegments - 1
+        alpha = (endAngle - arc.StartAngle) / (pointCount - 1)
+        For i As Integer = 0 To pointCount - 1
             ' These points are 2D: the arc's Z is dropped and no precision rounding is
             ' applied.
             coordinates.Add(
                 New Coordinate(
-                    arc.Center.X + radius * Math.Cos(startAngle2 + alpha * i),
-                    arc.Center.Y + radius * Math.Sin(startAngle2 + alpha * i)))
+                    arc.Center.X + radius * Math.Cos(startAngle + alpha * i),
+                    arc.Center.Y + radius * Math.Sin(startAngle + alpha * i)))
         Next i
         Return coordinates.ToArray
     End Function
