@@ -573,7 +573,7 @@ Public Class DwgToGeom
     ''' division below divides by zero. With the default of 2, radius 10 and tolerance 0.05 give
     ''' steps of about 0.2 rad, so a quarter arc (1.57 rad) gets 9 points.
     ''' </summary>
-    Public Property ArcMaxVertices As Integer = 2
+    Public Property ArcMinVertices As Integer = 2
 
     Private Function GetApproximatedCurveCoordinates(ByVal curve As CircularArc3d) As Coordinate()
         Dim centerCoord As Coordinate = Me.GetCoordinate(curve.Center)
@@ -641,8 +641,8 @@ Public Class DwgToGeom
 
         Dim coordinates As List(Of Coordinate) = New List(Of Coordinate)()
         Dim pointCount As Integer
-        If ((endAngle - arc.StartAngle) / alpha < Me.ArcMaxVertices - 1) Then
-            pointCount = Me.ArcMaxVertices
+        If ((endAngle - arc.StartAngle) / alpha < Me.ArcMinVertices - 1) Then
+            pointCount = Me.ArcMinVertices
         Else
             ' The point count is the step count rounded up plus one, so both ends are
             ' included.
