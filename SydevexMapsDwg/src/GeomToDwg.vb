@@ -47,8 +47,7 @@ Public Class GeomToDwg
 	Public Function GetPoint3d(ByVal coordinate As Coordinate) As Point3d
 		' NaN ordinates become 0 before rounding, so 2D coordinates, whose Z is NaN, give Z = 0.
 		' With a fixed scale of 1000, 1.23456 becomes 1.235.
-		Dim point = New Point3d(PrecisionModel.MakePrecise(GetDefault(coordinate.X)), PrecisionModel.MakePrecise(GetDefault(coordinate.Y)), PrecisionModel.MakePrecise(GetDefault(coordinate.Z)))
-		Return point
+		Return New Point3d(PrecisionModel.MakePrecise(GetDefault(coordinate.X)), PrecisionModel.MakePrecise(GetDefault(coordinate.Y)), PrecisionModel.MakePrecise(GetDefault(coordinate.Z)))
 	End Function
 
 	Public Function GetPoint3d(ByVal point As IPoint) As Point3d
@@ -69,9 +68,7 @@ Public Class GeomToDwg
 	''' <param name="coordinate">坐标</param>
 	Public Function GetPoint2d(ByVal coordinate As Coordinate) As Point2d
 		' Only X and Y are read, so a NaN Z on 2D data does not matter here.
-		Dim point = New Point2d(PrecisionModel.MakePrecise(coordinate.X), PrecisionModel.MakePrecise(coordinate.Y))
-
-		Return point
+		Return New Point2d(PrecisionModel.MakePrecise(coordinate.X), PrecisionModel.MakePrecise(coordinate.Y))
 	End Function
 
 	Public Function GetPoint2d(ByVal point As IPoint) As Point2d
