@@ -47,14 +47,14 @@ Public Class GeomToDwg
 	Public Function GetPoint3d(ByVal coordinate As Coordinate) As Point3d
 		' NaN ordinates become 0 before rounding, so 2D coordinates, whose Z is NaN, give Z = 0.
 		' With a fixed scale of 1000, 1.23456 becomes 1.235.
-		Return New Point3d(PrecisionModel.MakePrecise(GetDefault(coordinate.X)), PrecisionModel.MakePrecise(GetDefault(coordinate.Y)), PrecisionModel.MakePrecise(GetDefault(coordinate.Z)))
+		Return New Point3d(PrecisionModel.MakePrecise(ZeroIfNaN(coordinate.X)), PrecisionModel.MakePrecise(ZeroIfNaN(coordinate.Y)), PrecisionModel.MakePrecise(ZeroIfNaN(coordinate.Z)))
 	End Function
 
 	Public Function GetPoint3d(ByVal point As IPoint) As Point3d
 		Return GetPoint3d(point.Coordinate)
 	End Function
 
-	Private Function GetDefault(ByVal v As Double) As Double
+	Private Function ZeroIfNaN(ByVal v As Double) As Double
 		If Double.IsNaN(v) Then
 			Return 0
 		Else
