@@ -374,7 +374,6 @@ Public Class DwgToGeom
         errorTable.Columns.Add("AttributeDataType", Type.GetType("System.String"))
         errorTable.Columns.Add("AttributeValue", Type.GetType("System.String"))
 
-        Dim attributeTags As New List(Of String)
         Dim dbTrOpenMode = OpenMode.ForRead
         'BeginTransaction
         Using acTr As Transaction = acDB.TransactionManager.StartTransaction
