@@ -119,7 +119,7 @@ Public Class DwgToGeom
         Return New Feature(location, attributes)
     End Function
 
-    Public Function GetFeatureDataTable(ByVal bloclReference As BlockReference) As Boolean
+    Public Function GetFeatureDataTable(ByVal blockReference As BlockReference) As Boolean
         Return False
 
     End Function
@@ -390,7 +390,7 @@ Public Class DwgToGeom
             ' References are grouped by name, and the comment is read only from the first
             ' reference's BlockTableRecord. Every reference sharing a name is assumed to share
             ' one definition.
-            Dim tab = blockReferences.
+            Dim blockGroups = blockReferences.
                 GroupBy(Function(ref As BlockReference) ref.Name).
                 Select(Function(gr) New With {
                     .BlockName = gr.Key,
@@ -398,7 +398,7 @@ Public Class DwgToGeom
                     .BlockReferences = gr.ToList
                             }).
                 ToList
-            For Each row In tab
+            For Each row In blockGroups
 
                 'Reading Drawing Blocks Feature Properties from their Block Comment
                 Dim properties As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) 'Name,Datatype
