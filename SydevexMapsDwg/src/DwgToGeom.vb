@@ -15,9 +15,6 @@ Imports Polyline2d = Gssoft.Gscad.DatabaseServices.Polyline2d
 Imports Polyline3d = Gssoft.Gscad.DatabaseServices.Polyline3d
 Imports Arc = Gssoft.Gscad.DatabaseServices.Arc
 Imports Mline = Gssoft.Gscad.DatabaseServices.Mline
-Imports ILineString = NetTopologySuite.Geometries.LineString
-Imports IGeometryFactory = NetTopologySuite.Geometries.GeometryFactory
-Imports IPoint = NetTopologySuite.Geometries.Point
 Imports DBPoint = Gssoft.Gscad.DatabaseServices.DBPoint
 Imports GcDb = Gssoft.Gscad.DatabaseServices
 Imports GcGe = Gssoft.Gscad.Geometry
@@ -25,9 +22,6 @@ Imports GcGe = Gssoft.Gscad.Geometry
 
 Imports NetTopologySuite
 Imports NetTopologySuite.Features
-Imports System.Collections.Generic
-Imports System.Linq
-Imports System.ArgumentException
 Imports System.Math
 
 ''' <summary>

@@ -6,8 +6,6 @@ Imports Gssoft.Gscad.DatabaseServices
 Imports Gssoft.Gscad.EditorInput
 Imports Gssoft.Gscad.Geometry
 Imports Gssoft.Gscad.Internal
-Imports System.Collections.Generic
-Imports System.Linq
 
 Public Class GeomToDwg
 
