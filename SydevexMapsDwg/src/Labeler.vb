@@ -129,7 +129,6 @@ Public Class Labeler
             Throw New InvalidCastException("provided ObjectId should reference BlockTableRecord")
         End If
         Using tr As Transaction = Active.Database.TransactionManager.StartTransaction
-            Dim blocktableid As ObjectId = _blockid
             Dim containingblock As BlockTableRecord = containingblockid.GetObject(OpenMode.ForWrite)
             ' Distinct drops items that are equal under the type's own equality, so each of
             ' them gets one reference.
@@ -138,12 +137,12 @@ Public Class Labeler
             ' 1000. For example, 500 gives 0.5 and 2500 gives 2.5.
             Dim scale As Double = ScaleDenominator / 1000
             For Each coord As PointNames.CoordinateWithLabel In list
-                Dim br As New BlockReference(New Point3d(coord.X, coord.Y, 0), blocktableid) With {
+                Dim br As New BlockReference(New Point3d(coord.X, coord.Y, 0), _blockid) With {
                     .ScaleFactors = New Scale3d(scale)}
                 containingblock.AppendEntity(br)
                 tr.AddNewlyCreatedDBObject(br, True)
                 br.Layer = coord.Layer
-                For Each id As ObjectId In DirectCast(blocktableid.GetObject(OpenMode.ForRead), BlockTableRecord)
+                For Each id As ObjectId In DirectCast(_blockid.GetObject(OpenMode.ForRead), BlockTableRecord)
                     If id.ObjectClass.Name = "AcDbAttributeDefinition" Then
                         Dim ad As AttributeDefinition = id.GetObject(OpenMode.ForRead)
                         Dim att As New AttributeReference
