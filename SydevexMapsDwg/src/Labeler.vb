@@ -20,11 +20,11 @@ Public Class Labeler
         _blockid = GetBlockDefinition()
     End Sub
 
-    Public Sub New(blockcirleradious As Double)
+    Public Sub New(blockCircleRadius As Double)
         ' This assigns the backing field before GetBlockDefinition runs, so a newly created
         ' block gets a circle of this radius. If the drawing already holds a block of that
         ' name, it is reused unchanged and the radius has no effect.
-        _DefaultBlockCircleRadius = blockcirleradious
+        _DefaultBlockCircleRadius = blockCircleRadius
         _blockid = GetBlockDefinition()
     End Sub
 
