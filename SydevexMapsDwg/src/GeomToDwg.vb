@@ -6,8 +6,6 @@ Imports Gssoft.Gscad.DatabaseServices
 Imports Gssoft.Gscad.EditorInput
 Imports Gssoft.Gscad.Geometry
 Imports Gssoft.Gscad.Internal
-Imports System.Collections.Generic
-Imports System.Linq
 
 Public Class GeomToDwg
 
@@ -47,15 +45,14 @@ Public Class GeomToDwg
 	Public Function GetPoint3d(ByVal coordinate As Coordinate) As Point3d
 		' NaN ordinates become 0 before rounding, so 2D coordinates, whose Z is NaN, give Z = 0.
 		' With a fixed scale of 1000, 1.23456 becomes 1.235.
-		Dim point = New Point3d(PrecisionModel.MakePrecise(GetDefault(coordinate.X)), PrecisionModel.MakePrecise(GetDefault(coordinate.Y)), PrecisionModel.MakePrecise(GetDefault(coordinate.Z)))
-		Return point
+		Return New Point3d(PrecisionModel.MakePrecise(ZeroIfNaN(coordinate.X)), PrecisionModel.MakePrecise(ZeroIfNaN(coordinate.Y)), PrecisionModel.MakePrecise(ZeroIfNaN(coordinate.Z)))
 	End Function
 
 	Public Function GetPoint3d(ByVal point As IPoint) As Point3d
 		Return GetPoint3d(point.Coordinate)
 	End Function
 
-	Private Function GetDefault(ByVal v As Double) As Double
+	Private Function ZeroIfNaN(ByVal v As Double) As Double
 		If Double.IsNaN(v) Then
 			Return 0
 		Else
@@ -69,9 +66,7 @@ Public Class GeomToDwg
 	''' <param name="coordinate">坐标</param>
 	Public Function GetPoint2d(ByVal coordinate As Coordinate) As Point2d
 		' Only X and Y are read, so a NaN Z on 2D data does not matter here.
-		Dim point = New Point2d(PrecisionModel.MakePrecise(coordinate.X), PrecisionModel.MakePrecise(coordinate.Y))
-
-		Return point
+		Return New Point2d(PrecisionModel.MakePrecise(coordinate.X), PrecisionModel.MakePrecise(coordinate.Y))
 	End Function
 
 	Public Function GetPoint2d(ByVal point As IPoint) As Point2d
